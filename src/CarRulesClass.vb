@@ -23,7 +23,8 @@ Public Class CarRulesClass
     Public Property CNTPerID As Integer
 
     Public Property AlteredByUser As Boolean
-    Public Property AlteredByRules As Boolean
+    Public Property AlteredByCarRules As Boolean
+    Public Property AlteredByFuelRules As Boolean
 
     ''' <summary>
     ''' Tuple is immutable, so changing one flag means assigning a new tuple.

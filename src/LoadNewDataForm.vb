@@ -839,7 +839,7 @@ Public Class LoadNewDataForm
         Chart1.ChartAreas("Monthly").AlignWithChartArea = "Daily"
 
         ' Add single chart title
-        Chart1.Titles.Add("Εγγραφές: Ημερήσια & Μηνιαία Σύνολα")
+        Chart1.Titles.Add(New DataVisualization.Charting.Title("Εγγραφές: Ημερήσια & Μηνιαία Σύνολα"))
     End Sub
 
     ''' <summary>

@@ -7,6 +7,7 @@ Public Class ModelAlteringRulesBasedOnFuelClass
     Public Property WebCategoryOfCharging As String
     Public Property ImportedFuelCode As String
     Public Property AppendToModel As String
+    Public Property AddWordToModelWhenEmptyModelFoundResultedIncludeModelAlongMake As Integer
     Public ModelAlteringRulesBasedOnFuelClassDict As New Dictionary(Of Integer, ModelAlteringRulesBasedOnFuelClass)
 
     Public ErrorMessage As String = String.Empty
@@ -17,7 +18,7 @@ Public Class ModelAlteringRulesBasedOnFuelClass
         Try
             Using connection As New SqlConnection(connectionString)
                 connection.Open()
-                Dim sql As String = "SELECT ID, KodikosOximatos, WebCategoryOfCharging, ImportedFuelCode, AppendToModel FROM [VehicleStats].[dbo].[ModelAlteringRulesBasedOnFuel]"
+                Dim sql As String = "SELECT ID, KodikosOximatos, WebCategoryOfCharging, ImportedFuelCode, AppendToModel, AddWordToModelWhenEmptyModelFoundResultedIncludeModelAlongMake FROM [VehicleStats].[dbo].[ModelAlteringRulesBasedOnFuel]"
                 Using command As New SqlCommand(sql, connection)
                     Using reader As SqlDataReader = command.ExecuteReader
                         While reader.Read
@@ -26,7 +27,8 @@ Public Class ModelAlteringRulesBasedOnFuelClass
                                 .KodikosOximatos = If(reader.IsDBNull(reader.GetOrdinal("KodikosOximatos")), Nothing, reader.GetString(reader.GetOrdinal("KodikosOximatos"))),
                                 .WebCategoryOfCharging = If(reader.IsDBNull(reader.GetOrdinal("WebCategoryOfCharging")), Nothing, reader.GetString(reader.GetOrdinal("WebCategoryOfCharging"))),
                                 .ImportedFuelCode = If(reader.IsDBNull(reader.GetOrdinal("ImportedFuelCode")), Nothing, reader.GetString(reader.GetOrdinal("ImportedFuelCode"))),
-                                .AppendToModel = If(reader.IsDBNull(reader.GetOrdinal("AppendToModel")), Nothing, reader.GetString(reader.GetOrdinal("AppendToModel")))
+                                .AppendToModel = If(reader.IsDBNull(reader.GetOrdinal("AppendToModel")), Nothing, reader.GetString(reader.GetOrdinal("AppendToModel"))),
+                                .AddWordToModelWhenEmptyModelFoundResultedIncludeModelAlongMake = If(reader.IsDBNull(reader.GetOrdinal("AddWordToModelWhenEmptyModelFoundResultedIncludeModelAlongMake")), 0, reader.GetInt32(reader.GetOrdinal("AddWordToModelWhenEmptyModelFoundResultedIncludeModelAlongMake")))
                             }
                             rulesDict(dbtempObject.ID) = dbtempObject
                             AppendToModel = If(reader.IsDBNull(reader.GetOrdinal("AppendToModel")), Nothing, reader.GetString(reader.GetOrdinal("AppendToModel")))

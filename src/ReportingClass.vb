@@ -42,7 +42,7 @@ Public Class ReportingClass
 
         ' IDENTITY_H with embedding keeps Unicode glyphs intact in the PDF; the font is read from
         ' this fixed Windows path.
-        Dim bf As BaseFont = BaseFont.CreateFont("C:\Windows\Fonts\arial.ttf", BaseFont.IDENTITY_H, True)
+        Dim bf As BaseFont = BaseFont.CreateFont(My.Settings.PdfFontPath, BaseFont.IDENTITY_H, True)
         Dim fontTitle As New Font(bf, 11.5F, Font.BOLD)
         Dim fontHdr As New Font(bf, 10.0F, Font.NORMAL)
         Dim fontDate As New Font(bf, 8.0F, Font.BOLD, New BaseColor(150, 150, 150))
@@ -224,10 +224,7 @@ Public Class ReportingClass
         End Using
 
         ' Runs after the Using block, so the file is already closed when the viewer opens it.
-        Process.Start(New ProcessStartInfo With {
-        .FileName = pdfPath,
-        .UseShellExecute = True
-    })
+        OpenWithShell(pdfPath)
     End Sub
     ''' <summary>
     ''' Parses with the invariant culture (so "1,234" reads as 1234). Values of 1000 or more get dot

@@ -12,7 +12,7 @@ Public Class ReportingExtraForm
     End Sub
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
-        For month = 1 To 12
+        For month As Integer = 1 To 12
             ' This writes twelve files, one per month of 2026. March, for example, goes to
             ' ReportAnalysis__3__2026.xlsx.
             CreateNewAnalysisFile("C:\Users\user\source\repos\VehicleReports\Reports\ReportAnalysis__" & month.ToString & "__2026.xlsx", month, 2026)

@@ -202,7 +202,6 @@ Public Class ReportingForm
         Dim BuildVersion As Version = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version
         Me.Text = "Φόρμα δημιουργίας Report : " & BuildVersion.Major.ToString & "." & BuildVersion.Minor.ToString & "." & BuildVersion.Build.ToString & "." & BuildVersion.Revision.ToString
         ReportingDGV.DataSource = Nothing
-        OfficeOpenXml.ExcelPackage.License.SetNonCommercialPersonal("Chris Sample")
         ' 366 allows a full leap year in one range.
         MonthCalendar1.MaxSelectionCount = 366
         Label1.Text = ""
@@ -1192,8 +1191,8 @@ Public Class ReportingForm
                         UpdateStatusLabel(1, "Το αρχείο Excel δημιουργήθηκε επιτυχώς: " & PdfLocation, Color.LightGreen)
 
                         ' Open the file and its folder
-                        Process.Start(New ProcessStartInfo(PdfLocation) With {.UseShellExecute = True})
-                        Process.Start("explorer.exe", Path.GetDirectoryName(PdfLocation))
+                        OpenWithShell(PdfLocation)
+                        OpenWithShell(Path.GetDirectoryName(PdfLocation))
                         Application.DoEvents()
                     Else
                         ErrorString &= "Σφάλμα κατά την εξαγωγή στο Excel." & vbCrLf
@@ -1220,7 +1219,6 @@ Public Class ReportingForm
     Public Function ExportGridToExcel(grid As DataGridView, filePath As String) As Boolean
         Dim Response As Boolean = True
         Try
-            ExcelPackage.License.SetNonCommercialPersonal("Chris Sample")
             Using package As New ExcelPackage()
                 ' Create a worksheet
                 Dim worksheet As ExcelWorksheet = package.Workbook.Worksheets.Add("Sheet1")
@@ -1380,8 +1378,7 @@ Public Class ReportingForm
 
             ' Create Excel Report from dt1-dt3
             CreateExcelReport(tempFile, dt1, dt2, dt3)
-            Dim psi As New ProcessStartInfo(tempFile) With {.UseShellExecute = True}
-            Process.Start(psi)
+            OpenWithShell(tempFile)
             UpdateStatusLabel(1, "", DefaultBackColor)
             Cursor.Current = Cursors.Default
         Catch ex As Exception

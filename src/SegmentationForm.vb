@@ -65,7 +65,6 @@ Public Class SegmentationForm
         ReportingDGVBindingSource.DataSource = Nothing
 
         'Set License
-        ExcelPackage.License.SetNonCommercialPersonal("Sample Licensee")
 
         'Days Selection MonthCalendar
         MonthCalendar1.MaxSelectionCount = 366

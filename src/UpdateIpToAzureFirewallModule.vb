@@ -14,8 +14,8 @@ Public Class UpdateIpToAzureFirewallModule
             Throw New Exception("Could not detect public IP.")
         End If
 
-        Dim functionUrl As String = "https://firewall-function.example/api/UpdateSqlFirewall"
-        Dim functionKey As String = "YOUR_FUNCTION_KEY"
+        Dim functionUrl As String = My.Settings.FirewallFunctionUrl
+        Dim functionKey As String = My.Settings.FirewallFunctionKey
 
         Dim payload As String = "{""clientIp"":""" & publicIp & """,""machineName"":""" & machineName & """}"
 

@@ -118,12 +118,13 @@ Public Class UtilitiesForm
             ' The cloud branch only exports a .bacpac and sends nothing over SFTP. The local
             ' branch uploads only after BackupDatabase has returned True.
             If ISConnectedToAzure Then
+                Dim Source As New SqlConnectionStringBuilder(My.Settings.VehicleStatsConnectionString)
                 If ExportAzureSqlToBacpac(
-                            "C:\Program Files\Microsoft SQL Server\170\DAC\bin\SqlPackage.exe",
-                            "sqlserver.example",
-                            "VehicleStats",
-                            "dbadmin",
-                            "<database-password>",
+                            My.Settings.SqlPackagePath,
+                            Source.DataSource.Replace("tcp:", "").Split(","c)(0),
+                            Source.InitialCatalog,
+                            Source.UserID,
+                            Source.Password,
                             BackUpFileName) Then
 
                     MsgBox(
@@ -440,12 +441,12 @@ Public Class UtilitiesForm
     Private Function UploadTheBackupFile(FullPath As String) As Boolean
         Dim result = True
         Try
-            Dim oSSHUploader As New SftpUploaderClass("sftp.example", 2222, "backupuser", "<sftp-password>")
+            Dim oSSHUploader As New SftpUploaderClass(My.Settings.SftpHost, My.Settings.SftpPort, My.Settings.SftpUser, My.Settings.SftpPassword)
 
             ' The remote path is rooted and built from DownloadDir plus the local file name. For
             ' example, DownloadDir "backups" and file "pc01_<14-digit timestamp>.bacpac" give
             ' "/backups/pc01_<14-digit timestamp>.bacpac".
-            result = oSSHUploader.UploadSingleFile(FullPath, "/" & LoadAKRegistrationSettingsObject.DownloadDir & "/" & IO.Path.GetFileName(FullPath))
+            result = oSSHUploader.UploadSingleFile(FullPath, "/" & LoadAKRegistrationSettingsObject.DownloadDir)
 
         Catch ex As Exception
             result = False

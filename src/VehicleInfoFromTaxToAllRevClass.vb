@@ -117,4 +117,21 @@ Public Class VehicleInfoFromTaxToAllRevClass
 
     End Function
 
+    ''' <summary>
+    ''' The code that marks DailyTax rows changed by an edit of Make/Model/Range in Allrev; 0 when none is found.
+    ''' </summary>
+    Public Function ChangesFromAllRevImportedToDailyTax() As Integer
+        Try
+            Using connection As New SqlClient.SqlConnection(My.Settings.VehicleStatsConnectionString)
+                connection.Open()
+                Using command As New SqlClient.SqlCommand("SELECT [UpdatedFromAllRevCode] FROM [VehicleStats].[dbo].[UpdatedFromAllRevCodes] WHERE [ChangesFromAllRevImportedToDailyTax] = 1", connection)
+                    Dim result As Object = command.ExecuteScalar()
+                    If result IsNot Nothing AndAlso result IsNot DBNull.Value Then Return CInt(result)
+                End Using
+            End Using
+        Catch ex As Exception
+        End Try
+        Return 0
+    End Function
+
 End Class

@@ -14,7 +14,7 @@ Imports ExcelDataReader
 ''' Shared state and helpers for the back office. Each database helper opens and closes its own
 ''' connection, from My.Settings unless a connection string is passed in.
 ''' </summary>
-Module WorkingModule
+Public Module WorkingModule
 
 #Region " Logging process Public Variables"
 
@@ -57,10 +57,10 @@ Module WorkingModule
 #End Region
 #Region "Public Functions"
     Public Enum DateState As Byte
-        OK = 1
+        CurrentMonth = 1
         PreviousYear = 2
-        PreviousMonth = 3
-        FutureDate = 4
+        PreviousDate = 3
+        FutureMoment = 4
         Unknown = 5
     End Enum
     ''' <summary>
@@ -135,7 +135,7 @@ Module WorkingModule
     Public Function IsInternetActive() As Boolean
         Try
             Dim request As WebRequest
-            request = WebRequest.Create("http://www.google.com")
+            request = WebRequest.Create(My.Settings.InternetCheckUrl)
             ' Milliseconds, so the check waits at most 1.5 seconds per attempt.
             request.Timeout = 1500
             Dim Response As WebResponse = request.GetResponse
@@ -1494,11 +1494,20 @@ Module WorkingModule
     ''' Returns an empty string on any failure, including no reply within 5 seconds; callers treat
     ''' empty as unknown.
     ''' </summary>
+    ''' <summary>
+    ''' Opens a written file or folder with the program the system has for it; where there is none, the file stays written.
+    ''' </summary>
+    Public Sub OpenWithShell(Target As String)
+        Try
+            Process.Start(New ProcessStartInfo(Target) With {.UseShellExecute = True})
+        Catch ex As Exception
+        End Try
+    End Sub
     Public Async Function GetPublicIpAsync() As Task(Of String)
         Try
             Using client As New HttpClient()
                 client.Timeout = TimeSpan.FromSeconds(5)
-                Dim ip As String = Await client.GetStringAsync("https://api.ipify.org")
+                Dim ip As String = Await client.GetStringAsync(My.Settings.PublicIpUrl)
                 Return ip.Trim()
             End Using
         Catch ex As Exception

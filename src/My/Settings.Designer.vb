@@ -55,6 +55,96 @@ Namespace My
                 Return CType(Me("VehicleStatsConnectionString"),String)
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.1")>  _
+        Public ReadOnly Property SftpHost() As String
+            Get
+                Return CType(Me("SftpHost"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("2222")>  _
+        Public ReadOnly Property SftpPort() As Integer
+            Get
+                Return CType(Me("SftpPort"),Integer)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("vehiclestats")>  _
+        Public ReadOnly Property SftpUser() As String
+            Get
+                Return CType(Me("SftpUser"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("vehiclestats")>  _
+        Public ReadOnly Property SftpPassword() As String
+            Get
+                Return CType(Me("SftpPassword"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8088/ip")>  _
+        Public ReadOnly Property PublicIpUrl() As String
+            Get
+                Return CType(Me("PublicIpUrl"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8088/")>  _
+        Public ReadOnly Property InternetCheckUrl() As String
+            Get
+                Return CType(Me("InternetCheckUrl"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8088/api/UpdateSqlFirewall")>  _
+        Public ReadOnly Property FirewallFunctionUrl() As String
+            Get
+                Return CType(Me("FirewallFunctionUrl"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("local-function-key")>  _
+        Public ReadOnly Property FirewallFunctionKey() As String
+            Get
+                Return CType(Me("FirewallFunctionKey"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("/usr/local/bin/SqlPackage")>  _
+        Public ReadOnly Property SqlPackagePath() As String
+            Get
+                Return CType(Me("SqlPackagePath"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("/usr/share/fonts/truetype/dejavu/DejaVuSans.ttf")>  _
+        Public ReadOnly Property PdfFontPath() As String
+            Get
+                Return CType(Me("PdfFontPath"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
