@@ -17,7 +17,7 @@ Namespace Global.Microsoft.Web.WebView2.WinForms
         Implements ISupportInitialize
 
         Private ReadOnly _box As New TextBox With {.Multiline = True, .AutoSize = False, .ReadOnly = True, .WordWrap = True,
-            .ScrollBars = ScrollBars.Vertical, .Dock = DockStyle.Fill, .BackColor = Color.White}
+            .ScrollBars = ScrollBars.Vertical, .BackColor = Color.White}
         Private _core As CoreWebView2
         Private _zoom As Double = 1
 
@@ -81,6 +81,12 @@ Namespace Global.Microsoft.Web.WebView2.WinForms
         Public Sub NavigateToString(htmlContent As String)
             EnsureCore()
             _core.NavigateToString(htmlContent)
+        End Sub
+
+        ' The text fills the control (set here: Mono left a docked multiline box one line high).
+        Protected Overrides Sub OnLayout(e As LayoutEventArgs)
+            MyBase.OnLayout(e)
+            _box.SetBounds(0, 0, ClientSize.Width, ClientSize.Height)
         End Sub
 
         Private Sub EnsureCore()

@@ -12,8 +12,8 @@ Namespace Global.Zuby.ADGV
 
     ''' <summary>
     ''' A DataGridView whose column headers open a menu: sort ascending or descending, clear the sort or
-    ''' the column's filter, and tick the column's distinct values to keep. Filter and sort go to the
-    ''' bound BindingSource (Filter/Sort) or DataView (RowFilter/Sort) in DataView expression syntax.
+    ''' the column's filter, and tick the column's distinct values to keep. The filter goes to the bound
+    ''' BindingSource's Filter (or DataView's RowFilter), the sort to the DataView's Sort.
     ''' </summary>
     Public Class AdvancedDataGridView
         Inherits DataGridView
@@ -48,6 +48,11 @@ Namespace Global.Zuby.ADGV
                                           If e.CloseReason = ToolStripDropDownCloseReason.ItemClicked AndAlso _keepOpen Then e.Cancel = True
                                           _keepOpen = False
                                       End Sub
+        End Sub
+
+        Protected Overrides Sub Dispose(disposing As Boolean)
+            If disposing Then _menu.Dispose()
+            MyBase.Dispose(disposing)
         End Sub
 
         <DefaultValue(False)>
@@ -91,18 +96,18 @@ Namespace Global.Zuby.ADGV
             Return TryCast(DataSource, DataView)
         End Function
 
-        ' Writes filter and/or sort (Nothing = leave as is) into the BindingSource or DataView. Where the
-        ' toolkit raises no DataBindingComplete for the reset (Mono), it is raised here so handlers restyle rows.
+        ' The filter goes to the BindingSource (or DataView), the sort to the DataView itself: Mono's
+        ' BindingSource.Sort rejects bracketed names and names with spaces. Where the toolkit raises no
+        ' DataBindingComplete for the reset (Mono), it is raised here so handlers restyle the rows.
         Private Sub SetSource(filter As String, sort As String)
             Dim bs = TryCast(DataSource, BindingSource), dv = BoundView()
             _bound = False
-            If bs IsNot Nothing Then
-                If filter IsNot Nothing Then bs.Filter = filter
-                If sort IsNot Nothing Then bs.Sort = sort
-            ElseIf dv IsNot Nothing Then
-                If filter IsNot Nothing Then dv.RowFilter = filter
-                If sort IsNot Nothing Then dv.Sort = sort
+            If filter IsNot Nothing AndAlso bs IsNot Nothing Then
+                bs.Filter = filter
+            ElseIf filter IsNot Nothing AndAlso dv IsNot Nothing Then
+                dv.RowFilter = filter
             End If
+            If sort IsNot Nothing AndAlso dv IsNot Nothing Then dv.Sort = sort
             If Not _bound Then OnDataBindingComplete(New DataGridViewBindingCompleteEventArgs(ListChangedType.Reset))
         End Sub
 
@@ -111,7 +116,7 @@ Namespace Global.Zuby.ADGV
             Dim bs = TryCast(DataSource, BindingSource), dv = BoundView()
             If dv IsNot Nothing Then
                 If If(bs IsNot Nothing, bs.Filter, dv.RowFilter) & "" <> _filterString Then _filters.Clear() : _filterString = ""
-                If If(bs IsNot Nothing, bs.Sort, dv.Sort) & "" <> _sortString Then _sortColumn = Nothing : _sortString = ""
+                If dv.Sort & "" <> _sortString Then _sortColumn = Nothing : _sortString = ""
             End If
             MyBase.OnDataSourceChanged(e)
         End Sub
@@ -156,15 +161,7 @@ Namespace Global.Zuby.ADGV
             _sortColumn = col : _sortDescending = descending
             _sortString = If(col Is Nothing, "", Bracket(col) & If(descending, " DESC", " ASC"))
             SetSource(Nothing, _sortString)
-            ShowSortGlyphs()
-        End Sub
-
-        Private Sub ShowSortGlyphs()
-            If Not _enabled Then Return
-            For Each c As DataGridViewColumn In Columns
-                c.HeaderCell.SortGlyphDirection = If(c.DataPropertyName <> _sortColumn OrElse _sortColumn Is Nothing, SortOrder.None,
-                                                     If(_sortDescending, SortOrder.Descending, SortOrder.Ascending))
-            Next
+            Invalidate()
         End Sub
 
         ' ---- columns, header button and menu ----
@@ -174,7 +171,7 @@ Namespace Global.Zuby.ADGV
 
         Private Sub PrepareColumn(c As DataGridViewColumn)
             c.SortMode = If(_enabled, DataGridViewColumnSortMode.Programmatic, DataGridViewColumnSortMode.Automatic)
-            c.HeaderCell.Style.Padding = New Padding(0, 0, If(_enabled, ButtonSize() + 4, 0), 0)
+            c.HeaderCell.Style.Padding = New Padding(0, 0, If(_enabled, ButtonSize() + 14, 0), 0)
         End Sub
 
         Protected Overrides Sub OnColumnAdded(e As DataGridViewColumnEventArgs)
@@ -185,7 +182,6 @@ Namespace Global.Zuby.ADGV
         Protected Overrides Sub OnDataBindingComplete(e As DataGridViewBindingCompleteEventArgs)
             MyBase.OnDataBindingComplete(e)
             _bound = True
-            ShowSortGlyphs()
         End Sub
 
         Protected Overrides Sub OnCellPainting(e As DataGridViewCellPaintingEventArgs)
@@ -198,6 +194,10 @@ Namespace Global.Zuby.ADGV
             e.Graphics.FillRectangle(If(filtered, Brushes.LightSkyBlue, Brushes.WhiteSmoke), box)
             e.Graphics.DrawRectangle(Pens.Gray, box)
             e.Graphics.FillPolygon(Brushes.Black, {New Point(box.Left + n \ 4, box.Top + n \ 3), New Point(box.Right - n \ 4, box.Top + n \ 3), New Point(box.Left + n \ 2, box.Bottom - n \ 3)})
+            If _sortColumn IsNot Nothing AndAlso Columns(e.ColumnIndex).DataPropertyName = _sortColumn Then ' sort arrow left of the button
+                Dim x = box.Left - 10, y = box.Top + n \ 2, d = If(_sortDescending, 3, -3)
+                e.Graphics.FillPolygon(Brushes.DimGray, {New Point(x, y - d), New Point(x + 8, y - d), New Point(x + 4, y + d)})
+            End If
             e.Handled = True
         End Sub
 
