@@ -127,7 +127,7 @@ Public Class SftpUploaderClass
                 Using fs As IO.FileStream = IO.File.OpenRead(localPath)
                     client.UploadFile(fs, remoteFile, True)
                 End Using
-                client.ChangePermissions(remoteFile, &O777S)
+                client.ChangePermissions(remoteFile, 777S)
 
                 client.Disconnect()
 

@@ -94,16 +94,14 @@ Module SqlPackage
         Dim model As New XElement("Model")
         For Each t In tables
             Dim el As New XElement("Element", New XAttribute("Type", "SqlTable"), New XAttribute("Name", Quote(t(0)) & "." & Quote(t(1))))
-            Using cmd As New SqlCommand("SELECT COLUMN_NAME, DATA_TYPE, IS_NULLABLE, CHARACTER_MAXIMUM_LENGTH FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_SCHEMA = @s AND TABLE_NAME = @t ORDER BY ORDINAL_POSITION", cn)
+            Using cmd As New SqlCommand("SELECT COLUMN_NAME, DATA_TYPE, IS_NULLABLE FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_SCHEMA = @s AND TABLE_NAME = @t ORDER BY ORDINAL_POSITION", cn)
                 cmd.CommandTimeout = timeout
                 cmd.Parameters.AddWithValue("@s", t(0))
                 cmd.Parameters.AddWithValue("@t", t(1))
                 Using r = cmd.ExecuteReader()
                     While r.Read()
-                        Dim col As New XElement("Column", New XAttribute("Name", r(0).ToString()), New XAttribute("Type", r(1).ToString()),
-                                                New XAttribute("Nullable", r(2).ToString()))
-                        If Not r.IsDBNull(3) Then col.Add(New XAttribute("Length", Convert.ToString(r(3), CultureInfo.InvariantCulture)))
-                        el.Add(col)
+                        el.Add(New XElement("Column", New XAttribute("Name", r(0).ToString()), New XAttribute("Type", r(1).ToString()),
+                                            New XAttribute("Nullable", r(2).ToString())))
                     End While
                 End Using
             End Using
