@@ -46,7 +46,7 @@ Module ImportALLRevModule
                         Dim Headers As String() = parser.ReadFields()
                         Dim Target(Headers.Length - 1) As Integer
                         For i As Integer = 0 To Headers.Length - 1
-                            Target(i) = AllRevDT.Columns.IndexOf(Headers(i).Trim())
+                            Target(i) = AllRevDT.Columns.IndexOf(Headers(i).Trim(ChrW(&HFEFF), " "c))
                             If Target(i) >= 0 AndAlso (Identity.Contains(AllRevDT.Columns(Target(i)).ColumnName) OrElse Mapped.Contains(AllRevDT.Columns(Target(i)).ColumnName)) Then Target(i) = -1
                             If Target(i) >= 0 Then Mapped.Add(AllRevDT.Columns(Target(i)).ColumnName) Else Ignored.Add(Headers(i))
                         Next

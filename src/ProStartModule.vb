@@ -46,18 +46,9 @@ Module ProStartModule
                     Exit Sub
                 End If
 
-                ' The backup job may leave the file one folder deeper (/DownloadDir/<file>/<file>), so sub-folders are looked into too.
-                Dim Candidates As New List(Of Sftp.SftpFile)
-                For Each entry In client.ListDirectory(RemoteDir)
-                    If entry.Name = "." OrElse entry.Name = ".." Then Continue For
-                    If entry.IsDirectory Then
-                        Candidates.AddRange(client.ListDirectory(entry.FullName).Where(Function(f) f.IsRegularFile))
-                    ElseIf entry.IsRegularFile Then
-                        Candidates.Add(entry)
-                    End If
-                Next
+                Dim Candidates = client.ListDirectory(RemoteDir).Where(Function(f) f.IsRegularFile)
                 Dim Newest = Candidates.Where(Function(f) BackupExtensions.Contains(Path.GetExtension(f.Name).ToLowerInvariant())).
-                                        OrderByDescending(Function(f) f.LastWriteTimeUtc).FirstOrDefault()
+                                        OrderByDescending(Function(f) f.LastWriteTimeUtc).ThenByDescending(Function(f) f.Name).FirstOrDefault()
                 If Newest Is Nothing Then
                     AddToLog("Δεν βρέθηκε αρχείο αντιγράφου βάσης στον φάκελο " & RemoteDir & ".")
                     Exit Sub
