@@ -229,10 +229,10 @@ Public Class IntroForm
                     UserAppDataPath = Application.UserAppDataPath
                     ' ==== Logging ====
                     LoggingRepositoryObject = New LoggingRepositoryClass(My.Settings.VehicleStatsConnectionString)
+                    LoggingCommandsAndActionsDictionary = GetColumnMaxLengths("[LoggingCommandsAndActions]")
                     LoggingRepositoryObject.LogMessage(DateTime.Now, LoggingReferenceCode.IntroApplicationLoadedForm.ToString, "Φορτώθηκε η Intro Form και έχει γραφτεί η IP.")
                     SettingsObject = New SettingsClass
                     ToolTip.SetToolTip(Me.ExitButton, "Exit Form")
-                    LoggingCommandsAndActionsDictionary = GetColumnMaxLengths("[LoggingCommandsAndActions]")
                 End If
             End If
             If canProceed Then

@@ -229,7 +229,7 @@ Public Class ReformatInputFilesClass
 
     Private Function CreateOutPut(InPutDataRow() As DataRow, Outputfile As String) As Boolean
 
-        Dim outputFileWriter As StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(Outputfile, False)
+        Dim outputFileWriter As StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(Outputfile, False, System.Text.Encoding.GetEncoding(1253))
 
         Try
 

@@ -3,7 +3,7 @@
 set -euo pipefail
 cd "$(dirname "$0")/.."
 dotnet build tests/VehicleStats.Tests/VehicleStats.Tests.vbproj -c Release -nologo -v q
-bash stubs/start-services.sh
+bash stubs/start-services.sh --reset
 runner=$(ls -d ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48)/xunit.console.exe
 status=0
 MONO_IOMAP=all xvfb-run -a mono "$runner" tests/VehicleStats.Tests/bin/Release/net48/VehicleStats.Tests.dll -noshadow -xml /tmp/vehiclestats-tests.xml || status=$?
