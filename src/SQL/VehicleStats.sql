@@ -1244,6 +1244,9 @@ VALUES (1, N'0.2.1. Εμπορική ονομασία'),
        (2, N'0.1. Μάρκα'),
        (3, N'0.4. Κατηγορία οχήματος');
 
+INSERT INTO dbo.FuelAlteringRules (ID, KodikosOximatos, WebTypeOfFuel, WebCategoryOfCharging, SeekingStringFromWebCategoryOfCharging, HowManyCharactersFromImportedCategoryCharging, ImportedFuelCode, SettingFuelCode)
+VALUES (1, N'E', N'3.2.2.1. Καύσιμο', N'3.4.2. Κατηγορία υβριδικού ηλεκτρικού οχήματος', N'Εξωτερικώς', 10, N'05', N'07');
+
 INSERT INTO dbo.ModelAlteringRulesBasedOnFuel (ID, KodikosOximatos, WebCategoryOfCharging, ImportedFuelCode, AppendToModel, Notes, AddWordToModelWhenEmptyModelFoundResultedIncludeModelAlongMake)
 VALUES (1, N'E', N'3.2.1.8. Ονομαστική ισχύς κινητήρα ή 3.3.1.1.1. Μέγιστη καθαρή ισχύς ηλεκτροκινητήρα (KW)', N'06', N'kW',
         N'Electric passenger cars get their kW and the word kW at the end of the model', NULL);

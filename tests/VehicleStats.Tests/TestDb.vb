@@ -1,0 +1,38 @@
+Imports System.Configuration
+Imports System.Data.SqlClient
+Imports System.Text
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Shared by the tests that reach the database through the SQL Server stand-in (started by tests/run.sh).
+''' </summary>
+Public Module TestDb
+    ''' <summary>Mono's settings provider does not read a test assembly's config, so the program's settings get its connection string here.</summary>
+    Public Sub UseTestConfiguration()
+        VehicleStats.My.MySettings.Default("VehicleStatsConnectionString") =
+            ConfigurationManager.ConnectionStrings("VehicleStats.My.MySettings.VehicleStatsConnectionString").ConnectionString
+        WorkingModule.LoggingCommandsAndActionsDictionary = WorkingModule.GetColumnMaxLengths("[LoggingCommandsAndActions]")
+    End Sub
+
+    ''' <summary>Runs sql with the values as @p0, @p1 …</summary>
+    Public Function Query(sql As String, ParamArray values As Object()) As DataTable
+        Using Connection As New SqlConnection(VehicleStats.My.MySettings.Default.VehicleStatsConnectionString), Command As New SqlCommand(sql, Connection)
+            For i As Integer = 0 To values.Length - 1
+                Command.Parameters.AddWithValue("@p" & i, values(i))
+            Next
+            Dim Result As New DataTable
+            Connection.Open()
+            Result.Load(Command.ExecuteReader())
+            Return Result
+        End Using
+    End Function
+
+    ''' <summary>Loads reformatted ministry lines ($-separated, as the import writes them) into DailyTax; returns their ImportedFromFile.</summary>
+    Public Function ImportReformattedLines(fileName As String, ParamArray lines As String()) As String
+        Dim FilePath As String = Path.Combine(Path.GetTempPath(), fileName)
+        File.WriteAllLines(FilePath, lines, Encoding.GetEncoding(1253))
+        Assert.True(WorkingModule.SqlBulkCopyDataToSQL("[DailyTax]", WorkingModule.LoadNewVehiclesFromCSV(FilePath)))
+        Return fileName.ToUpper
+    End Function
+End Module
