@@ -202,11 +202,12 @@ Partial Public Class MainForm
 
     Private Sub SuspendPainting(ctrl As Control)
         ' With WM_SETREDRAW set to 0, the control stops repainting until ResumePainting is called.
-        SendMessage(ctrl.Handle, WM_SETREDRAW, 0, 0)
+        ' user32 is Windows' own; elsewhere (Mono) painting is not suspended.
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then SendMessage(ctrl.Handle, WM_SETREDRAW, 0, 0)
     End Sub
 
     Private Sub ResumePainting(ctrl As Control)
-        SendMessage(ctrl.Handle, WM_SETREDRAW, 1, 0)
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then SendMessage(ctrl.Handle, WM_SETREDRAW, 1, 0)
         ' Redraw is resumed without repainting on its own, so the control is invalidated and
         ' refreshed explicitly.
         ctrl.Invalidate()
