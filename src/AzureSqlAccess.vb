@@ -36,16 +36,14 @@ Public Class AzureSqlAccess
     Public Shared Function CheckAzureSqlAccess(ByVal connectionString As String, ByVal serverName As String) As DbAccessResult
         Dim result As New DbAccessResult With {.PortalUrl = PortalSqlServersUrl}
         Try
-            Using conn As New SqlConnection(connectionString)
+            ' A login of its own, outside the program's connection pool, so that the pool does not keep the
+            ' refusal after the address has been registered.
+            Using conn As New SqlConnection(New SqlConnectionStringBuilder(connectionString) With {.Pooling = False}.ConnectionString)
                 conn.Open()
             End Using
             result.Status = DbAccessStatus.Ok
         Catch ex As SqlException
-            Dim blocked As Boolean = ex.Number = AzureFirewallErrorNumber
-            For Each sqlErr As SqlError In ex.Errors
-                If sqlErr.Number = AzureFirewallErrorNumber Then blocked = True
-            Next
-            If blocked OrElse ex.Message.IndexOf("is not allowed to access the server", StringComparison.OrdinalIgnoreCase) >= 0 Then
+            If ex.Errors.Cast(Of SqlError)().Any(Function(sqlErr) sqlErr.Number = AzureFirewallErrorNumber) Then
                 result.Status = DbAccessStatus.BlockedByAzureSqlFirewall
                 Dim m As Match = ClientIpPattern.Match(ex.Message)
                 If m.Success Then result.ClientIp = m.Groups(1).Value

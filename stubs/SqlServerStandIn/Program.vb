@@ -120,17 +120,18 @@ Module Program
       If allowed AndAlso (u <> User OrElse p <> Password) Then
         fail(18456, 14, $"Login failed for user '{u}'.") : allowed = False
       End If
-      If allowed AndAlso db <> "" AndAlso Not db.Equals(Session.DbNameCfg, StringComparison.OrdinalIgnoreCase) Then
+      Dim master = db.Equals("master", StringComparison.OrdinalIgnoreCase) ' SQL Server's system database: the same PostgreSQL database
+      If allowed AndAlso db <> "" AndAlso Not master AndAlso Not db.Equals(Session.DbNameCfg, StringComparison.OrdinalIgnoreCase) Then
         fail(4060, 11, $"Cannot open database ""{db}"" requested by the login. The login failed.")
         fail(18456, 14, $"Login failed for user '{u}'.") : allowed = False
       End If
       If Not allowed Then
         tw.Done(&HFD, 2, 0, 0) : ts.Send(4, tw.Ms.ToArray()) : Return
       End If
-      sess = New Session() With {.UserName = u, .HostName = host, .AppName = app}
+      sess = New Session() With {.UserName = u, .HostName = host, .AppName = app, .CurDb = If(master, "master", Session.DbNameCfg), .LoginDb = .CurDb}
       Dim size = If(pkt >= 512 AndAlso pkt <= 32767, pkt, 4096)
-      tw.EnvChange(1, Session.DbNameCfg, "master")
-      tw.Message(False, 5701, 2, 0, $"Changed database context to '{Session.DbNameCfg}'.", "", 1)
+      tw.EnvChange(1, sess.CurDb, "master")
+      tw.Message(False, 5701, 2, 0, $"Changed database context to '{sess.CurDb}'.", "", 1)
       tw.EnvChange(2, "us_english", "")
       tw.EnvChangeBytes(7, TdsType.DefaultCollation, {})
       tw.LoginAck()
@@ -210,7 +211,7 @@ Module Program
     End While
   End Sub
 
-  Private Const SetupSql As String = "
+  Public Const SetupSql As String = "
 CREATE COLLATION IF NOT EXISTS ci (provider = icu, locale = 'und-u-ks-level2', deterministic = false);
 CREATE TABLE IF NOT EXISTS tsql_meta (tbl text, col text, spelling text, ttype text, ord int, PRIMARY KEY (tbl, col));
 CREATE TABLE IF NOT EXISTS tsql_procs (name text PRIMARY KEY, spelling text, body text, created timestamp DEFAULT LOCALTIMESTAMP, modified timestamp DEFAULT LOCALTIMESTAMP);
@@ -221,6 +222,10 @@ DO $$ BEGIN
   CREATE AGGREGATE tsql_sum(numeric) (sfunc = numeric_add, stype = numeric);
   CREATE AGGREGATE tsql_sum(double precision) (sfunc = float8pl, stype = double precision);
 EXCEPTION WHEN duplicate_function OR duplicate_object THEN NULL; END $$;
+CREATE OR REPLACE FUNCTION tsql_sum2(s integer, v smallint) RETURNS integer LANGUAGE sql IMMUTABLE AS $f$ SELECT CASE WHEN v IS NULL THEN s ELSE COALESCE(s, 0) + v END $f$;
+DO $$ BEGIN CREATE AGGREGATE tsql_sum(smallint) (sfunc = tsql_sum2, stype = integer); EXCEPTION WHEN duplicate_function OR duplicate_object THEN NULL; END $$;
+CREATE OR REPLACE FUNCTION tsql_rt(v text) RETURNS text LANGUAGE sql IMMUTABLE AS $f$ SELECT rtrim(v) $f$;
+CREATE OR REPLACE FUNCTION tsql_rt(v anynonarray) RETURNS anynonarray LANGUAGE sql IMMUTABLE AS $f$ SELECT v $f$;
 CREATE OR REPLACE FUNCTION tsql_like(a text, p text) RETURNS boolean LANGUAGE sql IMMUTABLE AS $f$
   SELECT CASE WHEN strpos(p COLLATE ""C"", '[') = 0 THEN lower(a COLLATE ""und-x-icu"") LIKE lower(p COLLATE ""und-x-icu"") ESCAPE ''
   ELSE (a COLLATE ""und-x-icu"") ~* ('^' || replace(replace(regexp_replace(p COLLATE ""und-x-icu"", '([.^$+*?(){}|\\])', '\\\1', 'g'), '%', '.*'), '_', '.') || '$') END $f$;
@@ -242,7 +247,7 @@ CREATE OR REPLACE FUNCTION tsql_datediff(p text, a timestamp, b timestamp) RETUR
     WHEN 'second' THEN floor(extract(epoch FROM date_trunc('second', b) - date_trunc('second', a)))::int
     WHEN 'millisecond' THEN floor(extract(epoch FROM b - a) * 1000)::int
     ELSE b::date - a::date END $f$;
-CREATE OR REPLACE FUNCTION tsql_isnumeric(s text) RETURNS int LANGUAGE sql IMMUTABLE AS $f$ SELECT CASE WHEN s ~ '^\s*[-+]?(\d+\.?\d*|\.\d+)([eE][-+]?\d+)?\s*$' THEN 1 ELSE 0 END $f$;
+CREATE OR REPLACE FUNCTION tsql_isnumeric(s text) RETURNS int LANGUAGE sql IMMUTABLE AS $f$ SELECT CASE WHEN s COLLATE ""C"" ~ '^\s*[-+]?(\d+\.?\d*|\.\d+)([eE][-+]?\d+)?\s*$' THEN 1 ELSE 0 END $f$;
 CREATE OR REPLACE FUNCTION tsql_isdate(s text) RETURNS int LANGUAGE plpgsql AS $f$ BEGIN PERFORM s::timestamp; RETURN 1; EXCEPTION WHEN others THEN RETURN 0; END $f$;
 CREATE OR REPLACE FUNCTION tsql_try_cast(s text, t anyelement) RETURNS anyelement LANGUAGE plpgsql AS $f$ BEGIN EXECUTE format('SELECT CAST(%L AS %s)', s, pg_typeof(t)) INTO t; RETURN t; EXCEPTION WHEN others THEN RETURN NULL; END $f$;
 CREATE OR REPLACE FUNCTION tsql_scope_identity() RETURNS numeric LANGUAGE plpgsql AS $f$ BEGIN RETURN lastval(); EXCEPTION WHEN others THEN RETURN NULL; END $f$;
@@ -274,9 +279,12 @@ CREATE OR REPLACE VIEW tsql_is.tables AS SELECT 'VehicleStats'::varchar(128) AS 
   (CASE type WHEN 'V' THEN 'VIEW' ELSE 'BASE TABLE' END)::varchar(10) AS table_type FROM sys.objects WHERE type IN ('U', 'V');
 CREATE OR REPLACE VIEW tsql_is.columns AS SELECT 'VehicleStats'::varchar(128) AS table_catalog, 'dbo'::varchar(128) COLLATE ci AS table_schema, o.name AS table_name, c.name AS column_name,
   c.column_id AS ordinal_position, (CASE WHEN c.is_nullable THEN 'YES' ELSE 'NO' END)::varchar(3) AS is_nullable,
-  split_part(COALESCE(m.ttype, format_type(a.atttypid, NULL)), '(', 1)::varchar(128) AS data_type
+  regexp_replace(t, '\s*\(.*$| identity$', '')::varchar(128) AS data_type,
+  (CASE WHEN t ~ 'char|binary' THEN COALESCE(substring(t FROM '\((\d+)\)')::int, CASE WHEN t ~ '\(max\)' THEN -1 ELSE 1 END) WHEN t = 'ntext' THEN 1073741823 WHEN t = 'text' THEN 2147483647 END) AS character_maximum_length
   FROM sys.columns c JOIN sys.objects o ON o.object_id = c.object_id JOIN pg_attribute a ON a.attrelid = c.object_id AND a.attnum = c.column_id
-  LEFT JOIN tsql_meta m ON m.tbl = lower(o.name) AND m.col = a.attname;
+  LEFT JOIN tsql_meta m ON m.tbl = lower(o.name) AND m.col = a.attname
+  CROSS JOIN LATERAL (SELECT COALESCE(NULLIF(m.ttype, ''), regexp_replace(regexp_replace(replace(replace(replace(replace(replace(replace(format_type(a.atttypid, a.atttypmod),
+    'character varying', 'nvarchar'), 'integer', 'int'), 'boolean', 'bit'), 'numeric', 'decimal'), 'double precision', 'float'), 'character', 'nchar'), '^timestamp.*', 'datetime'), '^text$', 'nvarchar(max)')) AS t) x;
 CREATE OR REPLACE VIEW tsql_is.routines AS SELECT 'VehicleStats'::varchar(128) AS routine_catalog, 'dbo'::varchar(128) AS routine_schema, spelling::varchar(128) COLLATE ci AS routine_name,
   'PROCEDURE'::varchar(20) AS routine_type, body AS routine_definition FROM tsql_procs;
 "

@@ -49,7 +49,7 @@ Public Class Session
 
   Public Pg As NpgsqlConnection
   Public Out As New TokenWriter()
-  Public UserName As String = "dbo", HostName As String = "", AppName As String = ""
+  Public UserName As String = "dbo", HostName As String = "", AppName As String = "", CurDb As String = DbNameCfg, LoginDb As String = DbNameCfg
   Public NoCount, FmtOnly, Browse, XactAbort As Boolean
   Public TranCount As Integer, RowCount As Long, LastError As Integer
   Public Errors As New List(Of TsqlError)
@@ -65,7 +65,7 @@ Public Class Session
 
   Public ReadOnly Property DbName As String
     Get
-      Return DbNameCfg
+      Return CurDb
     End Get
   End Property
 
@@ -92,7 +92,7 @@ Public Class Session
     SyncLock MetaLock
       For Each t In Meta.Values.Concat(tempMeta.Values)
         Dim m = t.Find(low)
-        If m.TType IsNot Nothing Then
+        If m.TType IsNot Nothing AndAlso m.TType <> "" Then ' "" = a view's column: unknown
           If Not m.TType.StartsWith("bit") Then Return False
           found = True
         End If
@@ -678,7 +678,9 @@ Public Class Session
         Info(TdsType.ToText(Eval(DirectCast(st, PrintStatement).Expression, tr)))
       Case TypeOf st Is UseStatement
         Dim nm = DirectCast(st, UseStatement).DatabaseName.Value
-        If Not nm.Equals(DbName, StringComparison.OrdinalIgnoreCase) Then Throw New TsqlError(911, $"Database '{nm}' does not exist. Make sure that the name is entered correctly.", 16)
+        Dim db = If(nm.Equals("master", StringComparison.OrdinalIgnoreCase), "master", DbNameCfg)
+        If db = DbNameCfg AndAlso Not nm.Equals(DbNameCfg, StringComparison.OrdinalIgnoreCase) Then Throw New TsqlError(911, $"Database '{nm}' does not exist. Make sure that the name is entered correctly.", 16)
+        Out.EnvChange(1, db, CurDb) : CurDb = db
       Case TypeOf st Is ProcedureStatementBody : StoreProc(DirectCast(st, ProcedureStatementBody))
       Case TypeOf st Is DropProcedureStatement
         Dim s = DirectCast(st, DropProcedureStatement)
@@ -733,6 +735,7 @@ Public Class Session
           If d IsNot Nothing Then Exec($"DROP INDEX IF EXISTS {Translator.Q(d.Object.BaseIdentifier.Value & "_" & d.Index.Value)}", False)
         Next
       Case TypeOf st Is BackupDatabaseStatement : Backup(DirectCast(st, BackupDatabaseStatement), tr)
+      Case TypeOf st Is RestoreStatement : Restore(DirectCast(st, RestoreStatement), tr)
       Case TypeOf st Is SetCommandStatement, TypeOf st Is SetTransactionIsolationLevelStatement, TypeOf st Is SetRowCountStatement, TypeOf st Is GoToStatement, TypeOf st Is LabelStatement
       Case TypeOf st Is CreateFunctionStatement, TypeOf st Is CreateOrAlterFunctionStatement : CreateFunction(DirectCast(st, FunctionStatementBody), tr)
       Case Else
@@ -1274,6 +1277,47 @@ Public Class Session
     Done(&HE0, 0, False)
   End Sub
 
+  ' ---------- RESTORE DATABASE: replaces the database's objects and data with those of a BACKUP file (pg_dump archive) ----------
+  Private Sub Restore(s As RestoreStatement, tr As Translator)
+    Dim db = If(s.DatabaseName.Identifier?.Value, TdsType.ToText(Eval(s.DatabaseName.ValueExpression, tr)))
+    Dim dev = s.Devices.FirstOrDefault()
+    If s.Kind <> RestoreStatementKind.Database OrElse dev?.PhysicalDevice Is Nothing Then Throw New TsqlError(3013, "RESTORE is terminating abnormally: the stand-in runs only RESTORE DATABASE ... FROM DISK = 'path'.", 16)
+    If Not db.Equals(DbNameCfg, StringComparison.OrdinalIgnoreCase) Then Throw New TsqlError(3013, $"RESTORE DATABASE is terminating abnormally: the stand-in holds only the database '{DbNameCfg}'.", 16)
+    If CurDb.Equals(DbNameCfg, StringComparison.OrdinalIgnoreCase) Then Throw New TsqlError(3102, $"RESTORE cannot process database '{db}' because it is in use by this session. It is recommended that the master database be used when performing this operation.", 16)
+    Dim path = TdsType.ToText(Eval(dev.PhysicalDevice, tr))
+    If Not File.Exists(path) Then Throw New TsqlError(3201, $"Cannot open backup device '{path}'. Operating system error 2(The system cannot find the file specified.).", 16)
+    Dim b As New NpgsqlConnectionStringBuilder(PgConnString), script = IO.Path.GetTempFileName()
+    Dim run = Function(exe As String, args As String()) As String
+                Dim psi As New ProcessStartInfo(exe) With {.RedirectStandardError = True, .UseShellExecute = False}
+                For Each a In args : psi.ArgumentList.Add(a) : Next
+                psi.Environment("PGPASSWORD") = b.Password
+                Using p = Process.Start(psi)
+                  Dim err = p.StandardError.ReadToEnd()
+                  p.WaitForExit()
+                  Return If(p.ExitCode = 0, Nothing, err.Trim())
+                End Using
+              End Function
+    Dim sw = Diagnostics.Stopwatch.StartNew()
+    Try
+      Dim err = run("pg_restore", {"-f", script, path})
+      If err IsNot Nothing Then Throw New TsqlError(3241, $"The media family on device '{path}' is incorrectly formed. SQL Server cannot process this media family. RESTORE DATABASE is terminating abnormally. ({err})", 16)
+      ' One transaction: drop everything the database holds, then run the backup's script. Sessions keep their PostgreSQL connections.
+      err = run("psql", {"-h", b.Host, "-p", CStr(b.Port), "-U", b.Username, "-d", b.Database, "-X", "-q", "-o", "/dev/null", "-v", "ON_ERROR_STOP=1", "-1",
+                         "-c", "SET lock_timeout = '10s'; DROP SCHEMA IF EXISTS public, sys, tsql_is CASCADE; CREATE SCHEMA public;", "-f", script})
+      If err IsNot Nothing AndAlso err.Contains("lock timeout") Then Throw New TsqlError(3101, "Exclusive access could not be obtained because the database is in use. RESTORE DATABASE is terminating abnormally.", 16)
+      If err IsNot Nothing Then Throw New TsqlError(3013, "RESTORE DATABASE is terminating abnormally. " & err, 16)
+    Finally
+      File.Delete(script)
+    End Try
+    Raw(Program.SetupSql)
+    LoadMeta(Pg)
+    SyncLock ProcCache : ProcCache.Clear() : End SyncLock
+    Dim pages = CLng(New FileInfo(path).Length \ 8192 + 1)
+    Info($"Processed {pages} pages for database '{db}', file '{db}' on file 1.", 4035)
+    Info($"RESTORE DATABASE successfully processed {pages} pages in {sw.Elapsed.TotalSeconds:0.000} seconds ({pages * 8192 / 1048576.0 / Math.Max(sw.Elapsed.TotalSeconds, 0.001):0.000} MB/sec).", 3014)
+    Done(&HE0, 0, False)
+  End Sub
+
   ' ---------- bulk load (SqlBulkCopy) ----------
   Private bulkTable As String, bulkCols As List(Of String)
   Private Sub BeginBulk(tablePart As String, colPart As String)
@@ -1374,7 +1418,7 @@ Public Class Session
     If TranCount > 0 Then
       Try : Raw("ROLLBACK") : Catch : End Try
     End If
-    TranCount = 0 : NoCount = False : FmtOnly = False : Browse = False : XactAbort = False
+    TranCount = 0 : NoCount = False : FmtOnly = False : Browse = False : XactAbort = False : CurDb = LoginDb
     Try : Raw("DISCARD TEMP") : Catch : End Try
     SyncLock MetaLock : tempMeta.Clear() : End SyncLock
   End Sub

@@ -31,7 +31,7 @@ Public Class Translator
        TypeOf node Is PivotedTableReference OrElse TypeOf node Is UnpivotedTableReference OrElse TypeOf node Is UnqualifiedJoin OrElse
        TypeOf node Is ParameterlessCall OrElse TypeOf node Is GlobalVariableExpression OrElse TypeOf node Is VariableReference OrElse
        TypeOf node Is SqlDataTypeReference OrElse TypeOf node Is UserDataTypeReference OrElse TypeOf node Is BooleanComparisonExpression OrElse
-       TypeOf node Is VariableTableReference OrElse TypeOf node Is BinaryQueryExpression OrElse TypeOf node Is InPredicate Then
+       TypeOf node Is VariableTableReference OrElse TypeOf node Is BinaryQueryExpression OrElse TypeOf node Is InPredicate OrElse TypeOf node Is CoalesceExpression Then
       Dim l As List(Of TSqlFragment) = Nothing
       If Not starts.TryGetValue(node.FirstTokenIndex, l) Then l = New List(Of TSqlFragment) : starts(node.FirstTokenIndex) = l
       l.Add(node)
@@ -156,10 +156,11 @@ Public Class Translator
       Case TypeOf n Is UnpivotedTableReference : Return Unpivot(n)
       Case TypeOf n Is BooleanComparisonExpression
         Dim c = DirectCast(n, BooleanComparisonExpression)
-        Dim a = E(c.FirstExpression), b = E(c.SecondExpression)
+        Dim a = Side(c.FirstExpression), b = Side(c.SecondExpression)
         If IsStr(c.FirstExpression) AndAlso Not IsCol(c.SecondExpression) Then a = $"({a} COLLATE ""ci"")"
         If IsStr(c.SecondExpression) AndAlso Not IsCol(c.FirstExpression) Then b = $"({b} COLLATE ""ci"")"
         Return a & " " & CompOp(c.ComparisonType) & " " & b
+      Case TypeOf n Is CoalesceExpression : Return Coalesce(DirectCast(n, CoalesceExpression).Expressions, False)
       Case TypeOf n Is InPredicate
         Dim c = DirectCast(n, InPredicate)
         Dim a = E(c.Expression)
@@ -167,6 +168,19 @@ Public Class Translator
         Return a & If(c.NotDefined, " NOT", "") & " IN (" & If(c.Subquery IsNot Nothing, E(c.Subquery.QueryExpression), Join(c.Values)) & ")"
     End Select
     Return E(n)
+  End Function
+
+  ' One side of a comparison without its trailing spaces, as SQL Server compares text (N'abc' = N'abc  '); tsql_rt leaves other types as they are.
+  Private Function Side(x As ScalarExpression) As String
+    If TypeOf x Is StringLiteral Then Return Lit(DirectCast(x, StringLiteral).Value.TrimEnd(" "c))
+    Return If(TypeOf x Is Literal, E(x), $"tsql_rt({E(x)})")
+  End Function
+
+  ' ISNULL/COALESCE; bit with 0/1: ISNULL keeps the bit of its first argument, COALESCE takes int (the higher precedence).
+  Private Function Coalesce(ps As IList(Of ScalarExpression), isNull As Boolean) As String
+    Dim bit = ps.Any(Function(p) S.IsBit(p)) AndAlso ps.Any(Function(p) TypeOf p Is IntegerLiteral)
+    Return "COALESCE(" & String.Join(", ", ps.Select(Function(p) If(Not bit, E(p), If(isNull, If(TypeOf p Is IntegerLiteral, $"CAST({E(p)} AS boolean)", E(p)),
+                                                                                  If(S.IsBit(p), $"CAST({E(p)} AS integer)", E(p)))))) & ")"
   End Function
 
   Private Function Paren(q As QueryExpression) As String
@@ -306,9 +320,7 @@ Public Class Translator
     Dim over = If(f.OverClause IsNot Nothing, " " & E(f.OverClause), "")
     Dim distinct = If(f.UniqueRowFilter = UniqueRowFilter.Distinct, "DISTINCT ", "")
     Select Case nm
-      Case "ISNULL"
-        If f.Parameters.Count = 2 AndAlso TypeOf f.Parameters(1) Is IntegerLiteral AndAlso S.IsBit(f.Parameters(0)) Then Return $"COALESCE({Arg(f, 0)}, CAST({Arg(f, 1)} AS boolean))"
-        Return $"COALESCE({args})"
+      Case "ISNULL" : Return Coalesce(f.Parameters, True)
       Case "GETDATE", "SYSDATETIME", "CURRENT_TIMESTAMP" : Return "LOCALTIMESTAMP"
       Case "GETUTCDATE", "SYSUTCDATETIME" : Return "(now() AT TIME ZONE 'utc')"
       Case "NEWID" : Return "gen_random_uuid()"
@@ -389,7 +401,7 @@ Public Class Translator
     For Each k In keep : sb.Append($"{sa}.{Q(k)}, ") : Next
     Dim parts As New List(Of String)
     For Each v In p.InColumns
-      Dim a = If(agg = "count", "CAST(count", agg & "(") & $"{If(agg = "count", "(", "")}CASE WHEN {sa}.{Q(pivCol)} = {Lit(v.Value)} THEN {sa}.{Q(valCol)} END)" & If(agg = "count", " AS integer)", "")
+      Dim a = If(agg = "count", "CAST(count", If(agg = "sum", "tsql_sum", agg) & "(") & $"{If(agg = "count", "(", "")}CASE WHEN {sa}.{Q(pivCol)} = {Lit(v.Value)} THEN {sa}.{Q(valCol)} END)" & If(agg = "count", " AS integer)", "")
       parts.Add(a & " AS " & Q(v.Value))
       S.NoteSpelling(v.Value)
     Next
