@@ -329,7 +329,7 @@ Public Class TokenWriter
     W.Write(CByte(&H81)) : W.Write(CUShort(cols.Count))
     For Each c In cols
       W.Write(0UI)
-      Dim f = If(c.Nullable, 1, 0) Or If(c.Identity, &H10, 4) Or If(c.Key, &H4000, 0)
+      Dim f = If(c.Nullable, 1, 0) Or If(c.Identity, &H10, 8) Or If(c.Key, &H4000, 0)
       W.Write(CUShort(f))
       c.Type.WriteInfo(W)
       BVar(c.Name)

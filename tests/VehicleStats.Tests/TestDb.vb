@@ -36,3 +36,20 @@ Public Module TestDb
         Return fileName.ToUpper
     End Function
 End Module
+
+''' <summary>Reaches the forms' private members the way their own event handlers do.</summary>
+Public Module FormAccess
+    Private Const Members As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
+
+    Public Function CallPrivate(target As Object, name As String, ParamArray args As Object()) As Object
+        Return target.GetType().GetMethod(name, Members).Invoke(target, args)
+    End Function
+
+    Public Sub SetPrivate(target As Object, name As String, value As Object)
+        target.GetType().GetField(name, Members).SetValue(target, value)
+    End Sub
+
+    Public Function GetPrivate(target As Object, name As String) As Object
+        Return target.GetType().GetProperty(name, Members).GetValue(target)
+    End Function
+End Module

@@ -1,0 +1,61 @@
+Public Class CorrelationTests
+    Public Sub New()
+        UseTestConfiguration()
+        WorkingModule.SettingsObject = New SettingsClass
+        WorkingModule.LoggingRepositoryObject = New LoggingRepositoryClass(VehicleStats.My.MySettings.Default.VehicleStatsConnectionString)
+    End Sub
+
+    Private Shared Function Row(Grid As DataGridView, Make As String) As DataGridViewRow
+        Return Grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) r.Cells("OriginalMake").Value.ToString() = Make)
+    End Function
+
+    <Fact>
+    Public Sub PickedDayIsLoadedAndTheRulesReadTheWebTaoPages()
+        Dim Day As New Date(2026, 3, 4)
+        ImportReformattedLines("corr_v2_0304.csv",
+            "1$E$04514$T03$BMW$IX1$2900$0$2100$5$06$0$EURO6$1$5$20260304$2",
+            "1$E$06893$27C$VOLKSWAGEN$GOLF$2600$1395$1900$5$05$30$EURO6$2$5$20260304$1",
+            "2$E$04515$T04$TOYOTA$C-HR$2640$1987$1870$5$05$110$EURO6$1$5$20260304$1")
+        Using Form As New MainForm
+            Form.Show()
+            Application.DoEvents()
+            Dim Calendar As MonthCalendar = CType(GetPrivate(Form, "CalendarDailyTax"), MonthCalendar)
+            CallPrivate(Calendar, "OnDateSelected", New DateRangeEventArgs(Day, Day))
+            Application.DoEvents()
+
+            Dim Bmw As DataGridViewRow = Row(Form.NewDataAVGView, "BMW")
+            Assert.Equal("Ηλεκτρισμός", Bmw.Cells("WebFuelType").Value)
+            Assert.Equal("iX1 xDrive30", CType(Bmw.Cells("SeekingInfosFromWebTao").Value, Tuple(Of String, String, String)).Item1)
+            Dim Golf As DataGridViewRow = Row(Form.NewDataAVGView, "VOLKSWAGEN")
+            Assert.Equal("07", Golf.Cells("Κωδικός Καυσίμου").Value)
+            Assert.Equal("AlteringFuelCode", Golf.Cells("GeneralIssues").Value.ToString())
+            Dim Hybrid As DataGridViewRow = Row(Form.NewDataAVGView, "TOYOTA")
+            Assert.Equal("05", Hybrid.Cells("Κωδικός Καυσίμου").Value)
+            Assert.True(CBool(Hybrid.Cells("CanFuelBeAltered").Value))
+            Assert.Equal("72", Hybrid.Cells("Kwatt").Value)
+            Assert.True(Form.ToolStripUpdateAllRev.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub VehicleGoesIntoAllRevOnceAndItsRegistrationsAreLinked()
+        Dim Day As New Date(2026, 3, 5)
+        Dim FileName As String = ImportReformattedLines("allrev_v2_0305.csv",
+            "1$E$04520$A11$OPEL$CORSA$2500$1199$1600$5$01$110$EURO6$1$5$20260305$2",
+            "3$E$04520$A11$OPEL$CORSA$2500$1199$1600$5$01$110$EURO6$2$5$20260305$1")
+        Using Form As New MainForm
+            Dim Vehicle As New VehicleInfoFromTaxToAllRevClass With {
+                .Country = "45", .Factory = "20", .Code = "A11", .TypeVal = "E", .TypeForReporting = "E", .Make = "OPEL", .Model = "CORSA",
+                .Range = "CORSA", .CC = 1199, .GVW = 1600, .Seats = 5, .Doors = "5", .Fuel = "1", .V4x4 = Form.GetMonthYearCodeFor4x4(Day), .NewUSED = "Κ"}
+            Dim ConnectionString As String = VehicleStats.My.MySettings.Default.VehicleStatsConnectionString
+            Dim NewID As Integer = Form.InsertVehicleRecord(ConnectionString, Vehicle)
+            Assert.True(NewID > 0)
+            Assert.Equal(NewID, Form.InsertVehicleRecord(ConnectionString, Vehicle))
+            Assert.Equal(2, Form.UpdateSpecificDailyTaxIDFromAllRevSP(ConnectionString, Vehicle, NewID, Vehicle.UserUpdatedDataFromUpdatedFromAllRevCode()))
+        End Using
+        Dim Err As String = String.Empty
+        Dim Linked = WorkingModule.ExecuteSPToDataTable(Err, "GetAnyAvaliableNewVehicleFromAllRevsSP", "DateImportedFromMinistry", Day).Select("ImportedFromFile = '" & FileName & "'")
+        Assert.All(Linked, Sub(r) Assert.Equal(1, CInt(r("NoCorrelationIsNeeded"))))
+        Assert.Equal("MAR26", Query("SELECT [4X4] FROM Allrev WHERE ID = @p0", Linked(0)("ID")).Rows(0)(0))
+    End Sub
+End Class
