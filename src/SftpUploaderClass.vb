@@ -134,7 +134,7 @@ Public Class SftpUploaderClass
                 success = True
             End Using
         Catch ex As Exception
-            success = False
+            Throw
         End Try
         Return success
     End Function

@@ -36,7 +36,7 @@ Public Class TenderClass
                    AND [Make] = @Make
                    AND [Model] = @Model
                    AND [Range] = @Range
-                   AND [Ημερομηνία Ταξινόμησης] = @RegistrationDate;"
+                   AND [Ημερομηνία Ταξινόμησης] = @RegistrationDate AND [DeactivatedAt] IS NULL;"
                 Using checkCmd As New SqlCommand(checkQuery, con)
                     checkCmd.Parameters.Add("@AreaCode", SqlDbType.Int).Value = record.AreaCode
                     checkCmd.Parameters.Add("@VehicleCode", SqlDbType.NVarChar, 50).Value = record.VehicleCode

@@ -125,7 +125,7 @@ Public Class UtilitiesForm
                             Source.InitialCatalog,
                             Source.UserID,
                             Source.Password,
-                            BackUpFileName) Then
+                            bckLocation) Then
 
                     MsgBox(
                         "Το αρχείο της βάσης " & MDBFilename & " έχει παραχθεί με επιτυχία." & vbCrLf & vbCrLf & bckLocation & vbCrLf,

@@ -1,0 +1,252 @@
+Imports System.Data.SqlClient
+Imports System.IO.Compression
+Imports System.Net.Sockets
+Imports ClosedXML.Excel
+
+''' <summary>Start form, holidays, tender vehicles, backup and restore, the Azure firewall and export, and the grid export.</summary>
+Public Class StartAndAdminTests
+    Private Shared ReadOnly Settings As AKRegistrationClassLibrary.AKRegistrationSettingClass =
+        New AKRegistrationClassLibrary.AKRegistrationSettingClass().LoadAKRegistrationSettings()
+
+    Public Sub New()
+        UseTestConfiguration()
+        WorkingModule.LoggingRepositoryObject = New LoggingRepositoryClass(ConnectionString)
+    End Sub
+
+    Private Shared ReadOnly Property ConnectionString As String
+        Get
+            Return VehicleStats.My.MySettings.Default.VehicleStatsConnectionString
+        End Get
+    End Property
+
+    ''' <summary>Pumps the message loop until done() holds or the time limit passes.</summary>
+    Private Shared Sub WaitFor(done As Func(Of Boolean), seconds As Integer)
+        Dim Limit As Date = Date.Now.AddSeconds(seconds)
+        While Not done() AndAlso Date.Now < Limit
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Assert.True(done())
+    End Sub
+
+    <Fact>
+    Public Sub IntroLoadsAsAdminLogsItsStartAndReadsTheSettings()
+        For Each Holiday In {New Date(2027, 1, 6), New Date(2027, 3, 25), New Date(2027, 10, 28), New Date(2027, 12, 25), New Date(2027, 12, 26)}
+            If CInt(Query("SELECT COUNT(*) FROM VacationTable WHERE VacationDate = @p0 AND Active = 1", Holiday).Rows(0)(0)) = 0 Then
+                Query("INSERT INTO VacationTable (VacationDate, Notes, Active, ImportedDate, UserImported) VALUES (@p0, @p1, 1, @p2, @p3)",
+                      Holiday, "adm " & Holiday.ToString("dd/MM"), Date.Now, Environment.MachineName)
+            End If
+        Next
+        If CInt(Query("SELECT COUNT(*) FROM AdminRights WHERE PCName = @p0 AND FullAccess = 1", Environment.MachineName).Rows(0)(0)) = 0 Then
+            Query("INSERT INTO AdminRights (PCName, FullAccess) VALUES (@p0, 1)", Environment.MachineName)
+        End If
+        WorkingModule.IsAdmin = False
+        WorkingModule.SettingsObject = Nothing
+        WorkingModule.LoggingCommandsAndActionsDictionary = New Dictionary(Of String, Integer)
+        Dim Started As Date = Date.Now.AddSeconds(-1)
+
+        Using Form As New IntroForm
+            Form.Show()
+            WaitFor(Function() WorkingModule.SettingsObject IsNot Nothing AndAlso Form.IP.Text = "127.0.0.1", 30)
+            Assert.Equal("Version : 2.0.0.12", Form.Text)
+            Assert.True(WorkingModule.IsAdmin)
+            Assert.True(Form.ButtonEnter.Enabled AndAlso Form.ButtonLoadMinistryData.Enabled AndAlso Form.ButtonUtilities.Enabled)
+            Assert.Equal("http://127.0.0.1:16004/", WorkingModule.SettingsObject.WebAddress)
+            Assert.Equal(100, WorkingModule.LoggingCommandsAndActionsDictionary("LoggingMachineName"))
+        End Using
+        Dim Logged As DataTable = Query("SELECT LoggingMachineName FROM LoggingCommandsAndActions WHERE LoggingReferenceCode = @p0 AND LoggingDate >= @p1",
+                                        "IntroApplicationLoadedForm", Started)
+        Assert.Contains(Environment.MachineName, Logged.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+    End Sub
+
+    <Fact>
+    Public Sub PastedHolidaysLeaveTheWorkingDaysUntilDeactivated()
+        Dim GoodFriday As New Date(2026, 4, 10), EasterMonday As New Date(2026, 4, 13)
+        Using Form As New VacationsForm
+            Form.Show()
+            Application.DoEvents()
+            Form.DeactivateVacationTableVacationDate(ConnectionString, GoodFriday) ' left by an interrupted run
+            Form.DeactivateVacationTableVacationDate(ConnectionString, EasterMonday)
+            Form.importdata.Text = "2026/04/10" & vbTab & "Μεγάλη Παρασκευή" & vbCrLf & vbCrLf & "2026/04/13" & vbTab & "Δευτέρα του Πάσχα"
+            Assert.True(Form.ButtonCheckAndInsert.Enabled)
+            Assert.True(CBool(CallPrivate(Form, "ImportVacationData")))
+
+            Dim Notes As Dictionary(Of Date, String) = WorkingModule.LoadVacationNotes()
+            Assert.Equal("Μεγάλη Παρασκευή", WorkingModule.GetVacationOrWeekendNote(GoodFriday, Notes))
+            Assert.Equal("Weekend", WorkingModule.GetVacationOrWeekendNote(New Date(2026, 4, 11), Notes))
+            Dim April As Dictionary(Of Integer, Date) = WorkingModule.GetWorkingDaysForMonthAndYear(2026, 4)
+            Assert.Equal(20, April.Count)
+            Assert.DoesNotContain(EasterMonday, April.Values)
+
+            Assert.True(CBool(Form.DeactivateVacationTableVacationDate(ConnectionString, GoodFriday)))
+            Assert.True(CBool(Form.DeactivateVacationTableVacationDate(ConnectionString, EasterMonday)))
+            Assert.Equal(22, WorkingModule.GetWorkingDaysForMonthAndYear(2026, 4).Count)
+            Assert.Equal(String.Empty, WorkingModule.GetVacationOrWeekendNote(GoodFriday, WorkingModule.LoadVacationNotes()))
+            Assert.Equal(Environment.MachineName, Query("SELECT TOP 1 UserDeactivated FROM VacationTable WHERE VacationDate = @p0 ORDER BY ID DESC", GoodFriday).Rows(0)(0))
+        End Using
+    End Sub
+
+    Private Shared Function TenderVehicle() As TenderClass
+        Return New TenderClass With {
+            .AreaCode = 99, .VehicleCode = "E", .FactoryCode = 99999, .TypeCode = 999, .Make = "TOYOTA", .Model = "YARIS",
+            .Range = "ADM" & Date.Now.ToString("HHmmssfff"), .EngineCC = 1490, .GrossWeight = 1565, .PassengerCount = 5, .FuelCode = 1,
+            .Co2 = 0, .CompanyCode = 2, .Doors = 5, .RegistrationCount = 1, .RegistrationDate = New Date(2026, 4, 7), .DateRegistered = Date.Today}
+    End Function
+
+    <Fact>
+    Public Sub TenderVehicleIsStoredOnceAndShown()
+        Dim Vehicle As TenderClass = TenderVehicle()
+        Dim Message As String = String.Empty
+        Assert.True(Vehicle.IsComplete().Item1)
+        Assert.True(Vehicle.ImportTenderRecord(Vehicle, ConnectionString, Message), Message)
+        Assert.False(Vehicle.ImportTenderRecord(Vehicle, ConnectionString, Message))
+        Assert.Equal("Η εγγραφή υπάρχει ήδη, δεν μπορεί να γίνει εισαγωγή.", Message)
+        Using Form As New AddNewCarForm
+            Form.Show()
+            Application.DoEvents()
+            Assert.Single(CType(Form.TenderDGV.DataSource, DataTable).Select("Range = '" & Vehicle.Range & "'"))
+        End Using
+    End Sub
+
+    ''' <summary>Release note 2.0.0.8 (4β): a tender vehicle deleted from the form can be entered again.</summary>
+    <Fact>
+    Public Sub DeletedTenderVehicleCanBeEnteredAgain()
+        Dim Vehicle As TenderClass = TenderVehicle()
+        Dim Message As String = String.Empty
+        Assert.True(Vehicle.ImportTenderRecord(Vehicle, ConnectionString, Message), Message)
+        Using Form As New AddNewCarForm
+            Assert.True(CBool(Form.DeactivateTenderByID(ConnectionString, CInt(Query("SELECT TenderID FROM TenderTable WHERE [Range] = @p0", Vehicle.Range).Rows(0)(0)))))
+        End Using
+        Assert.True(Vehicle.ImportTenderRecord(Vehicle, ConnectionString, Message), Message)
+    End Sub
+
+    ''' <summary>Restores the database it has just backed up: other developers' rows written meanwhile are lost, so run it rarely.</summary>
+    <Fact>
+    Public Sub BackupIsUploadedAndRestoredByTheTableDownload()
+        Dim FileName As String = "adm_" & Environment.MachineName.ToLower & "_" & Date.Now.ToString("yyyyMMddHHmmss") & ".bacpac"
+        Dim LocalFile As String = Path.Combine(Settings.BackupLocation, FileName)
+        Dim RemoteDir As String = Path.Combine("/srv/vehiclestats-sftp", Settings.DownloadDir)
+        WorkingModule.LoggingRepositoryObject.LogMessage(Date.Now, "adm_backup", FileName & " before")
+        Try
+            Using Form As New UtilitiesForm
+                SetPrivate(Form, "LoadAKRegistrationSettingsObject", Settings)
+                Assert.True(Form.BackupDatabase(LocalFile))
+                Assert.True(CBool(CallPrivate(Form, "UploadTheBackupFile", LocalFile)))
+            End Using
+            Dim Newest As FileSystemInfo = New DirectoryInfo(RemoteDir).GetFileSystemInfos().OrderByDescending(Function(f) f.LastWriteTimeUtc).First()
+            Assert.Equal(FileName, Newest.Name) ' the download takes the newest: only this backup may be restored
+            Assert.Equal(New FileInfo(LocalFile).Length, New FileInfo(Newest.FullName).Length)
+            WorkingModule.LoggingRepositoryObject.LogMessage(Date.Now, "adm_backup", FileName & " after")
+
+            ProStartModule.DownloadExtractAndLoadToSQL(True)
+            Assert.Contains("Δεν υπάρχει νέα έκδοση: το αρχείο " & FileName, ProStartModule.Messagelog)
+            ProStartModule.DownloadExtractAndLoadToSQL(False)
+            Assert.Contains("Οι SQL πίνακες φορτώθηκαν επιτυχώς από το " & FileName, ProStartModule.Messagelog)
+            Dim Marks As DataTable = Query("SELECT LoggingText FROM LoggingCommandsAndActions WHERE LoggingReferenceCode = @p0", "adm_backup")
+            Assert.Contains(FileName & " before", Marks.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+            Assert.DoesNotContain(FileName & " after", Marks.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+        Finally
+            File.Delete(LocalFile)
+            File.Delete(Path.Combine(RemoteDir, FileName))
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FailedUploadTellsWhy()
+        Dim LocalFile As String = Path.Combine(Path.GetTempPath(), "adm_upload.bacpac")
+        File.WriteAllText(LocalFile, "adm")
+        Dim Password As Object = VehicleStats.My.MySettings.Default("SftpPassword")
+        VehicleStats.My.MySettings.Default("SftpPassword") = "adm-wrong"
+        Try
+            Using Form As New UtilitiesForm
+                SetPrivate(Form, "LoadAKRegistrationSettingsObject", Settings)
+                Assert.False(CBool(CallPrivate(Form, "UploadTheBackupFile", LocalFile)))
+                Dim Shown As Object = GetType(UtilitiesForm).GetField("ErrorMessage", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Form)
+                Assert.Contains("Permission denied", CStr(Shown))
+            End Using
+        Finally
+            VehicleStats.My.MySettings.Default("SftpPassword") = Password
+        End Try
+    End Sub
+
+    ''' <summary>A second SQL Server stand-in with an allow-list plays Azure SQL; the firewall function's stand-in (8088) writes that list.</summary>
+    <Fact>
+    Public Async Function BlockedAddressIsRegisteredThroughTheFirewallFunction() As Task
+        Dim AllowList As String = If(Environment.GetEnvironmentVariable("VEHICLESTATS_ALLOW_LIST"), "/tmp/VehicleStats/allow-list.txt")
+        File.WriteAllText(AllowList, "")
+        Dim Root As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        While Not Directory.Exists(Path.Combine(Root.FullName, "stubs"))
+            Root = Root.Parent
+        End While
+        Dim StandIn As Process = Process.Start(New ProcessStartInfo("dotnet",
+            """" & Path.Combine(Root.FullName, "stubs/SqlServerStandIn/bin/Release/net10.0/SqlServerStandIn.dll") & """ --port 14339" &
+            " --pg ""Host=127.0.0.1;Port=5432;Username=vehiclestats;Password=vehiclestats;Database=vehiclestats""" &
+            " --database VehicleStats --user vehiclestats --password vehiclestats --allow-list """ & AllowList & """") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+        StandIn.BeginOutputReadLine()
+        StandIn.BeginErrorReadLine()
+        Try
+            WaitFor(Function()
+                        Try
+                            Using Probe As New TcpClient("127.0.0.1", 14339)
+                                Return True
+                            End Using
+                        Catch ex As SocketException
+                            Return False
+                        End Try
+                    End Function, 60)
+            Dim Azure As String = New SqlConnectionStringBuilder(ConnectionString) With {.DataSource = "127.0.0.1,14339"}.ConnectionString
+
+            Dim Blocked As DbAccessResult = AzureSqlAccess.CheckAzureSqlAccess(Azure, "azurevehiclestats")
+            Assert.Equal(DbAccessStatus.BlockedByAzureSqlFirewall, Blocked.Status)
+            Assert.Equal("127.0.0.1", Blocked.ClientIp)
+            Assert.Contains("""clientIp"":""127.0.0.1""", Await UpdateIpToAzureFirewallModule.UpdateFirewallAsync())
+            Assert.Equal(DbAccessStatus.Ok, AzureSqlAccess.CheckAzureSqlAccess(Azure, "azurevehiclestats").Status)
+            Dim WrongLogin As New SqlConnectionStringBuilder(Azure) With {.Password = "adm-wrong"}
+            Assert.Equal(DbAccessStatus.OtherError, AzureSqlAccess.CheckAzureSqlAccess(WrongLogin.ConnectionString, "azurevehiclestats").Status)
+        Finally
+            StandIn.Kill()
+            StandIn.WaitForExit(10000)
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub AzureExportWritesTheDatabaseIntoItsFile()
+        Dim Target As String = Path.Combine(Settings.BackupLocation, "adm_export", "adm_export.bacpac")
+        Dim Source As New SqlConnectionStringBuilder(ConnectionString)
+        Using Form As New UtilitiesForm
+            Assert.True(Form.ExportAzureSqlToBacpac(VehicleStats.My.MySettings.Default.SqlPackagePath, Source.DataSource.Replace("tcp:", "").Split(","c)(0),
+                                                    Source.InitialCatalog, Source.UserID, Source.Password, Target))
+        End Using
+        Using Zip As ZipArchive = ZipFile.OpenRead(Target), Reader As New StreamReader(Zip.Entries.First(Function(z) z.FullName.EndsWith(".ConfigTable.tsv")).Open())
+            Assert.Contains("http://127.0.0.1:16004/", Reader.ReadToEnd())
+        End Using
+        Directory.Delete(Path.GetDirectoryName(Target), True) ' with SqlPackage's diagnostics log
+    End Sub
+
+    <Fact>
+    Public Sub GridIsExportedToExcelWithItsVisibleCellsAndColours()
+        Dim Table As New DataTable
+        Table.Columns.Add("ID", GetType(Integer))
+        Table.Columns.Add("MAKE", GetType(String))
+        Table.Columns.Add("Μεικτό Βάρος", GetType(Integer))
+        Table.Rows.Add(1, "TOYOTA", 1565)
+        Table.Rows.Add(2, "ΦΙΑΤ", 1400)
+        Dim Target As String = Path.Combine(Path.GetTempPath(), "adm_grid.xlsx")
+        Using Form As New Form, Grid As New DataGridView With {.DataSource = Table, .Dock = DockStyle.Fill}
+            Form.Controls.Add(Grid)
+            Form.Show()
+            Application.DoEvents()
+            Grid.Columns("ID").Visible = False
+            Grid.Rows(1).Cells("MAKE").Style.BackColor = Drawing.Color.Yellow
+            Assert.True(WorkingModule.ExportDataGridViewToExcel(Grid, Target, False))
+        End Using
+        Using Book As New XLWorkbook(Target)
+            Dim Sheet As IXLWorksheet = Book.Worksheet(1)
+            Assert.Equal({"MAKE", "Μεικτό Βάρος", "TOYOTA", "1565", "ΦΙΑΤ", "1400"},
+                         {Sheet.Cell(1, 1), Sheet.Cell(1, 2), Sheet.Cell(2, 1), Sheet.Cell(2, 2), Sheet.Cell(3, 1), Sheet.Cell(3, 2)}.Select(Function(c) c.GetString()))
+            Assert.True(Sheet.Cell(1, 3).IsEmpty())
+            Assert.Equal(XLColor.FromColor(Drawing.Color.Yellow), Sheet.Cell(3, 1).Style.Fill.BackgroundColor)
+        End Using
+    End Sub
+End Class
