@@ -616,16 +616,14 @@ Public Class LibraryForm
                                 LoggingRepositoryObject.LogMessage(DateTime.Now, LoggingReferenceCode.ChangeMakeModelRangeFromAllRev.ToString,
    "Αλλαγή στον πίνακα AllRev για ID=" & row("ID", DataRowVersion.Original).ToString & ", MAKE: " & editOriginalMake & " -> " & makeVal & ", MODEL: " & editOriginalModel & " -> " & modelVal & ", RANGE: " & editOriginalRange & " -> " & rangeVal & " στις " & DateTime.Now.ToString & " από το μηχάνημα " & Mid(Environment.MachineName.Trim, 1, LoggingCommandsAndActionsDictionary("LoggingMachineName")))
 
-                            End If
-
                             Dim ChangesFromAllrev As New VehicleInfoFromTaxToAllRevClass With {.Make = makeVal.ToString, .Model = modelVal.ToString, .Range = rangeVal.ToString}
                             Dim ChangesFromDailyTax As New VehicleInfoFromTaxToAllRevClass
                             Dim DailyTaxResultID = ChangesFromDailyTax.ChangesFromAllRevImportedToDailyTax()
 
-                            ' This call runs for every modified row, including rows that the check
-                            ' above skipped. Its return values are summed into
-                            ' TotalUpdatedDailyTaxRecords.
+                            ' Only the registrations of a changed row are rewritten. The return values
+                            ' are summed into TotalUpdatedDailyTaxRecords.
                             TotalUpdatedDailyTaxRecords += UpdateDailyTaxMakeModelRangeByIDFromAllRevSP(My.Settings.VehicleStatsConnectionString, ChangesFromAllrev, CInt(row("ID", DataRowVersion.Original)), DailyTaxResultID)
+                            End If
                         Next
                         ' AcceptChanges runs only after a successful commit. On any failure the
                         ' transaction is rolled back and the exception is rethrown to the outer

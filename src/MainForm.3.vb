@@ -65,9 +65,8 @@ Partial Public Class MainForm
                             ' must arrive grouped by ID for this to work.
                             If PreviousID.HasValue AndAlso ID = PreviousID.Value Then
                                 If ReturnedIDMakeModelDictionary.ContainsKey(ID) Then
-                                    ' CInt(True) is -1 in VB. So this gives 0 when any stored
-                                    ' entry has a nonzero count, and 1 otherwise.
-                                    CntAlreadyImported = CInt(ReturnedIDMakeModelDictionary(ID).Any(Function(t) t.Item1 <> 0)) + 1
+                                    ' One more than the criteria of this rule matched so far.
+                                    CntAlreadyImported = ReturnedIDMakeModelDictionary(ID).Count + 1
                                 Else
                                     CntAlreadyImported = 1
                                 End If
@@ -98,10 +97,10 @@ Partial Public Class MainForm
                         ReturningResult = New Tuple(Of Boolean, String, String, String, Integer, String)(True, op.Item3, op.Item4, op.Item5, ts.Item1.Keys.First, "")
                     End If
                 Else
-                    ' Otherwise all collected entries must agree on make, model and range.
-                    If ReturnedIDMakeModelDictionary.Count > 0 Then
+                    ' Otherwise the rules whose criteria all matched must agree on make, model and range.
+                    If ts.Item1.Count > 0 Then
                         Dim ErrorMessage As String = String.Empty
-                        Dim result = CheckMakeModelRange(ReturnedIDMakeModelDictionary, ErrorMessage)
+                        Dim result = CheckMakeModelRange(ts.Item1, ErrorMessage)
 
                         If Not result.HasValue Then
                             ' result is Nothing => meaning there is an issue

@@ -215,9 +215,7 @@ Partial Public Class MainForm
                 ' first is used.
                 FirstMatching = NewDataAVGView.Rows.Cast(Of DataGridViewRow).
                     FirstOrDefault(Function(r)
-                                       Return r.Cells("Make").Value = drv.Item("Original Make").ToString().Trim() AndAlso
-                                              r.Cells("original Model").Value = drv.Item("Original Model").ToString().Trim() AndAlso
-                                              r.Cells("original Range").Value = drv.Item("Original Range").ToString().Trim() AndAlso r.Cells("Κωδικός Οχήματος").Value = drv.Item("Original Κωδικός Οχήματος").ToString()
+                                       Return r.DataBoundItem Is drv
                                    End Function)
                 If FirstMatching Is Nothing Then Exit Sub
 
@@ -271,9 +269,7 @@ Partial Public Class MainForm
                 ' match.
                 Dim FirstMatching As DataGridViewRow = NewDataAVGView.Rows.Cast(Of DataGridViewRow).
                     FirstOrDefault(Function(r)
-                                       Return r.Cells("Make").Value = drv.Item("Original Make").ToString().Trim() AndAlso
-                                              r.Cells("original Model").Value = drv.Item("Original Model").ToString().Trim() AndAlso
-                                              r.Cells("original Range").Value = drv.Item("Original Range").ToString().Trim() AndAlso r.Cells("Κωδικός Οχήματος").Value = drv.Item("Original Κωδικός Οχήματος").ToString()
+                                       Return r.DataBoundItem Is drv
                                    End Function)
                 If FirstMatching Is Nothing Then Exit Sub
                 ' Handlers stay suppressed only while cells are written. The flag is released
@@ -300,9 +296,7 @@ Partial Public Class MainForm
 
                 Dim FirstMatching As DataGridViewRow = NewDataAVGView.Rows.Cast(Of DataGridViewRow).
                     FirstOrDefault(Function(r)
-                                       Return r.Cells("Make").Value = drv.Item("Original Make").ToString().Trim() AndAlso
-                                              r.Cells("original Model").Value = drv.Item("Original Model").ToString().Trim() AndAlso
-                                              r.Cells("original Range").Value = drv.Item("Original Range").ToString().Trim() AndAlso r.Cells("Κωδικός Οχήματος").Value = drv.Item("Original Κωδικός Οχήματος").ToString()
+                                       Return r.DataBoundItem Is drv
                                    End Function)
                 If FirstMatching Is Nothing Then Exit Sub
 

@@ -428,7 +428,8 @@ Public Class SelectionForm
     Private Sub UserSeekDataCombo_KeyDown(sender As Object, e As KeyEventArgs) Handles UserSeekDataCombo.KeyDown
         If e.KeyCode = Keys.Enter Then
             Dim ComboBoxNewValue As String = UserSeekDataCombo.Text.Trim
-            If ComboBoxNewValue.Length > 0 AndAlso Not UserSeekDataCombo.Items.Contains(ComboBoxNewValue) Then
+            ' A data-bound list takes no new items; the typed text stays and Select takes it.
+            If ComboBoxNewValue.Length > 0 AndAlso UserSeekDataCombo.DataSource Is Nothing AndAlso Not UserSeekDataCombo.Items.Contains(ComboBoxNewValue) Then
                 UserSeekDataCombo.Items.Add(ComboBoxNewValue)
                 UserSeekDataCombo.SelectedItem = ComboBoxNewValue
 
