@@ -1049,7 +1049,7 @@ Public Class ReportingForm
         If Not String.IsNullOrEmpty(ErrorString) Then
             UpdateStatusLabel(2, "⚠Αδυναμία παραγωγής στοιχείων " & ErrorString, Color.IndianRed)
         Else
-            UpdateStatusLabel(1, "Τα αρχεία έχουν παραχθεί στο " & Path.GetDirectoryName(Path.Combine(WorkingModule.SettingsObject.ExportPDFDirectory, pickedEnd.Value.ToString("yyyy_MM_dd"))), Color.LightGreen)
+            UpdateStatusLabel(1, "Τα αρχεία έχουν παραχθεί στο " & Path.Combine(WorkingModule.SettingsObject.ExportPDFDirectory, pickedEnd.Value.ToString("yyyy_MM_dd")), Color.LightGreen)
         End If
     End Sub
 
