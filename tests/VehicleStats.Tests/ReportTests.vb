@@ -237,36 +237,6 @@ Public Class ReportTests
     End Sub
 
     ''' <summary>While it lives, answers the program's modal dialogs as a user would: a message box with its first button (OK or Yes), the file picker with a file.</summary>
-    Private NotInheritable Class UserAnswers
-        Implements IDisposable
-        Private Const Members As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
-        Private ReadOnly Ticker As New System.Windows.Forms.Timer With {.Interval = 100}
-        Private ReadOnly FileToPick As String
-        Public Answered As Integer
-
-        Public Sub New(Optional fileToPick As String = Nothing)
-            Me.FileToPick = fileToPick
-            AddHandler Ticker.Tick, AddressOf Answer
-            Ticker.Start()
-        End Sub
-
-        Private Sub Answer(sender As Object, e As EventArgs)
-            For Each Dialog As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.Visible).ToList()
-                If Dialog.GetType().Name = "DialogForm" Then
-                    Dim Picker As Object = Dialog.GetType().GetField("owner", Members).GetValue(Dialog)
-                    CType(GetType(FileDialog).GetField("fileNameComboBox", Members).GetValue(Picker), ComboBox).Text = FileToPick
-                    Dialog.AcceptButton.PerformClick()
-                Else
-                    Dialog.Controls.OfType(Of Button)().First().PerformClick()
-                End If
-                Answered += 1
-            Next
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Ticker.Dispose()
-        End Sub
-    End Class
 
     ''' <summary>The text shown on a PDF's first page, "|" after each shown string, decoded through its font's ToUnicode map; the font must be the embedded DejaVuSans.</summary>
     Private Shared Function PdfText(pdfPath As String) As String

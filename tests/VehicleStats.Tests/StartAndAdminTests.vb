@@ -249,4 +249,28 @@ Public Class StartAndAdminTests
             Assert.Equal(XLColor.FromColor(Drawing.Color.Yellow), Sheet.Cell(3, 1).Style.Fill.BackgroundColor)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AllRevSheetReplacesTheAllRevRows()
+        Dim Sheet As String = Path.Combine(Path.GetTempPath(), "adm_allrev.xlsx")
+        Dim Csv As String = Path.Combine(Path.GetTempPath(), "adm_allrev.csv")
+        Using Book As New XLWorkbook()
+            Dim Ws As IXLWorksheet = Book.Worksheets.Add("Allrev")
+            Dim Rows As Object()() = {New Object() {"ID", "COUNTRY", "FACTORY", "CODE", "TYPE", "MAKE", "MODEL", "RANGE", "CC", "Unknown"},
+                                      New Object() {7001, "45", "12", "T01", "E", "TOYOTA", "YARIS", "YARIS", 1490, "x"},
+                                      New Object() {7002, "45", "13", "T02", "E", "FIAT", "PANDA, CROSS", "PANDA", 1242, "y"}}
+            For r As Integer = 0 To Rows.Length - 1
+                For c As Integer = 0 To Rows(r).Length - 1
+                    Ws.Cell(r + 1, c + 1).Value = XLCellValue.FromObject(Rows(r)(c))
+                Next
+            Next
+            Book.SaveAs(Sheet)
+        End Using
+        Using Answers As New UserAnswers(Sheet, Csv), Form As New UtilitiesForm
+            CallPrivate(Form, "ReadXLSConvert2CSV_Click", Form, EventArgs.Empty)
+            Assert.Equal(5, Answers.Answered)
+        End Using
+        Dim Loaded As DataTable = Query("SELECT ID, MAKE, MODEL, CC FROM Allrev ORDER BY ID")
+        Assert.Equal({"7001 TOYOTA YARIS 1490", "7002 FIAT PANDA, CROSS 1242"}, Loaded.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)))
+    End Sub
 End Class

@@ -1,5 +1,6 @@
 Imports System.Configuration
 Imports System.Data.SqlClient
+Imports System.Reflection
 Imports System.Text
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -53,3 +54,35 @@ Public Module FormAccess
         Return target.GetType().GetProperty(name, Members).GetValue(target)
     End Function
 End Module
+
+''' <summary>Answers the program's modal dialogs as a user would: OK/Yes on message boxes, the next of the given files in file dialogs.</summary>
+Public NotInheritable Class UserAnswers
+    Implements IDisposable
+    Private Const Members As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+    Private ReadOnly Ticker As New System.Windows.Forms.Timer With {.Interval = 100}
+    Private ReadOnly FilesToPick As Queue(Of String)
+    Public Answered As Integer
+
+    Public Sub New(ParamArray filesToPick As String())
+        Me.FilesToPick = New Queue(Of String)(filesToPick)
+        AddHandler Ticker.Tick, AddressOf Answer
+        Ticker.Start()
+    End Sub
+
+    Private Sub Answer(sender As Object, e As EventArgs)
+        For Each Dialog As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.Visible).ToList()
+            If Dialog.GetType().Name = "DialogForm" Then
+                Dim Picker As Object = Dialog.GetType().GetField("owner", Members).GetValue(Dialog)
+                CType(GetType(FileDialog).GetField("fileNameComboBox", Members).GetValue(Picker), ComboBox).Text = FilesToPick.Dequeue()
+                Dialog.AcceptButton.PerformClick()
+            Else
+                Dialog.Controls.OfType(Of Button)().First().PerformClick()
+            End If
+            Answered += 1
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Ticker.Dispose()
+    End Sub
+End Class
