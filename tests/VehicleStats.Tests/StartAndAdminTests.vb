@@ -254,6 +254,7 @@ Public Class StartAndAdminTests
     Public Sub AllRevSheetReplacesTheAllRevRows()
         Dim Sheet As String = Path.Combine(Path.GetTempPath(), "adm_allrev.xlsx")
         Dim Csv As String = Path.Combine(Path.GetTempPath(), "adm_allrev.csv")
+        File.Delete(Csv)
         Using Book As New XLWorkbook()
             Dim Ws As IXLWorksheet = Book.Worksheets.Add("Allrev")
             Dim Rows As Object()() = {New Object() {"ID", "COUNTRY", "FACTORY", "CODE", "TYPE", "MAKE", "MODEL", "RANGE", "CC", "Unknown"},
