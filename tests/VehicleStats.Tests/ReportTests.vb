@@ -167,13 +167,15 @@ Public Class ReportTests
 
     <Fact>
     Public Sub ImportRemovesThePreviousYearRowsAndLoadsTheRest()
+        ' A Tuesday and Wednesday of this year's June, and a day of last year.
+        Dim Tuesday As Date = Enumerable.Range(1, 7).Select(Function(d) New Date(Date.Today.Year, 6, d)).First(Function(d) d.DayOfWeek = DayOfWeek.Tuesday)
         Dim RawFile As String = Path.Combine(Path.GetTempPath(), "rep_v2_0602.csv")
         File.WriteAllLines(RawFile, {
             "Region Code$Vehicle Category Code$Manufacturer Code$Type Approval Code$Make$Model$Wheelbase$Engine Capacity$Gross Vehicle Weight$Number of Seats$Fuel Code$CO2 Emissions$Environmental Directive$Owner Type Code$Number of Doors$Registration Date$Number of Registrations$New or Used Code$International Registration Date same as Registration Date",
-            "1$E$04512$T01$TOYOTA$YARIS$2550$1490$1565$5$01$120$EURO6$1$5$20260602$2$Κ$1",
-            "3$E$04512$T01$TOYOTA$YARIS$2550$1490$1565$5$01$120$EURO6$1$5$20260602$1$Κ$1",
-            "2$E$04513$T02$FIAT$PANDA$2300$1242$1400$4$01$115$EURO6$2$5$20260603$1$Μ$1",
-            "4$E$04513$T02$FIAT$PANDA$2300$1242$1400$4$01$115$EURO6$2$5$20250602$1$Κ$1"}, Greek)
+            $"1$E$04512$T01$TOYOTA$YARIS$2550$1490$1565$5$01$120$EURO6$1$5${Tuesday:yyyyMMdd}$2$Κ$1",
+            $"3$E$04512$T01$TOYOTA$YARIS$2550$1490$1565$5$01$120$EURO6$1$5${Tuesday:yyyyMMdd}$1$Κ$1",
+            $"2$E$04513$T02$FIAT$PANDA$2300$1242$1400$4$01$115$EURO6$2$5${Tuesday.AddDays(1):yyyyMMdd}$1$Μ$1",
+            $"4$E$04513$T02$FIAT$PANDA$2300$1242$1400$4$01$115$EURO6$2$5${Tuesday.AddYears(-1):yyyyMMdd}$1$Κ$1"}, Greek)
         Reimport("rep_v2_0602.csv")
         WorkingModule.IsAdmin = False
         Dim Form As LoadNewDataForm = VehicleStats.My.MyProject.Forms.LoadNewDataForm
@@ -187,7 +189,7 @@ Public Class ReportTests
 
         Assert.Contains("Έχει γίνει διαγραφή σε 1 εγγραφή.", Log)
         Assert.Contains("Η διαδικασία ήταν επιτυχής", Log)
-        Assert.Equal({New Date(2026, 6, 2), New Date(2026, 6, 2), New Date(2026, 6, 3)},
+        Assert.Equal({Tuesday, Tuesday, Tuesday.AddDays(1)},
                      Query("SELECT [Ημερομηνία Ταξινόμησης] FROM DailyTax WHERE ImportedFromFile = @p0 ORDER BY 1", "REP_V2_0602.CSV").Rows.Cast(Of DataRow)().Select(Function(r) CDate(r(0))))
     End Sub
 

@@ -31,7 +31,8 @@ Public Class StartAndAdminTests
 
     <Fact>
     Public Sub IntroLoadsAsAdminLogsItsStartAndReadsTheSettings()
-        For Each Holiday In {New Date(2027, 1, 6), New Date(2027, 3, 25), New Date(2027, 10, 28), New Date(2027, 12, 25), New Date(2027, 12, 26)}
+        Dim NextYear As Integer = Date.Today.Year + 1
+        For Each Holiday In {New Date(NextYear, 1, 6), New Date(NextYear, 3, 25), New Date(NextYear, 10, 28), New Date(NextYear, 12, 25), New Date(NextYear, 12, 26)}
             If CInt(Query("SELECT COUNT(*) FROM VacationTable WHERE VacationDate = @p0 AND Active = 1", Holiday).Rows(0)(0)) = 0 Then
                 Query("INSERT INTO VacationTable (VacationDate, Notes, Active, ImportedDate, UserImported) VALUES (@p0, @p1, 1, @p2, @p3)",
                       Holiday, "adm " & Holiday.ToString("dd/MM"), Date.Now, Environment.MachineName)
