@@ -275,4 +275,19 @@ Public Class StartAndAdminTests
         Dim Loaded As DataTable = Query("SELECT ID, MAKE, MODEL, CC FROM Allrev ORDER BY ID")
         Assert.Equal({"7001 TOYOTA YARIS 1490", "7002 FIAT PANDA, CROSS 1242"}, Loaded.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(" ", r.ItemArray)))
     End Sub
+
+    <Fact>
+    Public Sub SevenClicksOnTheVersionRunTheAdminTasks()
+        Query("DELETE FROM ModelAlteringRulesBasedOnFuel WHERE ID = 4")
+        Using Answers As New UserAnswers(), Form As New IntroForm
+            For Click As Integer = 1 To 7
+                CallPrivate(Form, "VerNumber_Click", Form, EventArgs.Empty)
+            Next
+            Assert.Equal(2, Answers.Answered)
+            Assert.True(WorkingModule.IsAdmin)
+            Assert.Equal(ProStartModule.Messagelog.Trim, Form.memo.Text.Trim)
+        End Using
+        Assert.Equal("T", Query("SELECT KodikosOximatos FROM ModelAlteringRulesBasedOnFuel WHERE ID = 4").Rows(0)(0))
+        Assert.Equal(2, Query("SELECT COUNT(*) FROM INFORMATION_SCHEMA.ROUTINES WHERE ROUTINE_NAME IN (@p0, @p1)", "CreateXLSForGrapphReportSP", "InsertDataFromDailyTaxToAllRevsSP").Rows(0)(0))
+    End Sub
 End Class
