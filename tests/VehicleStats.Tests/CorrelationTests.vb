@@ -12,6 +12,7 @@ Public Class CorrelationTests
     <Fact>
     Public Sub PickedDayIsLoadedAndTheRulesReadTheWebTaoPages()
         Dim Day As New Date(2026, 3, 4)
+        Query("DELETE FROM DailyTax WHERE ImportedFromFile = @p0", "CORR_V2_0304.CSV")
         ImportReformattedLines("corr_v2_0304.csv",
             "1$E$04514$T03$BMW$IX1$2900$0$2100$5$06$0$EURO6$1$5$20260304$2",
             "1$E$06893$27C$VOLKSWAGEN$GOLF$2600$1395$1900$5$05$30$EURO6$2$5$20260304$1",
@@ -40,6 +41,7 @@ Public Class CorrelationTests
     <Fact>
     Public Sub VehicleGoesIntoAllRevOnceAndItsRegistrationsAreLinked()
         Dim Day As New Date(2026, 3, 5)
+        Query("DELETE FROM DailyTax WHERE ImportedFromFile = @p0; DELETE FROM Allrev WHERE MAKE = @p1 AND MODEL = @p2", "ALLREV_V2_0305.CSV", "OPEL", "CORSA")
         Dim FileName As String = ImportReformattedLines("allrev_v2_0305.csv",
             "1$E$04520$A11$OPEL$CORSA$2500$1199$1600$5$01$110$EURO6$1$5$20260305$2",
             "3$E$04520$A11$OPEL$CORSA$2500$1199$1600$5$01$110$EURO6$2$5$20260305$1")
@@ -57,5 +59,23 @@ Public Class CorrelationTests
         Dim Linked = WorkingModule.ExecuteSPToDataTable(Err, "GetAnyAvaliableNewVehicleFromAllRevsSP", "DateImportedFromMinistry", Day).Select("ImportedFromFile = '" & FileName & "'")
         Assert.All(Linked, Sub(r) Assert.Equal(1, CInt(r("NoCorrelationIsNeeded"))))
         Assert.Equal("MAR26", Query("SELECT [4X4] FROM Allrev WHERE ID = @p0", Linked(0)("ID")).Rows(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub TickedRowGoesIntoAllRevFromTheToolbarWithItsReportOfChanges()
+        Dim Day As New Date(2026, 3, 10)
+        Query("DELETE FROM DailyTax WHERE ImportedFromFile = @p0; DELETE FROM Allrev WHERE MAKE = @p1 AND MODEL = @p2", "TOOLBAR_V2_0310.CSV", "SEAT", "IBIZA")
+        Dim FileName As String = ImportReformattedLines("toolbar_v2_0310.csv", "4$E$04531$T77$SEAT$IBIZA$2560$999$1500$5$01$110$EURO6$2$5$20260310$1")
+        Using Answers As New UserAnswers(), Form As New MainForm
+            Form.Show()
+            Application.DoEvents()
+            CallPrivate(CType(GetPrivate(Form, "CalendarDailyTax"), MonthCalendar), "OnDateSelected", New DateRangeEventArgs(Day, Day))
+            Row(Form.NewDataAVGView, "SEAT").Cells("Selected").Value = True
+            CallPrivate(Form, "ToolStripUpdateAllRev_Click", Form, EventArgs.Empty)
+            Assert.Equal(2, Answers.Answered)
+            Assert.StartsWith("Επιτυχία εξαγωγής Report", Form.StatusSQLLabel.Text)
+        End Using
+        Dim Linked As DataTable = Query("SELECT a.MAKE, a.MODEL, a.[4X4] FROM DailyTax d JOIN Allrev a ON a.ID = d.IDFromAllRev WHERE d.ImportedFromFile = @p0", FileName)
+        Assert.Equal("SEAT IBIZA MAR26", String.Join(" ", Linked.Rows(0).ItemArray))
     End Sub
 End Class
