@@ -174,8 +174,6 @@ Public Class IntroForm
                         AzureSqlAccess.OpenUrl(result.PortalUrl)
                         canProceed = False
                     End If
-                Finally
-                    canProceed = True
                 End Try
             Else
                 canProceed = False

@@ -29,8 +29,8 @@ Public Class StartAndAdminTests
         Assert.True(done())
     End Sub
 
-    <Fact>
-    Public Sub IntroLoadsAsAdminLogsItsStartAndReadsTheSettings()
+    ''' <summary>Five holidays of next year, so that the start-up reminder after 10 December does not ask.</summary>
+    Private Shared Sub HolidaysOfNextYear()
         Dim NextYear As Integer = Date.Today.Year + 1
         For Each Holiday In {New Date(NextYear, 1, 6), New Date(NextYear, 3, 25), New Date(NextYear, 10, 28), New Date(NextYear, 12, 25), New Date(NextYear, 12, 26)}
             If CInt(Query("SELECT COUNT(*) FROM VacationTable WHERE VacationDate = @p0 AND Active = 1", Holiday).Rows(0)(0)) = 0 Then
@@ -38,6 +38,11 @@ Public Class StartAndAdminTests
                       Holiday, "adm " & Holiday.ToString("dd/MM"), Date.Now, Environment.MachineName)
             End If
         Next
+    End Sub
+
+    <Fact>
+    Public Sub IntroLoadsAsAdminLogsItsStartAndReadsTheSettings()
+        HolidaysOfNextYear()
         If CInt(Query("SELECT COUNT(*) FROM AdminRights WHERE PCName = @p0 AND FullAccess = 1", Environment.MachineName).Rows(0)(0)) = 0 Then
             Query("INSERT INTO AdminRights (PCName, FullAccess) VALUES (@p0, 1)", Environment.MachineName)
         End If
@@ -170,7 +175,7 @@ Public Class StartAndAdminTests
         End Try
     End Sub
 
-    ''' <summary>A second SQL Server stand-in with an allow-list plays Azure SQL; the firewall function's stand-in (8088) writes that list.</summary>
+    ''' <summary>A second SQL Server stand-in with an allow-list plays Azure SQL; the firewall function's stand-in (8088) writes that list. IntroForm offers to register the address.</summary>
     <Fact>
     Public Async Function BlockedAddressIsRegisteredThroughTheFirewallFunction() As Task
         Dim AllowList As String = If(Environment.GetEnvironmentVariable("VEHICLESTATS_ALLOW_LIST"), "/tmp/VehicleStats/allow-list.txt")
@@ -196,15 +201,35 @@ Public Class StartAndAdminTests
                             Return False
                         End Try
                     End Function, 60)
-            Dim Azure As String = New SqlConnectionStringBuilder(ConnectionString) With {.DataSource = "127.0.0.1,14339"}.ConnectionString
+            HolidaysOfNextYear()
+            Dim Local As String = ConnectionString
+            VehicleStats.My.MySettings.Default("VehicleStatsConnectionString") = New SqlConnectionStringBuilder(Local) With {.DataSource = "127.0.0.1,14339"}.ConnectionString
+            Try
+                ' A registration that the function refuses leaves the start closed.
+                VehicleStats.My.MySettings.Default("FirewallFunctionKey") = "adm-wrong-key"
+                Using Answers As New UserAnswers(), Form As New IntroForm
+                    Form.Show()
+                    WaitFor(Function() Answers.Answered >= 3, 30)
+                    Dim Settled As Date = Date.Now.AddSeconds(3)
+                    WaitFor(Function() Date.Now > Settled, 10)
+                    Assert.False(Form.ButtonEnter.Enabled OrElse Form.ButtonLoadMinistryData.Enabled OrElse Form.ButtonUtilities.Enabled)
+                End Using
+                Assert.Equal("", File.ReadAllText(AllowList).Trim)
 
-            Dim Blocked As DbAccessResult = AzureSqlAccess.CheckAzureSqlAccess(Azure, "azurevehiclestats")
-            Assert.Equal(DbAccessStatus.BlockedByAzureSqlFirewall, Blocked.Status)
-            Assert.Equal("127.0.0.1", Blocked.ClientIp)
-            Assert.Contains("""clientIp"":""127.0.0.1""", Await UpdateIpToAzureFirewallModule.UpdateFirewallAsync())
-            Assert.Equal(DbAccessStatus.Ok, AzureSqlAccess.CheckAzureSqlAccess(Azure, "azurevehiclestats").Status)
-            Dim WrongLogin As New SqlConnectionStringBuilder(Azure) With {.Password = "adm-wrong"}
-            Assert.Equal(DbAccessStatus.OtherError, AzureSqlAccess.CheckAzureSqlAccess(WrongLogin.ConnectionString, "azurevehiclestats").Status)
+                ' With the function's key the address is registered and the start goes on.
+                VehicleStats.My.MySettings.Default("FirewallFunctionKey") = "local-function-key"
+                WorkingModule.SettingsObject = Nothing
+                Using Answers As New UserAnswers(), Form As New IntroForm
+                    Form.Show()
+                    WaitFor(Function() WorkingModule.SettingsObject IsNot Nothing, 30)
+                    Assert.Equal(2, Answers.Answered)
+                    Assert.True(Form.ButtonEnter.Enabled AndAlso Form.ButtonLoadMinistryData.Enabled AndAlso Form.ButtonUtilities.Enabled)
+                End Using
+                Assert.Equal("127.0.0.1", File.ReadAllText(AllowList).Trim)
+            Finally
+                VehicleStats.My.MySettings.Default("VehicleStatsConnectionString") = Local
+                VehicleStats.My.MySettings.Default("FirewallFunctionKey") = "local-function-key"
+            End Try
         Finally
             StandIn.Kill()
             StandIn.WaitForExit(10000)
