@@ -369,7 +369,7 @@ Public Class LibraryForm
         MainDataGridView.ResumeLayout()
     End Sub
 
-    Private Sub MainDataGridView_RowPrePaint(sender As Object, e As DataGridViewRowPrePaintEventArgs)
+    Private Sub MainDataGridView_RowPrePaint(sender As Object, e As DataGridViewRowPrePaintEventArgs) Handles MainDataGridView.RowPrePaint
         ColorOriginalColumns()
         ColorMakeIfDifferent()
     End Sub
