@@ -248,9 +248,8 @@ Partial Public Class MainForm
         ' Only a Model change triggers the extra update.
         If column.Name.ToUpper = "MODEL" Then
             If RowOfSelectedCell Is Nothing Then Exit Sub
-            ' Finds the first grid row bound to the same ID. If IDs repeat, the first match is
-            ' used.
-            Dim firstDataRow As DataGridViewRow = NewDataAVGView.Rows.Cast(Of DataGridViewRow)().FirstOrDefault(Function(rowI) DirectCast(rowI.DataBoundItem, System.Data.DataRowView)("ID") = RowOfSelectedCell("ID"))
+            ' Finds the grid row bound to the same UniqueID; rows not yet in AllRev have no ID.
+            Dim firstDataRow As DataGridViewRow = NewDataAVGView.Rows.Cast(Of DataGridViewRow)().FirstOrDefault(Function(rowI) DirectCast(rowI.DataBoundItem, System.Data.DataRowView)("UniqueID") = RowOfSelectedCell("UniqueID"))
 
             If firstDataRow Is Nothing Then Exit Sub
             Dim elaFinal As Tuple(Of String, String) = CreateURLFromCellClick(firstDataRow)
@@ -265,7 +264,7 @@ Partial Public Class MainForm
                 row.Cells("SeekingInfosFromWebTao").Value.Item3
             }.All(Function(condition) String.IsNullOrEmpty(CStr(condition))) Then
                 If RowOfSelectedCell Is Nothing Then Exit Sub
-                Dim firstDataRow2 As DataGridViewRow = NewDataAVGView.Rows.Cast(Of DataGridViewRow)().FirstOrDefault(Function(rowI) DirectCast(rowI.DataBoundItem, System.Data.DataRowView)("ID") = RowOfSelectedCell("ID"))
+                Dim firstDataRow2 As DataGridViewRow = NewDataAVGView.Rows.Cast(Of DataGridViewRow)().FirstOrDefault(Function(rowI) DirectCast(rowI.DataBoundItem, System.Data.DataRowView)("UniqueID") = RowOfSelectedCell("UniqueID"))
                 If firstDataRow2 Is Nothing Then Exit Sub
                 RunValidations(False, firstDataRow2)
             End If

@@ -154,6 +154,14 @@ Public Class LibraryAndRulesTests
                 CallPrivate(Selection, "UserSeekDataCombo_KeyDown", Selection.UserSeekDataCombo, New KeyEventArgs(Keys.Enter))
                 CallPrivate(Selection, "ButtonSelect_Click", Selection.ButtonSelect, EventArgs.Empty)
                 Assert.Equal("LIBSEL NEW", Row.Cells("Range").Value)
+
+                ' A Model picked for a row not yet in AllRev (no ID) also goes through the kW step.
+                CallPrivate(Form, "NewDataAVGView_CellMouseDown", Grid, New DataGridViewCellMouseEventArgs(Grid.Columns("Model").Index, Row.Index, 0, 0, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)))
+                Application.DoEvents()
+                Selection.UserSeekDataCombo.Text = "LIBSEL MODEL"
+                CallPrivate(Selection, "UserSeekDataCombo_KeyDown", Selection.UserSeekDataCombo, New KeyEventArgs(Keys.Enter))
+                CallPrivate(Selection, "ButtonSelect_Click", Selection.ButtonSelect, EventArgs.Empty)
+                Assert.Equal("LIBSEL MODEL", Row.Cells("Model").Value)
             End Using
         End Using
     End Sub
