@@ -2,7 +2,7 @@ Public Class CorrelationTests
     Public Sub New()
         UseTestConfiguration()
         WorkingModule.SettingsObject = New SettingsClass
-        WorkingModule.LoggingRepositoryObject = New LoggingRepositoryClass(VehicleStats.My.MySettings.Default.VehicleStatsConnectionString)
+        WorkingModule.LoggingRepositoryObject = New LoggingRepositoryClass(ConnectionString)
     End Sub
 
     Private Shared Function Row(Grid As DataGridView, Make As String) As DataGridViewRow
@@ -49,7 +49,6 @@ Public Class CorrelationTests
             Dim Vehicle As New VehicleInfoFromTaxToAllRevClass With {
                 .Country = "45", .Factory = "20", .Code = "A11", .TypeVal = "E", .TypeForReporting = "E", .Make = "OPEL", .Model = "CORSA",
                 .Range = "CORSA", .CC = 1199, .GVW = 1600, .Seats = 5, .Doors = "5", .Fuel = "1", .V4x4 = Form.GetMonthYearCodeFor4x4(Day), .NewUSED = "Κ"}
-            Dim ConnectionString As String = VehicleStats.My.MySettings.Default.VehicleStatsConnectionString
             Dim NewID As Integer = Form.InsertVehicleRecord(ConnectionString, Vehicle)
             Assert.True(NewID > 0)
             Assert.Equal(NewID, Form.InsertVehicleRecord(ConnectionString, Vehicle))

@@ -10,16 +10,6 @@ Public Class LibraryAndRulesTests
         WorkingModule.LoggingRepositoryObject = New LoggingRepositoryClass(ConnectionString)
     End Sub
 
-    Friend Shared ReadOnly Property ConnectionString As String
-        Get
-            Return VehicleStats.My.MySettings.Default.VehicleStatsConnectionString
-        End Get
-    End Property
-
-    Friend Shared Function Field(target As Object, name As String) As Object
-        Return target.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(target)
-    End Function
-
     ''' <summary>Removes what an earlier run left (the file's registrations, the Allrev vehicles of the factory), so reruns on a shared database start alike.</summary>
     Friend Shared Sub Forget(FileName As String, Optional Factory As String = Nothing)
         Query("DELETE FROM DailyTax WHERE ImportedFromFile = @p0", FileName.ToUpper)
@@ -60,8 +50,8 @@ Public Class LibraryAndRulesTests
             CType(Form.MainDataGridView.DataSource, DataTable).Select("ID = " & Unchanged).Single()("MAKE") = "LIBSAME"
             CallPrivate(Form, "ButtonLock_Click", Nothing, EventArgs.Empty)
 
-            CType(Field(Form, "cboMonth"), ComboBox).SelectedIndex = 4
-            CType(Field(Form, "nudYear"), NumericUpDown).Value = 2026
+            CType(GetPrivateField(Form, "cboMonth"), ComboBox).SelectedIndex = 4
+            CType(GetPrivateField(Form, "nudYear"), NumericUpDown).Value = 2026
             CallPrivate(Form, "MonthPickOk", Nothing, EventArgs.Empty)
             Dim Month As DataGridViewRow = Form.MainDataGridView.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells("ID").Value) = ID)
             Assert.Equal(New Object() {"LIBMAKE2", "LIBMAKE", "LIBMODEL", "LIBMODEL", "LIBRANGE", "LIBMODEL", 3},
@@ -142,7 +132,7 @@ Public Class LibraryAndRulesTests
             CallPrivate(Form, "NewDataAVGView_CellMouseDown", Grid, New DataGridViewCellMouseEventArgs(Grid.Columns("Range").Index, Row.Index, 0, 0, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)))
             Application.DoEvents()
 
-            Using Selection As SelectionForm = CType(Field(Form, "SelectionFormInstance"), SelectionForm)
+            Using Selection As SelectionForm = CType(GetPrivateField(Form, "SelectionFormInstance"), SelectionForm)
                 Assert.Contains("LIBSEL SPORT", CType(Selection.UserSeekDataCombo.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString()))
                 Dim Candidate As DataGridViewRow = Selection.SelectionDataGridView.Rows.Cast(Of DataGridViewRow)().Single(Function(r) r.Cells("RANGE").Value.ToString() = "LIBSEL SPORT")
                 CallPrivate(Selection, "SelectionDataGridView_CellClick", Selection.SelectionDataGridView, New DataGridViewCellEventArgs(Candidate.Cells("RANGE").ColumnIndex, Candidate.Index))
@@ -189,7 +179,7 @@ Public Class CarRulesTests
     Public Sub New()
         UseTestConfiguration()
         WorkingModule.SettingsObject = New SettingsClass
-        WorkingModule.LoggingRepositoryObject = New LoggingRepositoryClass(LibraryAndRulesTests.ConnectionString)
+        WorkingModule.LoggingRepositoryObject = New LoggingRepositoryClass(ConnectionString)
     End Sub
 
     ''' <summary>Creates a rule through CreateRulesForm's own insert; B is optional.</summary>
@@ -201,13 +191,13 @@ Public Class CarRulesTests
             .SetMake = "FIAT", .SetModel = "PANDA", .SetRange = SetRange,
             .AlteringMake = False, .JoinCharacterToMakeCode = 0, .AlteringModel = False, .JoinCharacterToModelCode = 0, .AlteringRange = False, .JoinCharacterToRangeCode = 0}
         Using Form As New CreateRulesForm(Nothing, -1, True)
-            Return Form.InsertNewRules(LibraryAndRulesTests.ConnectionString, Rule)
+            Return Form.InsertNewRules(ConnectionString, Rule)
         End Using
     End Function
 
     ''' <summary>Runs a rule procedure with SqlCommand as CreateRulesForm does; returns the SqlException number, or 0.</summary>
     Private Shared Function ProcedureError(Procedure As String, ParamArray NamesAndValues As Object()) As Integer
-        Using Connection As New SqlConnection(LibraryAndRulesTests.ConnectionString), Command As New SqlCommand(Procedure, Connection)
+        Using Connection As New SqlConnection(ConnectionString), Command As New SqlCommand(Procedure, Connection)
             Command.CommandType = CommandType.StoredProcedure
             For i As Integer = 0 To NamesAndValues.Length - 1 Step 2
                 Command.Parameters.AddWithValue(CStr(NamesAndValues(i)), NamesAndValues(i + 1))

@@ -10,7 +10,7 @@ Public Class ReportTests
     Public Sub New()
         UseTestConfiguration()
         WorkingModule.SettingsObject = New SettingsClass
-        WorkingModule.LoggingRepositoryObject = New LoggingRepositoryClass(VehicleStats.My.MySettings.Default.VehicleStatsConnectionString)
+        WorkingModule.LoggingRepositoryObject = New LoggingRepositoryClass(ConnectionString)
     End Sub
 
     ''' <summary>Loads the lines again on every run: the file's earlier rows are deleted first.</summary>

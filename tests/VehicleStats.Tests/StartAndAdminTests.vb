@@ -13,12 +13,6 @@ Public Class StartAndAdminTests
         WorkingModule.LoggingRepositoryObject = New LoggingRepositoryClass(ConnectionString)
     End Sub
 
-    Private Shared ReadOnly Property ConnectionString As String
-        Get
-            Return VehicleStats.My.MySettings.Default.VehicleStatsConnectionString
-        End Get
-    End Property
-
     ''' <summary>Pumps the message loop until done() holds or the time limit passes.</summary>
     Private Shared Sub WaitFor(done As Func(Of Boolean), seconds As Integer)
         Dim Limit As Date = Date.Now.AddSeconds(seconds)
@@ -167,7 +161,7 @@ Public Class StartAndAdminTests
             Using Form As New UtilitiesForm
                 SetPrivate(Form, "LoadAKRegistrationSettingsObject", Settings)
                 Assert.False(CBool(CallPrivate(Form, "UploadTheBackupFile", LocalFile)))
-                Dim Shown As Object = GetType(UtilitiesForm).GetField("ErrorMessage", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Form)
+                Dim Shown As Object = GetPrivateField(Form, "ErrorMessage")
                 Assert.Contains("Permission denied", CStr(Shown))
             End Using
         Finally
@@ -177,7 +171,7 @@ Public Class StartAndAdminTests
 
     ''' <summary>A second SQL Server stand-in with an allow-list plays Azure SQL; the firewall function's stand-in (8088) writes that list. IntroForm offers to register the address.</summary>
     <Fact>
-    Public Async Function BlockedAddressIsRegisteredThroughTheFirewallFunction() As Task
+    Public Sub BlockedAddressIsRegisteredThroughTheFirewallFunction()
         Dim AllowList As String = If(Environment.GetEnvironmentVariable("VEHICLESTATS_ALLOW_LIST"), "/tmp/VehicleStats/allow-list.txt")
         File.WriteAllText(AllowList, "")
         Dim Root As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
@@ -234,7 +228,7 @@ Public Class StartAndAdminTests
             StandIn.Kill()
             StandIn.WaitForExit(10000)
         End Try
-    End Function
+    End Sub
 
     <Fact>
     Public Sub AzureExportWritesTheDatabaseIntoItsFile()

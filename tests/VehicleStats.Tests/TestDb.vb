@@ -16,9 +16,16 @@ Public Module TestDb
         WorkingModule.LoggingCommandsAndActionsDictionary = WorkingModule.GetColumnMaxLengths("[LoggingCommandsAndActions]")
     End Sub
 
+    ''' <summary>The program's connection string, as UseTestConfiguration set it.</summary>
+    Public ReadOnly Property ConnectionString As String
+        Get
+            Return VehicleStats.My.MySettings.Default.VehicleStatsConnectionString
+        End Get
+    End Property
+
     ''' <summary>Runs sql with the values as @p0, @p1 …</summary>
     Public Function Query(sql As String, ParamArray values As Object()) As DataTable
-        Using Connection As New SqlConnection(VehicleStats.My.MySettings.Default.VehicleStatsConnectionString), Command As New SqlCommand(sql, Connection)
+        Using Connection As New SqlConnection(ConnectionString), Command As New SqlCommand(sql, Connection)
             For i As Integer = 0 To values.Length - 1
                 Command.Parameters.AddWithValue("@p" & i, values(i))
             Next
@@ -49,6 +56,10 @@ Public Module FormAccess
     Public Sub SetPrivate(target As Object, name As String, value As Object)
         target.GetType().GetField(name, Members).SetValue(target, value)
     End Sub
+
+    Public Function GetPrivateField(target As Object, name As String) As Object
+        Return target.GetType().GetField(name, Members).GetValue(target)
+    End Function
 
     Public Function GetPrivate(target As Object, name As String) As Object
         Return target.GetType().GetProperty(name, Members).GetValue(target)
