@@ -40,12 +40,12 @@ Public Class IntroForm
                 If ResetModelAlteringRulesBasedOnFuelTable(My.Settings.VehicleStatsConnectionString, Error_Message) Then
                     memo.Text &= "Η διαδικασία ResetModelAlteringRulesBasedOnFuelTable εκτελέσθηκε επιτυχώς." & vbCrLf
                 Else
-                    memo.Text &= "Η διαδικασία ResetModelAlteringRulesBasedOnFuelTable εκτελέσθηκε λόγω προβλήματος " & Error_Message & vbCrLf
+                    memo.Text &= "Η διαδικασία ResetModelAlteringRulesBasedOnFuelTable δεν εκτελέσθηκε λόγω προβλήματος " & Error_Message & vbCrLf
                 End If
                 If EnsureCreateXLSForGrapphReportSPV2(My.Settings.VehicleStatsConnectionString, Error_Message) Then
                     memo.Text &= "Η διαδικασία EnsureCreateXLSForGrapphReportSPV2 εκτελέσθηκε επιτυχώς." & vbCrLf
                 Else
-                    memo.Text &= "Η διαδικασία EnsureCreateXLSForGrapphReportSPV2 εκτελέσθηκε λόγω προβλήματος " & Error_Message & vbCrLf
+                    memo.Text &= "Η διαδικασία EnsureCreateXLSForGrapphReportSPV2 δεν εκτελέσθηκε λόγω προβλήματος " & Error_Message & vbCrLf
                 End If
             End If
         End If
@@ -54,7 +54,7 @@ Public Class IntroForm
                 If EnsureCreateOrAlterInsertDataFromDailyTaxToAllRevsSP(My.Settings.VehicleStatsConnectionString, Error_Message) Then
                     memo.Text &= "Η διαδικασία EnsureCreateOrAlterInsertDataFromDailyTaxToAllRevsSP εκτελέσθηκε επιτυχώς." & vbCrLf
                 Else
-                    memo.Text &= "Η διαδικασία EnsureCreateOrAlterInsertDataFromDailyTaxToAllRevsSP εκτελέσθηκε λόγω προβλήματος " & Error_Message & vbCrLf
+                    memo.Text &= "Η διαδικασία EnsureCreateOrAlterInsertDataFromDailyTaxToAllRevsSP δεν εκτελέσθηκε λόγω προβλήματος " & Error_Message & vbCrLf
                 End If
             End If
         End If
@@ -64,7 +64,7 @@ Public Class IntroForm
             If MSGResult = DialogResult.OK Then
                 memo.Visible = True
                 DownloadExtractAndLoadToSQL(GotResult)
-                memo.Text = Messagelog
+                memo.Text &= Messagelog
             ElseIf MSGResult = DialogResult.Cancel Then
                 Me.CanContinue = False
                 memo.Visible = True
@@ -164,6 +164,8 @@ Public Class IntroForm
                     Application.DoEvents()
                     VerNumber.Text = Me.Text
                 Catch ex As Exception
+                    Me.Cursor = Cursors.Default
+                    VerNumber.Text = Me.Text
                     MessageBox.Show("Αποτυχία ανανέωσης IP." & vbCrLf & ex.Message & vbCrLf & Error_Message.ToString())
                     canProceed = False
                     Dim failMsg As String = "H IP σου δεν έχει καταχωρήθεί στο Azure Portal." _
@@ -202,7 +204,7 @@ Public Class IntroForm
                     IsAdmin = AdminRightsDT.AsEnumerable().Any(Function(row) row.Field(Of String)("PCName").ToString().Trim().ToUpper().ToString().Trim() = PCName.ToUpper.ToString.Trim())
                     VerNumber.ForeColor = If(IsAdmin, Color.Green, Color.Black)
                 End If
-            Else
+            ElseIf CheckSQLConnection(My.Settings.VehicleStatsConnectionString) Then
                 GotResult = False
                 canProceed = True
                 IsAdmin = True ' no admin rights table,
@@ -228,6 +230,7 @@ Public Class IntroForm
                     ' ==== Logging ====
                     LoggingRepositoryObject = New LoggingRepositoryClass(My.Settings.VehicleStatsConnectionString)
                     LoggingCommandsAndActionsDictionary = GetColumnMaxLengths("[LoggingCommandsAndActions]")
+                    PublicIp = Await GetPublicIpAsync()
                     LoggingRepositoryObject.LogMessage(DateTime.Now, LoggingReferenceCode.IntroApplicationLoadedForm.ToString, "Φορτώθηκε η Intro Form και έχει γραφτεί η IP.")
                     SettingsObject = New SettingsClass
                     ToolTip.SetToolTip(Me.ExitButton, "Exit Form")

@@ -42,6 +42,7 @@ Public Class StartAndAdminTests
         End If
         WorkingModule.IsAdmin = False
         WorkingModule.SettingsObject = Nothing
+        WorkingModule.PublicIp = String.Empty
         WorkingModule.LoggingCommandsAndActionsDictionary = New Dictionary(Of String, Integer)
         Dim Started As Date = Date.Now.AddSeconds(-1)
 
@@ -54,9 +55,27 @@ Public Class StartAndAdminTests
             Assert.Equal("http://127.0.0.1:16004/", WorkingModule.SettingsObject.WebAddress)
             Assert.Equal(100, WorkingModule.LoggingCommandsAndActionsDictionary("LoggingMachineName"))
         End Using
-        Dim Logged As DataTable = Query("SELECT LoggingMachineName FROM LoggingCommandsAndActions WHERE LoggingReferenceCode = @p0 AND LoggingDate >= @p1",
+        Dim Logged As DataTable = Query("SELECT LoggingMachineName + ' ' + LoggingHostName FROM LoggingCommandsAndActions WHERE LoggingReferenceCode = @p0 AND LoggingDate >= @p1",
                                         "IntroApplicationLoadedForm", Started)
-        Assert.Contains(Environment.MachineName, Logged.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+        Assert.Contains(Environment.MachineName & " 127.0.0.1", Logged.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+    End Sub
+
+    <Fact>
+    Public Sub UnreachableServerClosesTheStartWithItsMessage()
+        Dim Local As String = ConnectionString
+        VehicleStats.My.MySettings.Default("VehicleStatsConnectionString") = New SqlConnectionStringBuilder(Local) With {.DataSource = "127.0.0.1,14338", .ConnectTimeout = 5}.ConnectionString
+        WorkingModule.IsAdmin = False
+        Try
+            Using Answers As New UserAnswers(), Form As New IntroForm
+                Form.Show()
+                WaitFor(Function() Answers.Answered >= 1, 120)
+                Assert.Equal({"SQL Error"}, Answers.Seen)
+                Assert.False(Form.ButtonEnter.Enabled OrElse Form.ButtonLoadMinistryData.Enabled OrElse Form.ButtonUtilities.Enabled)
+                Assert.False(WorkingModule.IsAdmin)
+            End Using
+        Finally
+            VehicleStats.My.MySettings.Default("VehicleStatsConnectionString") = Local
+        End Try
     End Sub
 
     <Fact>
@@ -207,6 +226,8 @@ Public Class StartAndAdminTests
                     Dim Settled As Date = Date.Now.AddSeconds(3)
                     WaitFor(Function() Date.Now > Settled, 10)
                     Assert.False(Form.ButtonEnter.Enabled OrElse Form.ButtonLoadMinistryData.Enabled OrElse Form.ButtonUtilities.Enabled)
+                    Assert.Equal(Form.Text, Form.VerNumber.Text)
+                    Assert.Equal(Cursors.Default, Form.Cursor)
                 End Using
                 Assert.Equal("", File.ReadAllText(AllowList).Trim)
 
@@ -304,7 +325,8 @@ Public Class StartAndAdminTests
             Next
             Assert.Equal(2, Answers.Answered)
             Assert.True(WorkingModule.IsAdmin)
-            Assert.Equal(ProStartModule.Messagelog.Trim, Form.memo.Text.Trim)
+            Assert.StartsWith("Η διαδικασία ResetModelAlteringRulesBasedOnFuelTable εκτελέσθηκε επιτυχώς.", Form.memo.Text)
+            Assert.EndsWith(ProStartModule.Messagelog.Trim, Form.memo.Text.Trim)
         End Using
         Assert.Equal("T", Query("SELECT KodikosOximatos FROM ModelAlteringRulesBasedOnFuel WHERE ID = 4").Rows(0)(0))
         Assert.Equal(2, Query("SELECT COUNT(*) FROM INFORMATION_SCHEMA.ROUTINES WHERE ROUTINE_NAME IN (@p0, @p1)", "CreateXLSForGrapphReportSP", "InsertDataFromDailyTaxToAllRevsSP").Rows(0)(0))

@@ -64,15 +64,30 @@ Public Module FormAccess
     Public Function GetPrivate(target As Object, name As String) As Object
         Return target.GetType().GetProperty(name, Members).GetValue(target)
     End Function
+
+    ''' <summary>A left click at a point of the control, through its window messages as the toolkit delivers a user's click.</summary>
+    Public Sub ClickAt(target As Control, at As Drawing.Point)
+        For Each Msg As Integer In {&H201, &H202} ' WM_LBUTTONDOWN, WM_LBUTTONUP
+            GetType(Control).GetMethod("WndProc", Members).Invoke(target, {Message.Create(target.Handle, Msg, New IntPtr(If(Msg = &H201, 1, 0)), New IntPtr((at.Y << 16) Or at.X))})
+        Next
+    End Sub
+
+    ''' <summary>Clicks the middle of a grid cell; column -1 is the row's header.</summary>
+    Public Sub ClickCell(grid As DataGridView, column As Integer, row As Integer)
+        Dim Cell As Drawing.Rectangle = grid.GetCellDisplayRectangle(column, row, False)
+        ClickAt(grid, New Drawing.Point(Cell.X + Cell.Width \ 2, Cell.Y + Cell.Height \ 2))
+    End Sub
 End Module
 
-''' <summary>Answers the program's modal dialogs as a user would: OK/Yes on message boxes, the next of the given files in file dialogs.</summary>
+''' <summary>Answers the program's modal dialogs as a user would: OK/Yes on message boxes (Cancel/No once Cancel is set), the next of the given files in file dialogs; Seen keeps each box's title and each file dialog's folder.</summary>
 Public NotInheritable Class UserAnswers
     Implements IDisposable
     Private Const Members As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
     Private ReadOnly Ticker As New System.Windows.Forms.Timer With {.Interval = 100}
     Private ReadOnly FilesToPick As Queue(Of String)
     Public Answered As Integer
+    Public Cancel As Boolean
+    Public ReadOnly Seen As New List(Of String)
 
     Public Sub New(ParamArray filesToPick As String())
         Me.FilesToPick = New Queue(Of String)(filesToPick)
@@ -84,10 +99,14 @@ Public NotInheritable Class UserAnswers
         For Each Dialog As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.Visible).ToList()
             If Dialog.GetType().Name = "DialogForm" Then
                 Dim Picker As Object = Dialog.GetType().GetField("owner", Members).GetValue(Dialog)
+                Seen.Add(CType(Picker, FileDialog).InitialDirectory)
                 CType(GetType(FileDialog).GetField("fileNameComboBox", Members).GetValue(Picker), ComboBox).Text = FilesToPick.Dequeue()
                 Dialog.AcceptButton.PerformClick()
             Else
-                Dialog.Controls.OfType(Of Button)().First().PerformClick()
+                Seen.Add(Dialog.Text)
+                Dim Buttons = Dialog.Controls.OfType(Of Button)()
+                Dim Pressed As Button = If(Cancel, Buttons.Last(), Buttons.First())
+                Pressed.PerformClick()
             End If
             Answered += 1
         Next
