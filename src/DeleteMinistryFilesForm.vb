@@ -26,8 +26,9 @@ Public Class DeleteMinistryFilesForm
 
         Dim deletedDT As DataTable = ExecuteSPToDataTable(ExecutionError, "GetImportedFromFileSP", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
-        ' Assign the DataTable to the DataGridView control
+        ' Assign the DataTable to the DataGridView control; the colours are dealt anew for the new list.
         DeletedADV.DataSource = deletedDT
+        idRowColor.Clear()
         DeletedADV.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
         DeletedADV.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.None
         DeletedADV.DefaultCellStyle.WrapMode = DataGridViewTriState.False
@@ -50,8 +51,7 @@ Public Class DeleteMinistryFilesForm
         ' Check for null or empty values
         If idValue <> "" Then
             ' Colours are assigned by first appearance of each ID in column 0, alternating white
-            ' and gray per distinct ID, so all rows sharing an ID get one band. The dictionary is
-            ' never cleared, so an ID keeps its colour across refreshes.
+            ' and gray per distinct ID, so all rows sharing an ID get one band.
             If Not idRowColor.ContainsKey(idValue) Then
                 'Set color for new id
                 Dim colorIndex As Integer = idRowColor.Count Mod 2

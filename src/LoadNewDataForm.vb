@@ -78,7 +78,7 @@ Public Class LoadNewDataForm
         Dim result As Tuple(Of Boolean, Integer)
         Dim tmpDailyTaxDT As New DataTable
         Dim Reformat As ReformatInputFilesClass
-        Dim setting As New AKRegistrationSettingClass
+        Dim setting As AKRegistrationSettingClass = New AKRegistrationSettingClass().LoadAKRegistrationSettings()
         Dim FileNameForSearching As String = String.Empty
 
         Reformat = New ReformatInputFilesClass
@@ -95,9 +95,8 @@ Public Class LoadNewDataForm
 
         If fileDialog.ShowDialog() = DialogResult.OK Then
             selectedFilePath = fileDialog.FileName
-            ' The "v2" test uses the lower-cased full path, so it matches in any letter case and
-            ' anywhere in the path.
-            If selectedFilePath.ToLower.Contains("v2") = False Then
+            ' The "v2" test uses the lower-cased file name, so it matches in any letter case.
+            If IO.Path.GetFileName(selectedFilePath).ToLower.Contains("v2") = False Then
                 MSG = "Το αρχείο πρέπει να περιέχει το 'v2' στο όνομα του."
                 LoggingRepositoryObject.LogMessage(DateTime.Now, LoggingReferenceCode.LoadingNewMinistryData.ToString, MSG)
                 UpdateScreenLog(MSG, Color.Red)
@@ -315,9 +314,9 @@ Public Class LoadNewDataForm
 
         'Έλεγχος για το αν έχει φορτωθεί ξανά το ίδιο αρχείο !!!
         If Complete And IsAdmin Then
-            ' The already-loaded lookup and the backup-and-delete both key on the selected file's
-            ' name, upper-cased and trimmed.
-            If CheckIfTheFileIsAlreadyLoaded(IO.Path.GetFileName(selectedFilePath).ToUpper.Trim) = True Then
+            ' The already-loaded lookup and the backup-and-delete both key on the reformatted file's
+            ' name, upper-cased and trimmed, as the rows store it.
+            If CheckIfTheFileIsAlreadyLoaded(FileNameForSearching) = True Then
                 MSG = "To αρχείο που έχετε επιλέξει '" & selectedFilePath & " έχει ήδη φορτωθεί στο σύστημα. " & vbNewLine & vbNewLine & "Για να το ξαναφορτώσετε το ίδιο αρχείο, πρέπει πρώτα να σβήσετε " &
                   "τις εγγραφές που υπάρχουν ήδη." & vbNewLine & vbNewLine & "Θελετε να διαγραφούν οι εγγραφές ώστε να φορτωθεί ξανά το αρχείο ? Παρακαλώ επιλέξτε 'YES'"
                 Answer = MsgBox(MSG, vbYesNo + vbCritical, "Επιλογή από τον χρήστη")
@@ -327,7 +326,7 @@ Public Class LoadNewDataForm
                 If Answer = vbYes Then
                     LoggingRepositoryObject.LogMessage(DateTime.Now, LoggingReferenceCode.LoadingNewMinistryData.ToString, "User Applied 'YES'")
                     ' Only the deleted-row count from the result is shown to the user.
-                    result = BackupAndDelete(IO.Path.GetFileName(selectedFilePath).ToUpper.Trim) 'Delete existing records of the file
+                    result = BackupAndDelete(FileNameForSearching) 'Delete existing records of the file
                     MSG = "Από τον πίνακα του συστήματος έχουν διαγραφεί (" & result.Item2.ToString & ") εγγραφές."
                     MsgBox(MSG, vbInformation, "Ενημέρωση")
                     LoggingRepositoryObject.LogMessage(DateTime.Now, LoggingReferenceCode.LoadingNewMinistryData.ToString, MSG)

@@ -54,7 +54,7 @@ Public Class ReformatInputFilesClass
 
                     If RawDataCSVAKFileDT IsNot Nothing AndAlso RawDataCSVAKFileDT.Rows.Count > 0 Then
 
-                        UpdateScreenLog("Το αρχείο περιέχει : " & (RawDataCSVAKFileDT.Rows.Count - 1).ToString, Color.Black)
+                        UpdateScreenLog("Το αρχείο περιέχει : " & RawDataCSVAKFileDT.Rows.Count.ToString, Color.Black)
 
                         UpdateScreenLog("Θα πραγματοποιηθεί φιλτράρισμα εγγραφών με κανόνα -->  ([New or Used Code] in ('Κ','Μ') AND [International Registration Date same as Registration Date] = '1')", Color.Black)
 
@@ -246,13 +246,12 @@ Public Class ReformatInputFilesClass
             LineData = String.Empty
             For Each DR As DataRow In InPutDataRow
 
-                For Each col As DataColumn In DR.Table.Columns
+                ' Each value goes under its own header column, in the header's order.
+                For Each Key As String In ReleationsOfDictionary.Keys
 
-                    If ReleationsOfDictionary.ContainsKey(col.ColumnName.Trim.ToString) Then
+                    If DR.Table.Columns.Contains(Key) Then LineData &= DR(Key).ToString
+                    LineData &= AKRegistrationSettingObject.MinistrySeparator.Trim.ToString
 
-                        LineData &= DR(col).ToString & AKRegistrationSettingObject.MinistrySeparator.Trim.ToString
-
-                    End If
                 Next
 
                 outputFileWriter.WriteLine(LineData.Remove(LineData.Length - 1))

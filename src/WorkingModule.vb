@@ -404,7 +404,7 @@ Public Module WorkingModule
                         adapter.Fill(table)
                         If table IsNot Nothing Then
                             If table.Rows.Count > 0 Then
-                                RetVal = Convert.ToInt32(table.Rows(0)("RecordCount"))
+                                RetVal = table.AsEnumerable().Sum(Function(r) Convert.ToInt32(r("RecordCount")))
                             End If
                         End If
                         SqlConnection.Close()

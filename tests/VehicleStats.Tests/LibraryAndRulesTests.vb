@@ -157,16 +157,30 @@ Public Class LibraryAndRulesTests
     End Sub
 
     <Fact>
-    Public Sub DeletionFormListsTheDatesOfAnImportedFile()
-        Forget("lib_del_0505.csv")
+    Public Sub DeletionFormListsTheDatesOfAnImportedFileAndDeletesIt()
+        For Each Name As String In {"lib_del_0505.csv", "lib_del_0506.csv", "lib_del_0508.csv"}
+            Forget(Name)
+        Next
         Dim FileName As String = ImportReformattedLines("lib_del_0505.csv",
             "1$E$04595$L31$LIBDEL$LIBDEL$2500$1117$1600$5$01$110$EURO6$1$5$20260505$1",
             "1$E$04595$L31$LIBDEL$LIBDEL$2500$1117$1600$5$01$110$EURO6$1$5$20260507$1")
-        Using Form As New DeleteMinistryFilesForm
+        ImportReformattedLines("lib_del_0506.csv", "1$E$04595$L31$LIBDEL$LIBDEL$2500$1117$1600$5$01$110$EURO6$1$5$20260506$1")
+        ImportReformattedLines("lib_del_0508.csv", "1$E$04595$L31$LIBDEL$LIBDEL$2500$1117$1600$5$01$110$EURO6$1$5$20260508$1")
+        Using Answers As New UserAnswers(), Form As New DeleteMinistryFilesForm
             Form.Show()
             Application.DoEvents()
             Assert.Equal({"2026-05-05", "2026-05-07"}, Form.GetLastColumnValues(FileName).OrderBy(Function(d) d))
+
+            ' The newest files come first: 0508, 0506, then 0505's two dates. With 0506 gone, 0508 and 0505 differ in colour.
+            Form.DeletedADV.Rows(1).Selected = True
+            Form.DeleteData.PerformClick()
+            Form.DeletedADV.Refresh()
+            Dim Colours = Form.DeletedADV.Rows.Cast(Of DataGridViewRow)().Take(3).Select(Function(r) r.DefaultCellStyle.BackColor).ToList()
+            Assert.Equal({"LIB_DEL_0508.CSV", "LIB_DEL_0505.CSV"}, {Form.DeletedADV.Rows(0).Cells(1).Value, Form.DeletedADV.Rows(1).Cells(1).Value})
+            Assert.NotEqual(Colours(0), Colours(1))
+            Assert.Equal(Colours(1), Colours(2))
         End Using
+        Assert.Empty(Query("SELECT * FROM DailyTax WHERE ImportedFromFile = @p0", "LIB_DEL_0506.CSV").Rows)
     End Sub
 End Class
 
