@@ -374,7 +374,6 @@ Public Class CreateRulesForm
     Private Sub ExitToolTipButton_Click(sender As Object, e As EventArgs) Handles ExitToolTipButton.Click
         ' The dictionary is public, so clearing it also empties it for the caller.
         CriteriaNamingsResultsDictionary.Clear()
-        Dispose()
         Close()
     End Sub
 

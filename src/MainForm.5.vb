@@ -241,9 +241,9 @@ Partial Public Class MainForm
             Exit Sub
         End Try
 
-        ' Flags user and fuel-rule changes and marks this column as changed. Nothing leaves the
-        ' car-rule flag as it was.
-        AlterUserSelectionsOnCellsDictionary(column, RowOfSelectedCell, True, Nothing, True, True)
+        ' Flags a user change and marks this column as changed. Nothing leaves the car-rule and
+        ' fuel-rule flags as they were.
+        AlterUserSelectionsOnCellsDictionary(column, RowOfSelectedCell, True, Nothing, Nothing, True)
 
         ' Only a Model change triggers the extra update.
         If column.Name.ToUpper = "MODEL" Then

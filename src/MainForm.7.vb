@@ -294,12 +294,14 @@ Partial Public Class MainForm
 
                 MessageBox.Show("Η ενημέρωση των εγγραφών στον AllRev ολοκληρώθηκε με επιτυχία.", "Επιτυχία", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
+            Else
+                UpdateAllRevFromDailyTaxData = False
             End If
 
         End If
 
-        ' The flag is still True here only when no row was rejected or the user chose OK, and no
-        ' insert failed.
+        ' The flag is still True here only when the user chose OK at each prompt and no insert
+        ' failed.
         If UpdateAllRevFromDailyTaxData Then
 
             UpdateStatusLabel(1, "Παραγωγή Report μεταβολών για τις εγγραφές που έγιναν εισαγωγή στον AllRev  ... παρακαλώ περιμένετε", Color.Azure)

@@ -39,8 +39,10 @@ Partial Public Class MainForm
                 ' Reading a field of a deleted row throws, so deleted and detached rows are
                 ' skipped.
                 If drState = DataRowState.Deleted OrElse drState = DataRowState.Detached Then Continue For
-                Dim hasKey = Not dr.IsNull("ID")
-                ' Rows with an ID get True and rows without one get DBNull, never False.
+                Dim code As String = dr("Κωδικός Οχήματος").ToString.Trim.ToUpper
+                Dim hasKey = Not dr.IsNull("ID") OrElse (CarRelationDictionary.ContainsKey(code) AndAlso Not CBool(CarRelationDictionary(code)(1)))
+                ' As the day's load counts them, rows with an ID or of a vehicle code that needs no
+                ' correlation get True and the others get DBNull, never False.
                 dr("NoCorrelationIsNeeded") = If(hasKey, True, DBNull.Value)
             Next
             Dim currencyManager As CurrencyManager = TryCast(BindingContext(bs), CurrencyManager)

@@ -6,6 +6,7 @@ Imports System.Data
 Imports System.Drawing
 Imports System.Globalization
 Imports System.Linq
+Imports System.Reflection
 Imports System.Windows.Forms
 
 Namespace Global.Zuby.ADGV
@@ -34,7 +35,7 @@ Namespace Global.Zuby.ADGV
         Private Const BlankText As String = "(Blanks)"
         Private ReadOnly _filters As New Dictionary(Of String, HashSet(Of String)) ' column -> values kept (Nothing = blank)
         Private _filterString As String = "", _sortString As String = "", _sortColumn As String, _sortDescending As Boolean
-        Private _enabled, _keepOpen, _bound As Boolean, _menuAt As Point
+        Private _enabled, _keepOpen, _bound, _rowHeaderClicked As Boolean, _menuAt As Point
         Private ReadOnly _menu As New ContextMenuStrip()
 
         Public Sub New()
@@ -182,6 +183,37 @@ Namespace Global.Zuby.ADGV
         Protected Overrides Sub OnDataBindingComplete(e As DataGridViewBindingCompleteEventArgs)
             MyBase.OnDataBindingComplete(e)
             _bound = True
+        End Sub
+
+        ' Where the toolkit raises no RowHeaderMouseClick for a click on a row header (Mono), it is raised here.
+        Protected Overrides Sub OnRowHeaderMouseClick(e As DataGridViewCellMouseEventArgs)
+            _rowHeaderClicked = True
+            MyBase.OnRowHeaderMouseClick(e)
+        End Sub
+
+        Protected Overrides Sub OnMouseClick(e As MouseEventArgs)
+            _rowHeaderClicked = False
+            MyBase.OnMouseClick(e)
+            Dim hit = HitTest(e.X, e.Y)
+            If Not _rowHeaderClicked AndAlso hit.Type = DataGridViewHitTestType.RowHeader Then OnRowHeaderMouseClick(New DataGridViewCellMouseEventArgs(-1, hit.RowIndex, e.X, e.Y, e))
+        End Sub
+
+        ' Where the toolkit keeps no dirty state for the current cell (Mono: IsCurrentCellDirty stays False and
+        ' CurrentCellDirtyStateChanged never comes), a check box click sets it and raises the event, as Windows does,
+        ' so a handler can commit the tick; then the cell is clean again, as Mono has it.
+        Public Overrides Sub NotifyCurrentCellDirty(dirty As Boolean)
+            MyBase.NotifyCurrentCellDirty(dirty)
+            Dim flag = GetType(DataGridView).GetField("isCurrentCellDirty", BindingFlags.Instance Or BindingFlags.NonPublic)
+            If flag Is Nothing OrElse CBool(flag.GetValue(Me)) = dirty Then Return
+            flag.SetValue(Me, dirty)
+            OnCurrentCellDirtyStateChanged(EventArgs.Empty)
+        End Sub
+
+        Protected Overrides Sub OnCellContentClick(e As DataGridViewCellEventArgs)
+            MyBase.OnCellContentClick(e)
+            If Not TypeOf CurrentCell Is DataGridViewCheckBoxCell OrElse IsCurrentCellDirty OrElse Equals(CurrentCell.EditedFormattedValue, CurrentCell.FormattedValue) Then Return
+            NotifyCurrentCellDirty(True)
+            NotifyCurrentCellDirty(False)
         End Sub
 
         Protected Overrides Sub OnCellPainting(e As DataGridViewCellPaintingEventArgs)

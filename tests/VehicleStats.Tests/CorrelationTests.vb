@@ -77,4 +77,56 @@ Public Class CorrelationTests
         Dim Linked As DataTable = Query("SELECT a.MAKE, a.MODEL, a.[4X4] FROM DailyTax d JOIN Allrev a ON a.ID = d.IDFromAllRev WHERE d.ImportedFromFile = @p0", FileName)
         Assert.Equal("SEAT IBIZA MAR26", String.Join(" ", Linked.Rows(0).ItemArray))
     End Sub
+
+    ''' <summary>Clicks on the grid as the toolkit delivers them: a row header opens its rule's prompt, each tick counts at once, Refresh keeps a motorcycle settled, and Cancel at the transfer leaves AllRev and the report alone.</summary>
+    <Fact>
+    Public Sub GridClicksReachTheRowHeaderAndTheTicksAndCancelStopsTheTransfer()
+        Dim Day As New Date(2026, 3, 11)
+        Query("DELETE FROM DailyTax WHERE ImportedFromFile = @p0", "CLICK_V2_0311.CSV")
+        Dim FileName As String = ImportReformattedLines("click_v2_0311.csv",
+            "4$E$04533$T80$CUPRA$BORN$2770$1498$2200$5$01$120$EURO6$2$5$20260311$1",
+            "4$E$04533$T81$CUPRA$FORMENTOR$2680$1498$1900$5$01$140$EURO6$2$5$20260311$1",
+            "4$K$04534$T82$HONDA$CBR$1400$650$400$2$01$90$EURO5$2$0$20260311$1")
+        Dim Started As Date = Date.Now.AddSeconds(-1)
+        Using Answers As New UserAnswers() With {.Cancel = True}, Form As New MainForm
+            Form.Show()
+            Application.DoEvents()
+            CallPrivate(CType(GetPrivate(Form, "CalendarDailyTax"), MonthCalendar), "OnDateSelected", New DateRangeEventArgs(Day, Day))
+            Application.DoEvents()
+            Dim Grid As DataGridView = Form.NewDataAVGView
+            CType(GetPrivateField(Form, "ViewRecordsNeededForCorrelationsCHK"), CheckBox).Checked = False ' all rows shown
+            Assert.Equal(1, CInt(CType(Row(Grid, "HONDA").DataBoundItem, DataRowView)("NoCorrelationIsNeeded")))
+            CallPrivate(Form, "ToolStripRefresh_Click", Form, EventArgs.Empty)
+            Assert.Equal(1, CInt(CType(Row(Grid, "HONDA").DataBoundItem, DataRowView)("NoCorrelationIsNeeded")))
+
+            ClickCell(Grid, -1, Row(Grid, "CUPRA").Index)
+            Assert.Equal(1, Answers.Answered) ' not every field is accepted yet: the offer to see which is declined
+            For Each Cupra As DataGridViewRow In Grid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) r.Cells("OriginalMake").Value.ToString() = "CUPRA").ToList()
+                ClickCell(Grid, Grid.Columns("Selected").Index, Cupra.Index)
+            Next
+            Assert.Contains("επιλεγεί 2 εγγραφές", Form.StatusLabel.Text)
+            Assert.Equal(2, Grid.Rows.Cast(Of DataGridViewRow)().Count(Function(r) CBool(CType(r.DataBoundItem, DataRowView).Row("Selected", DataRowVersion.Current)))) ' committed to the table
+
+            CallPrivate(Form, "ToolStripUpdateAllRev_Click", Form, EventArgs.Empty)
+            Assert.Equal(2, Answers.Answered)
+            Assert.DoesNotContain("Report", Form.StatusSQLLabel.Text)
+        End Using
+        Assert.Empty(Query("SELECT * FROM DailyTax WHERE ImportedFromFile = @p0 AND IDFromAllRev IS NOT NULL", FileName).Rows)
+        Assert.Contains("προσθήκη 2 εγγραφών", CStr(Query("SELECT LoggingText FROM LoggingCommandsAndActions WHERE LoggingReferenceCode = @p0 AND LoggingDate >= @p1",
+                                                          "UpdatingAllRevDataFromTaxData", Started).Rows(0)(0)))
+    End Sub
+
+    ''' <summary>The rules form opened from the utilities screen closes with its Exit and gives its owner back.</summary>
+    <Fact>
+    Public Sub RulesFormExitGivesItsOwnerBack()
+        Using Form As New UtilitiesForm, Closer As New Timer With {.Interval = 200}
+            AddHandler Closer.Tick, Sub() Application.OpenForms.OfType(Of CreateRulesForm)().FirstOrDefault()?.ExitToolTipButton.PerformClick()
+            Form.Show()
+            Closer.Start()
+            CallPrivate(Form, "ButtonCreateRules_Click", Form.ButtonCreateRules, EventArgs.Empty)
+            Closer.Stop()
+            Assert.Empty(Application.OpenForms.OfType(Of CreateRulesForm)())
+            Assert.True(Form.Enabled)
+        End Using
+    End Sub
 End Class

@@ -152,6 +152,8 @@ Public Class LibraryAndRulesTests
                 CallPrivate(Selection, "UserSeekDataCombo_KeyDown", Selection.UserSeekDataCombo, New KeyEventArgs(Keys.Enter))
                 CallPrivate(Selection, "ButtonSelect_Click", Selection.ButtonSelect, EventArgs.Empty)
                 Assert.Equal("LIBSEL MODEL", Row.Cells("Model").Value)
+                Dim Picked As CarRulesClass = Form.UserSelectionsOnCellsDictionary(CInt(Row.Cells("UniqueID").Value))
+                Assert.Equal({True, False}, {Picked.AlteredByUser, Picked.AlteredByFuelRules}) ' a user's pick, not a fuel rule's
             End Using
         End Using
     End Sub
