@@ -162,13 +162,9 @@ Partial Public Class SegmentPopupForm : Inherits Form
                                          Dim encoded As String = Uri.EscapeDataString(searchText)
                                          Dim googleUrl As String = "https://www.google.com/search?q=" & encoded
 
-                                         Dim psi As New ProcessStartInfo() With {
-                                        .FileName = googleUrl,
-                                        .UseShellExecute = True
-                                    }
-                                         ' UseShellExecute lets the shell open the URL in the
-                                         ' default browser.
-                                         Process.Start(psi)
+                                         ' Opens the URL in the default browser, or shows it
+                                         ' where no browser starts.
+                                         AzureSqlAccess.OpenUrl(googleUrl)
                                          Me.Close()
                                      End Sub
 

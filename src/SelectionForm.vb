@@ -346,12 +346,8 @@ Public Class SelectionForm
         Dim encodedSearch As String = Uri.EscapeDataString(Selectedvaluetopass)
         Dim fullUrl As String = "https://www.google.com/search?q=" & encodedSearch
 
-        ' UseShellExecute lets the shell open the URL in the default browser.
-        Dim psi As New ProcessStartInfo() With {
-             .FileName = fullUrl,
-             .UseShellExecute = True
-            }
-        System.Diagnostics.Process.Start(psi)
+        ' Opens the URL in the default browser, or shows it where no browser starts.
+        AzureSqlAccess.OpenUrl(fullUrl)
 
     End Sub
 

@@ -1491,10 +1491,6 @@ Public Module WorkingModule
         Return RetVal
     End Function
     ''' <summary>
-    ''' Returns an empty string on any failure, including no reply within 5 seconds; callers treat
-    ''' empty as unknown.
-    ''' </summary>
-    ''' <summary>
     ''' Opens a written file or folder with the program the system has for it; where there is none, the file stays written.
     ''' </summary>
     Public Sub OpenWithShell(Target As String)
@@ -1503,6 +1499,10 @@ Public Module WorkingModule
         Catch ex As Exception
         End Try
     End Sub
+    ''' <summary>
+    ''' Returns an empty string on any failure, including no reply within 5 seconds; callers treat
+    ''' empty as unknown.
+    ''' </summary>
     Public Async Function GetPublicIpAsync() As Task(Of String)
         Try
             Using client As New HttpClient()

@@ -975,7 +975,8 @@ BEGIN
 END;
 GO
 
--- Passenger-car Allrev vehicles registered in the date range against SegmentTable (match on make, and make+range).
+-- Passenger-car Allrev vehicles registered in the date range against SegmentTable: the Segment columns from the
+-- make+range match (ShouldBeFixed when there is none), ISSUEINMAKE when not even the make matches.
 CREATE OR ALTER PROCEDURE dbo.RetrieveSegmentationStatusSP
     @DateStartImported datetime,
     @DateEndImported datetime
@@ -990,7 +991,7 @@ BEGIN
       AND d.[Ημερομηνία Ταξινόμησης] <= CAST(@DateEndImported AS date);
 
     SELECT a.ID, a.MAKE AS Make, a.MODEL AS Model, a.[RANGE] AS [Range],
-           sm.Make AS [Segment Make], sr.[Range] AS [Segment Range], sr.Segment,
+           sr.Make AS [Segment Make], sr.[Range] AS [Segment Range], sr.Segment,
            CASE WHEN sr.[Range] IS NULL THEN 1 ELSE 0 END AS ShouldBeFixed,
            CASE WHEN sm.Make IS NULL THEN 1 ELSE 0 END AS ISSUEINMAKE,
            0 AS FIXEDMAKE,

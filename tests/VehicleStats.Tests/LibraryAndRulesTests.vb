@@ -93,6 +93,15 @@ Public Class LibraryAndRulesTests
             Assert.Equal({1, 1}, {CInt(RowOf(MakeWrong).Cells("ShouldBeFixed").Value), CInt(RowOf(MakeWrong).Cells("ISSUEINMAKE").Value)})
             Assert.Equal({1, 0}, {CInt(RowOf(RangeWrong).Cells("ShouldBeFixed").Value), CInt(RowOf(RangeWrong).Cells("ISSUEINMAKE").Value)})
             Assert.Equal("http://127.0.0.1:16004/?Coox=M1&COER=4592&Coty=L27", CType(CallPrivate(Form, "CreateURLFromCellClickForSegment", RowOf(MakeWrong)), Tuple(Of String, String)).Item1)
+            Assert.StartsWith("Στο πίνακα υπάρχουν (2) εγγραφές Segments", Form.LabelInfo.Text) ' both rows are cyan
+
+            ' The popup's web search shows its address where no browser starts, and the program goes on.
+            CallPrivate(Form, "SegmentationDGV_CellClick", Grid, New DataGridViewCellEventArgs(Grid.Columns("Range").Index, RowOf(RangeWrong).Index))
+            Application.DoEvents()
+            Using Answers As New UserAnswers()
+                CallPrivate(GetPrivateField(Application.OpenForms.OfType(Of SegmentPopupForm)().Single(), "ActionIcon"), "OnClick", EventArgs.Empty)
+                Assert.Empty(Application.OpenForms.OfType(Of SegmentPopupForm)())
+            End Using
 
             Dim Pick = Sub(ID As Integer, Column As String, Value As String)
                            CallPrivate(Form, "SegmentationDGV_CellClick", Grid, New DataGridViewCellEventArgs(Grid.Columns(Column).Index, RowOf(ID).Index))
@@ -138,6 +147,9 @@ Public Class LibraryAndRulesTests
                 CallPrivate(Selection, "SelectionDataGridView_CellClick", Selection.SelectionDataGridView, New DataGridViewCellEventArgs(Candidate.Cells("RANGE").ColumnIndex, Candidate.Index))
                 Assert.Equal("LIBSEL SPORT", Row.Cells("Range").Value)
                 Assert.Equal("LIBSEL", Row.Cells("Make").Value)
+                Using Answers As New UserAnswers() ' the web search, where no browser starts
+                    CallPrivate(Selection, "WebSearchButton_MouseDown", Selection.WebSearchButton, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0))
+                End Using
 
                 ' A value that is not offered is typed, confirmed with Enter and selected.
                 Selection.UserSeekDataCombo.Text = "LIBSEL NEW"
