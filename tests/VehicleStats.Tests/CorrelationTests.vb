@@ -87,7 +87,6 @@ Public Class CorrelationTests
             "4$E$04533$T80$CUPRA$BORN$2770$1498$2200$5$01$120$EURO6$2$5$20260311$1",
             "4$E$04533$T81$CUPRA$FORMENTOR$2680$1498$1900$5$01$140$EURO6$2$5$20260311$1",
             "4$K$04534$T82$HONDA$CBR$1400$650$400$2$01$90$EURO5$2$0$20260311$1")
-        Dim Started As Date = Date.Now.AddSeconds(-1)
         Using Answers As New UserAnswers() With {.Cancel = True}, Form As New MainForm
             Form.Show()
             Application.DoEvents()
@@ -112,8 +111,8 @@ Public Class CorrelationTests
             Assert.DoesNotContain("Report", Form.StatusSQLLabel.Text)
         End Using
         Assert.Empty(Query("SELECT * FROM DailyTax WHERE ImportedFromFile = @p0 AND IDFromAllRev IS NOT NULL", FileName).Rows)
-        Assert.Contains("προσθήκη 2 εγγραφών", CStr(Query("SELECT LoggingText FROM LoggingCommandsAndActions WHERE LoggingReferenceCode = @p0 AND LoggingDate >= @p1",
-                                                          "UpdatingAllRevDataFromTaxData", Started).Rows(0)(0)))
+        Assert.Contains("προσθήκη 2 εγγραφών", CStr(Query("SELECT TOP 1 LoggingText FROM LoggingCommandsAndActions WHERE LoggingReferenceCode = @p0 ORDER BY ID DESC",
+                                                          "UpdatingAllRevDataFromTaxData").Rows(0)(0)))
     End Sub
 
     ''' <summary>The rules form opened from the utilities screen closes with its Exit and gives its owner back.</summary>
