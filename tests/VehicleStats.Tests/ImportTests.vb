@@ -80,7 +80,8 @@ Public Class ImportTests
         File.WriteAllLines(Path.Combine(Folder, "imp_0901.txt"), Lines, Greek)
         File.WriteAllLines(Path.Combine(Folder, "imp_v2_0901.txt"), Lines, Greek)
         Query("DELETE FROM DailyTax WHERE ImportedFromFile IN (@p0, @p1)", "IMP_V2_0901.CSV", "IMP_V2_OTHER.CSV")
-        ImportReformattedLines("imp_v2_other.csv", $"1$E$04512$T01$FORD$PUMA$2550$999$1565$5$01$120$EURO6$1$5${Tuesday:yyyyMMdd}$1")
+        ' Twenty rows of another file on that date; they also make the backup taken before a deletion big enough to be trusted (2 KB).
+        ImportReformattedLines("imp_v2_other.csv", Enumerable.Repeat($"1$E$04512$T01$FORD$PUMA$2550$999$1565$5$01$120$EURO6$1$5${Tuesday:yyyyMMdd}$1", 20).ToArray())
         Dim Started As Date = Date.Now.AddSeconds(-1)
         WorkingModule.IsAdmin = True
         Dim Form As LoadNewDataForm = VehicleStats.My.MyProject.Forms.LoadNewDataForm
@@ -100,7 +101,7 @@ Public Class ImportTests
         Assert.Equal(3, Query("SELECT * FROM DailyTax WHERE ImportedFromFile = @p0", "IMP_V2_0901.CSV").Rows.Count)
         Dim Logged As String() = Query("SELECT LoggingText FROM LoggingCommandsAndActions WHERE LoggingReferenceCode = @p0 AND LoggingDate >= @p1", "LoadingNewMinistryData", Started).
             Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))).ToArray()
-        Assert.Contains(Logged, Function(t) t.Contains("αντιστοιχούν (4)"))
+        Assert.Contains(Logged, Function(t) t.Contains("αντιστοιχούν (23)"))
         Assert.Contains(Logged, Function(t) t.Contains("έχει ήδη φορτωθεί"))
     End Sub
 End Class
