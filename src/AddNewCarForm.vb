@@ -107,6 +107,7 @@ Public Class AddNewCarForm
         ImportData.Enabled = False
 
         MonthCalendar1.SetDate(Date.Today)
+        hmerominiataxinomisis.Text = MonthCalendar1.SelectionStart.ToString("yyyy-MM-dd")
         LabelMeiktobaros.BackColor = Control.DefaultBackColor
         LabelArithmosEpibaton.BackColor = Control.DefaultBackColor
         EkpompiKausaeriwn.BackColor = Control.DefaultBackColor
@@ -184,6 +185,13 @@ Public Class AddNewCarForm
                     CO2.Clear()
                     EkpompiKausaeriwn.BackColor = Control.DefaultBackColor
                 End If
+            Else
+                Meiktobaros.Clear()
+                LabelMeiktobaros.BackColor = Control.DefaultBackColor
+                ArithmosEpibaton.Clear()
+                LabelArithmosEpibaton.BackColor = Control.DefaultBackColor
+                CO2.Clear()
+                EkpompiKausaeriwn.BackColor = Control.DefaultBackColor
             End If 'if tenderrules<>nothing
 
             _SuspendHandlers = False
@@ -254,10 +262,10 @@ Public Class AddNewCarForm
     End Sub
     Private Sub HandleModelChanged(ByVal AlterFocus As Boolean)
         If _SuspendHandlers Then Exit Sub
-        If makecmb.SelectedIndex > -1 Or modelcmb.SelectedIndex >= -1 Then
+        If makecmb.SelectedIndex > -1 Or modelcmb.SelectedIndex > -1 Then
             rangecmb.Enabled = Me.Enabled
             rangecmb.DropDownStyle = ComboBoxStyle.DropDownList
-            Dim DistinctData As String = "SELECT DISTINCT RANGE FROM [Allrev] WHERE [TYPE FOR REPORTING]='" & SqlText(KodikosOximatosCMB.SelectedValue) & "' AND MAKE ='" & SqlText(makecmb.SelectedValue) & "' or MODEL ='" & SqlText(modelcmb.SelectedValue) & "' ORDER BY RANGE"
+            Dim DistinctData As String = "SELECT DISTINCT RANGE FROM [Allrev] WHERE [TYPE FOR REPORTING]='" & SqlText(KodikosOximatosCMB.SelectedValue) & "' AND (MAKE ='" & SqlText(makecmb.SelectedValue) & "' OR MODEL ='" & SqlText(modelcmb.SelectedValue) & "') ORDER BY RANGE"
 
             rangecmb.DataSource = GetDataTableBySendingACommand(DistinctData, ErrorLog)
             rangecmb.DisplayMember = "RANGE"
@@ -522,6 +530,8 @@ Public Class AddNewCarForm
                 ' deactivated.
                 LoadTenderTableIntoGrid(My.Settings.VehicleStatsConnectionString)
             End If
+            AddHandler TenderDGV.SelectionChanged, AddressOf TenderDGV_SelectionChanged
+            TenderDGV_SelectionChanged(TenderDGV, EventArgs.Empty)
         End If
 
     End Sub
