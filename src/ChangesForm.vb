@@ -257,7 +257,7 @@ Public Class ChangesForm
                                                   ClosedXML.Excel.XLBorderStyleValues.Thin
                 worksheet.Cell(StartRow + 2, 2).Value = "Εγγραφές που είτε από τον χρήστη είτε αυτόματα έγιναν αλλαγές."
 
-                worksheet.Cell(StartRow + 3, 1).Style.Fill.BackgroundColor = ClosedXML.Excel.XLColor.Green
+                worksheet.Cell(StartRow + 3, 1).Style.Fill.BackgroundColor = ClosedXML.Excel.XLColor.LightGreen
                 worksheet.Cell(StartRow + 3, 1).Style.Border.OutsideBorder =
                                                   ClosedXML.Excel.XLBorderStyleValues.Thin
                 worksheet.Cell(StartRow + 3, 2).Value = "Εγγραφές που η αρχική εγγραφή είναι διαφορετική από την τελική."
