@@ -1,3 +1,4 @@
+Imports System.Collections.Generic
 Imports System.Data.SqlClient
 Imports System.Reflection
 Imports System.Windows.Forms.DataVisualization.Charting
@@ -66,6 +67,7 @@ Public Class CheckNewRulesForm
 
     Private Sub FixSpaces_Click(sender As Object, e As EventArgs) Handles FixSpaces.Click
         Dim lSuccess As Boolean = False
+        Dim updatedRows As New List(Of DataGridViewRow)
 
         Using conn As New SqlConnection(My.Settings.VehicleStatsConnectionString)
             conn.Open()
@@ -106,12 +108,15 @@ Public Class CheckNewRulesForm
                     End Using
 
                     lSuccess = True
-                    row.DefaultCellStyle.BackColor = Color.LightGreen
+                    updatedRows.Add(row)
                 Next
 
                 ' Commit happens only after every row has been updated; an exception on any row
                 ' skips it.
                 transaction.Commit()
+                For Each doneRow As DataGridViewRow In updatedRows
+                    doneRow.DefaultCellStyle.BackColor = Color.LightGreen
+                Next
                 lSuccess = True
             Catch ex As Exception
                 ' A failing rollback is swallowed so the failure status below is still shown.
