@@ -246,7 +246,7 @@ Public Class CreateRulesForm
             cmbCriteriaB.DisplayMember = "CriteriaSelection"
             cmbCriteriaB.ValueMember = "ID"
             cmbCriteriaB.AutoSize = True
-            cmbCriteriaB.SelectedItem = -1
+            cmbCriteriaB.SelectedIndex = -1
             ' Clearing B's result forces B to be picked again when B is in use, because
             ' ValidateCombos fails on an empty B result.
             CriteriaBTextBoxResults.Text = ""
@@ -695,14 +695,14 @@ Public Class CreateRulesForm
 
         NewRule.ACriteriaWebSeakString = cmbCriteriaA.Text
         NewRule.ACriteriaWebRetrieveString = CriteriaATextBoxResults.Text
-        NewRule.ACriteriaAnyRetrieveContent = cmbCriteriaMatchA.SelectedIndex
+        NewRule.ACriteriaAnyRetrieveContent = cmbCriteriaMatchA.SelectedValue
 
         ' With B unused, empty strings and Nothing are passed, and InsertNewRules sends them as
         ' DBNull.
         If CheckBoxUseOfB.Checked = False Then
             NewRule.BCriteriaWebSeakString = cmbCriteriaB.Text
             NewRule.BCriteriaWebRetrieveString = CriteriaBTextBoxResults.Text
-            NewRule.BCriteriaAnyRetrieveContent = cmbCriteriaMatchB.SelectedIndex
+            NewRule.BCriteriaAnyRetrieveContent = cmbCriteriaMatchB.SelectedValue
         Else
             NewRule.BCriteriaWebSeakString = ""
             NewRule.BCriteriaWebRetrieveString = ""

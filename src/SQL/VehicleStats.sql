@@ -235,7 +235,7 @@ CREATE TABLE dbo.CarRulesCriteriaNamings (
     Available bit NOT NULL
 );
 
--- CarCodeCriteria is the position of the row in the list CreateRulesForm shows (0, 1, 2).
+-- CarCodeCriteria is the code CreateRulesForm stores for the criterion picked in its list (0, 1, 2).
 CREATE TABLE dbo.CarRulesCriteriaCodes (
     CarCodeCriteria tinyint NOT NULL CONSTRAINT PK_CarRulesCriteriaCodes PRIMARY KEY,
     SearchingDefinition nvarchar(100) NOT NULL,
