@@ -61,7 +61,7 @@ Public Class IntroForm
                 WorkingModule.IsAdmin = WorkingModule.AdminRightsDT.AsEnumerable().Any(Function(row) row.Field(Of String)("PCName").ToString.Trim().ToUpper().ToString.Trim() = Env.ToUpper().ToString.Trim())
                 VerNumber.ForeColor = If(WorkingModule.IsAdmin, Color.Green, Color.Black)
             End If
-        Else
+        ElseIf WorkingModule.CheckSQLConnection(My.Settings.VehicleStatsConnectionString) Then
             bShowAdmin = False
             CanContinue = True
             WorkingModule.IsAdmin = True
@@ -98,7 +98,7 @@ Public Class IntroForm
 
         Application.DoEvents()
         Me.Refresh()
-        Task.Delay(500)
+        Task.Delay(500).Wait()
     End Sub
 
     Private Async Sub IntroForm_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
@@ -110,7 +110,7 @@ Public Class IntroForm
             IP.Text = "N/A"
         End If
 
-        LoggingRepositoryObject.LogMessage(Date.Now, WorkingModule.LoggingReferenceCode.IntroApplicationLoadedForm.ToString, "Φορτώθηκε η Intro Form και έχει γραφτεί η IP.")
+        LoggingRepositoryObject?.LogMessage(Date.Now, WorkingModule.LoggingReferenceCode.IntroApplicationLoadedForm.ToString, "Φορτώθηκε η Intro Form και έχει γραφτεί η IP.")
     End Sub
 
     Private Sub ExecuteIntroShownTasks()
