@@ -7,10 +7,11 @@ Public Class LegendForm
 
         ' Puts the right edge flush with the working area, which excludes the taskbar.
         Me.Left = workingRectangle.Right - Me.Width
-        ' Centres the form vertically in the working area, then lifts it 90 pixels. Integer
+        ' Centres the form vertically in the working area, then lifts it 90 pixels, but never
+        ' above the top of the working area. Integer
         ' division keeps the result whole: a 1040 high area and a 670 high form give (1040 - 670)
         ' \ 2 - 90 = 95.
-        Me.Top = (workingRectangle.Height - Me.Height) \ 2 - 90
+        Me.Top = Math.Max(workingRectangle.Top, (workingRectangle.Height - Me.Height) \ 2 - 90)
 
 
         Label1.Text = ""
