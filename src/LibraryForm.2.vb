@@ -90,6 +90,8 @@ Public Class LibraryForm
         ' the picker closes it itself.
         drop = New ToolStripDropDown With {.AutoClose = False}
         drop.Items.Add(host)
+        AddHandler Me.FormClosed, Sub() drop.Close()
+        AddHandler Me.Disposed, Sub() drop.Dispose()
     End Sub
     Private Sub ShowMonthDropDown(sender As Object, e As EventArgs)
         ' Bounds are relative to the tool strip, so the drop-down opens just below the button,
