@@ -32,6 +32,7 @@ Public Class LibraryForm
         ' LoadComboBoxesForFiltering clears the flag when it finishes.
         _SuspendHandlers = True
         MainDataGridView.DataSource = Nothing
+        UpdateStatusLabel(2, "", Color.Transparent)
         dtAll = LoadADVAllRev()
         ButtonLock.Enabled = False
 
@@ -46,7 +47,6 @@ Public Class LibraryForm
             UpdateStatusLabel(2, "⚠ Αδυναμία λήψης στοιχείων από τον πίνακα Allrev Table !", Color.LightCoral)
         End If
         UpdateStatusLabel(1, "", Color.Transparent)
-        UpdateStatusLabel(2, "", Color.Transparent)
         Application.DoEvents()
 
         ' The month picker is built and the Click handler attached only for admins. For other
@@ -156,7 +156,7 @@ Public Class LibraryForm
     ''' </summary>
     Private Sub HandleModelChanged(AlterFocus As Boolean)
         If _SuspendHandlers Then Return
-        If makecmb.SelectedIndex > -1 Or modelcmb.SelectedIndex >= -1 Then
+        If makecmb.SelectedIndex > -1 Or modelcmb.SelectedIndex > -1 Then
             rangecmb.Enabled = Me.Enabled
             rangecmb.DropDownStyle = ComboBoxStyle.DropDownList
             rangecmb.DataSource = GetDataTableBySendingACommand("SELECT DISTINCT RANGE FROM [Allrev] WHERE MAKE ='" + EscapeQuotes(makecmb.SelectedValue) + "' or MODEL ='" + EscapeQuotes(modelcmb.SelectedValue) + "' ORDER BY RANGE", ErrorLog)
@@ -528,7 +528,11 @@ Public Class LibraryForm
             If MainDataGridView.Columns.Contains("RANGE") Then MainDataGridView.Columns("RANGE").DefaultCellStyle.BackColor = Color.White
             ButtonLock.Text = "Επεξεργασία"
             LockItems(False)
-            UpdateStatusLabel(1, "✔ Οι αλλαγές αποθηκεύτηκαν και εφαρμόστηκε ξανά το φίλτρο.", Color.LightGreen)
+            If SavedAllOK Then
+                UpdateStatusLabel(1, "✔ Οι αλλαγές αποθηκεύτηκαν και εφαρμόστηκε ξανά το φίλτρο.", Color.LightGreen)
+            Else
+                UpdateStatusLabel(1, "⚠ Οι αλλαγές δεν αποθηκεύτηκαν. Εφαρμόστηκε ξανά το φίλτρο.", Color.LightCoral)
+            End If
         End If
 
     End Sub
