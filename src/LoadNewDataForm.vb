@@ -141,6 +141,10 @@ Public Class LoadNewDataForm
 
         'Get Unique Dates from File. 
         Dim results As List(Of DateStateSummaryClass) = GetUniqueDatesOnFileAndProvideIfDataBeforeCurrentMonthOrYearShouldBeDeleted(tmpDailyTaxDT)
+        If results Is Nothing Then
+            UpdateScreenLog("Η διαδικασία ήταν ανεπιτυχής ! ! !", Color.Red)
+            Exit Sub
+        End If
         Dim PrevYearOrUnknownDateList As New List(Of DateTime)
         Dim DateListForUserCheck As New List(Of DateTime)
 
@@ -330,7 +334,7 @@ Public Class LoadNewDataForm
                     MSG = "Από τον πίνακα του συστήματος έχουν διαγραφεί (" & result.Item2.ToString & ") εγγραφές."
                     MsgBox(MSG, vbInformation, "Ενημέρωση")
                     LoggingRepositoryObject.LogMessage(DateTime.Now, LoggingReferenceCode.LoadingNewMinistryData.ToString, MSG)
-                    Complete = True
+                    Complete = result.Item1
                 Else
                     Complete = False
                 End If
