@@ -124,6 +124,7 @@ Partial Public Class MainForm
                 End If
             End If
         End If
+        Cursor = SavedCursor
     End Sub
 
     ''' <summary>
