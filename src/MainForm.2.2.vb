@@ -277,6 +277,7 @@ Partial Public Class MainForm
                 DoesTheRuleCodeIsBeenExecuted = True
                 DoesTheRuleCodeIsBeenExecutedEventSub(DoesTheRuleCodeIsBeenExecuted)
             Catch ex As Exception
+                UpdateStatusLabel(1, "", Control.DefaultBackColor)
                 DoesTheRuleCodeIsBeenExecuted = False
                 DoesTheRuleCodeIsBeenExecutedEventSub(DoesTheRuleCodeIsBeenExecuted)
                 UpdateStatusLabel(2, "✅ Διαδικασία εύρεσης συσχετίσεων απέτυχε λόγω προβλήματος : " & ex.Message, Color.IndianRed)
