@@ -202,7 +202,7 @@ Partial Public Class MainForm
                             End If
                             If element.Value.ImportedFuelCode.ToUpper() = FuelCodeImported AndAlso Mid(row.Cells("WebCategoryCharging").Value.ToString(), 1, element.Value.HowManyCharactersFromImportedCategoryCharging).ToLower().Trim() <> element.Value.SeekingStringFromWebCategoryOfCharging.ToLower().Trim() Then
 
-                                Dim canchange = FuelRulesDictionary.Values.Any(Function(s As FuelChargingInfoClass) s.ImportedFuelCode = FuelCodeImported AndAlso Mid(row.Cells("WebCategoryCharging").Value.ToString(), 1, element.Value.HowManyCharactersFromImportedCategoryCharging).ToLower().Trim() = element.Value.SeekingStringFromWebCategoryOfCharging.ToLower().Trim())
+                                Dim canchange = FuelRulesDictionary.Values.Any(Function(s As FuelChargingInfoClass) s.ImportedFuelCode = FuelCodeImported AndAlso Mid(row.Cells("WebCategoryCharging").Value.ToString(), 1, s.HowManyCharactersFromImportedCategoryCharging).ToLower().Trim() = s.SeekingStringFromWebCategoryOfCharging.ToLower().Trim())
                                 row.Cells("CanFuelBeAltered").Value = Not canchange
                             End If
                         End If
