@@ -47,6 +47,7 @@ Partial Public Class MainForm
         OriginalMake = row.Cells("OriginalMake").Value?.ToString.Trim
         Model = row.Cells("Model").Value?.ToString.Trim
         OriginalModel = row.Cells("OriginalModel").Value?.ToString.Trim
+        Dim ModelBeforeKw As String = If(String.IsNullOrEmpty(OriginalModel), Model, OriginalModel)
         Range = row.Cells("Range").Value?.ToString.Trim
         OriginalRange = row.Cells("OriginalRange").Value?.ToString.Trim
         OriginalΚωδικόςΟχήματος = row.Cells("OriginalΚωδικόςΟχήματος").Value?.ToString.Trim
@@ -70,7 +71,7 @@ Partial Public Class MainForm
         End If
 
         '############ checking if the car code exists in our database yme calculations
-        If KodikosOxhmatos.Trim.Length >= 2 AndAlso Not CarRelationDictionary.ContainsKey(KodikosOxhmatos.Trim.ToUpper) Then
+        If KodikosOxhmatos.Trim.Length >= 1 AndAlso Not CarRelationDictionary.ContainsKey(KodikosOxhmatos.Trim.ToUpper) Then
             ErrorLogging += String.Format("Η εγγραφή στην γραμμή {0} δεν έχει καταχωρημένο κωδικό οχήματος.{1}", row.Index, vbNewLine)
             row.Cells("GeneralIssues").Value = GeneralError.MissingFromReferencesTable
             row.Cells("IssuesInformation").Value &= String.Format("Δεν υπάρχει καταχώρηση για τον κωδικό οχήματος >{0}< στο πίνακα CarCodes.{1}", KodikosOxhmatos, vbNewLine)
@@ -105,8 +106,8 @@ Partial Public Class MainForm
                 row.Cells("GeneralIssues").Value = GeneralError.AlteringMakeModelRange
                 row.Cells("Make").Value = ResultGetAnyRelatedCarRule.Item2
                 row.Cells("Model").Value = ResultGetAnyRelatedCarRule.Item3
+                ModelBeforeKw = ResultGetAnyRelatedCarRule.Item3
                 row.Cells("Range").Value = ResultGetAnyRelatedCarRule.Item4
-                row.Cells("IssuesInformation").Value &= "Άλλαξε ο κατασκευαστής,μοντέλο,Range βάση των κανόνων." + vbNewLine
 
                 row.Cells("Make").Style.BackColor = Color.White
                 row.Cells("Model").Style.BackColor = Color.White
@@ -248,7 +249,7 @@ Partial Public Class MainForm
                                                                                                                                            End Function)
                     If HasKwCategory And datavalue <> -1 Then
                         AlterUserSelectionsOnCellsDictionary(row.DataGridView.Columns("Κωδικός Καυσίμου"), RowData, Nothing, True, True)
-                        ExecuteUpdateOnkWat(row, KodikosOxhmatos, ResultCreateURLFromCellClick, row.Cells("Model").Value.ToString, "", ErrorLogging, False, True)
+                        ExecuteUpdateOnkWat(row, KodikosOxhmatos, ResultCreateURLFromCellClick, ModelBeforeKw, "", ErrorLogging, False, True)
                     End If
                 End If
 
@@ -320,7 +321,7 @@ Partial Public Class MainForm
                                     ' MsgBox returns a MsgBoxResult. Its OK and Cancel values
                                     ' equal the DialogResult ones, which is what makes the
                                     ' comparisons below work.
-                                    UserDialogResult = MsgBox(picText, MsgBoxStyle.Critical + MsgBoxStyle.OkCancel + vbQuestion, "Επιλογή από τον χρήστη")
+                                    UserDialogResult = MsgBox(picText, MsgBoxStyle.OkCancel + vbQuestion, "Επιλογή από τον χρήστη")
 
                                     If UserDialogResult = DialogResult.OK Then
                                         IsCustomerOk = True
