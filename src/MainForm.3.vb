@@ -2,9 +2,9 @@ Partial Public Class MainForm
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Returns (success, make, model, range, rule ID, message). With no rows, an exception, or a
-    ''' single matching ID holding several entries, the defaults remain: True with empty fields and
-    ''' ID 0.
+    ''' Returns (success, make, model, range, rule ID, message). With no rows, or a single matching
+    ''' ID holding several entries, the defaults remain: True with empty fields and ID 0. An
+    ''' exception gives False with empty fields, ID -1 and the error message.
     ''' </summary>
     Private Function GetAnyRelatedCarRule(InitialMake As String, InitialModel As String, InitialCarCode As String, URL As String) As Tuple(Of Boolean, String, String, String, Integer, String)
         Dim ReturningResult As Tuple(Of Boolean, String, String, String, Integer, String) = New Tuple(Of Boolean, String, String, String, Integer, String)(True, String.Empty, String.Empty, String.Empty, 0, String.Empty)
@@ -114,9 +114,10 @@ Partial Public Class MainForm
 
             End If
         Catch ex As Exception
-            ' The error is shown to the user and the defaults set above are returned.
+            ' The error is shown to the user and a failed result is returned.
             Beep()
             MsgBox(ex.Message)
+            ReturningResult = New Tuple(Of Boolean, String, String, String, Integer, String)(False, "", "", "", -1, ex.Message)
         End Try
 
         Return ReturningResult
