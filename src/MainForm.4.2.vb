@@ -76,9 +76,8 @@ Partial Public Class MainForm
                         ' each other.
                         If Not SetID Is Nothing AndAlso ID = SetID Then
                             If ReturnedIDMakeModelDictionary.ContainsKey(ID) Then
-                                ' In VB True converts to -1, so this yields 0 when any stored
-                                ' entry for the ID has a nonzero first item, and 1 otherwise.
-                                HowManyCntAlreadyImported = CBool(ReturnedIDMakeModelDictionary(ID).Any(Function(t) t.Item1 <> 0)) + 1
+                                ' One more than the number of entries already stored for the ID.
+                                HowManyCntAlreadyImported = ReturnedIDMakeModelDictionary(ID).Count + 1
                             Else
                                 HowManyCntAlreadyImported = 1
                             End If
@@ -123,8 +122,8 @@ Partial Public Class MainForm
                 End If
             End If
         Catch ex As Exception
-            ' Output keeps whatever was assigned before the error, which may be the default
-            ' success.
+            ' An error is returned as failure with ID -1 and the error text.
+            Output = New Tuple(Of Boolean, String, String, String, Integer, String)(False, "", "", "", -1, ex.Message)
             Beep()
             MsgBox(ex.Message)
         End Try
