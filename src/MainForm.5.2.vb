@@ -24,7 +24,7 @@ Partial Public Class MainForm
 
             ' The grid handlers are detached while the grid is rebuilt, so rebinding, column
             ' removal and the Selected values written by the code do not run the selection logic.
-            ' They are attached again only after the Try block.
+            ' They are attached again after the Try block, or before the early exit when no rows remain.
             RemoveHandler NewDataAVGView.CellValueChanged, AddressOf NewDataAVGView_CellValueChanged
             RemoveHandler NewDataAVGView.CurrentCellDirtyStateChanged, AddressOf NewDataAVGView_CurrentCellDirtyStateChanged
             RemoveHandler NewDataAVGView.CellContentClick, AddressOf NewDataAVGView_CellContentClick
@@ -251,6 +251,10 @@ Partial Public Class MainForm
                         ExecuteRules.Enabled = False
                         Cursor = Cursors.Default
                         _suppressHandlers = False
+                        AddHandler NewDataAVGView.CellValueChanged, AddressOf NewDataAVGView_CellValueChanged
+                        AddHandler NewDataAVGView.CurrentCellDirtyStateChanged, AddressOf NewDataAVGView_CurrentCellDirtyStateChanged
+                        AddHandler NewDataAVGView.CellContentClick, AddressOf NewDataAVGView_CellContentClick
+                        AddHandler NewDataAVGView.DataError, AddressOf NewDataAVGView_DataError
                         Exit Sub
                     Else
                         ' PerformClick runs the rules exactly as a click on the ExecuteRules
@@ -453,7 +457,7 @@ Partial Public Class MainForm
     Private Sub CreateNewColumns(ByVal InputDGV As DataGridView, ByVal NewColumnName As String, ByVal ColumnLength As Byte)
 
         ' If the column doesn't exist, create a new one
-        If Not NewDataAVGView.Columns.Contains(NewColumnName) Then
+        If Not InputDGV.Columns.Contains(NewColumnName) Then
             Dim newColumnTypeText As New DataGridViewTextBoxColumn()
             newColumnTypeText.Name = NewColumnName
             newColumnTypeText.HeaderText = NewColumnName
