@@ -69,7 +69,7 @@ Partial Public Class MainForm
                 End If
                 ' Full date-and-time values are compared, so a time part on either side makes them
                 ' differ. This runs last, so Wheat overrides every other row colour.
-                If Not row.Cells("Ημερομηνία Ταξινόμησης") Is Nothing AndAlso Not row.Cells("Ημερομηνία Ταξινόμησης").Value Is Nothing AndAlso SelectedDateTimeFromUser.HasValue AndAlso
+                If Not row.Cells("Ημερομηνία Ταξινόμησης") Is Nothing AndAlso Not row.Cells("Ημερομηνία Ταξινόμησης").Value Is Nothing AndAlso Not IsDBNull(row.Cells("Ημερομηνία Ταξινόμησης").Value) AndAlso SelectedDateTimeFromUser.HasValue AndAlso
                             (Convert.ToDateTime(row.Cells("Ημερομηνία Ταξινόμησης").Value) <> SelectedDateTimeFromUser) Then
                     ' Ρύθμισε το backcolor σε έντονο κόκκινο, για τα κελιά  Ημερομηνία Ταξινόμησης  άν η ημερομηνία (κελιού) είναι διαφορετική από την επιλεγμένη ημερομηνία
                     row.DefaultCellStyle.BackColor = Color.Wheat
@@ -235,6 +235,7 @@ Partial Public Class MainForm
                 DataRowToAlterData.EndEdit()
             Catch ex As Exception
                 UpdateStatusLabel(1, "⚠Exception Error At OnSelectionValuePicked : " & ex.Message, Color.IndianRed)
+                _suppressHandlers = False
                 Exit Sub
             End Try
             ' The changed-column flag is recorded before any web lookup or validation, so those
