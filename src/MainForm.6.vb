@@ -99,7 +99,8 @@ Partial Public Class MainForm
                 NewDataAVGView.Rows(e.RowIndex).Selected = True
                 Dim CellRectangle As Rectangle = NewDataAVGView.GetCellDisplayRectangle(e.ColumnIndex, e.RowIndex, True)
                 Dim CellPoint As Point = New Point(CellRectangle.Left, CellRectangle.Bottom)
-                NewDataAVGView.PointToScreen(CellPoint).Offset(0, 10)
+                CellPoint = NewDataAVGView.PointToScreen(CellPoint)
+                CellPoint.Offset(0, 10)
 
                 Dim KodikosOximatosStringValue As String = Convert.ToString(NewDataAVGView.Rows(e.RowIndex).Cells("Κωδικός Οχήματος").Value).Trim()
                 Dim ModelStringValue As String = Convert.ToString(NewDataAVGView.Rows(e.RowIndex).Cells("Model").Value).Trim()
@@ -242,6 +243,7 @@ Partial Public Class MainForm
                         End If
                     End If
 
+                    ExecutionError = String.Empty
                     MyDataTable = ExecuteSPToDataTable(ExecutionError, "SeekingMakeSP",
                                 "SeekingMake", SourceMinistryString,
                                 "GivingCOUNTRYFACTORY", KodikosErgostasiouValueNullable,
@@ -251,6 +253,9 @@ Partial Public Class MainForm
                                          "GivingCarType", KodikosOximatosStringValue,
                                          Nothing, Nothing, Nothing, Nothing)
 
+                    If Not String.IsNullOrEmpty(ExecutionError) Then
+                        UpdateStatusLabel(2, $"⚠Προβλημα στην εύρεση Make >> {ExecutionError}", Color.LightCoral)
+                    End If
                     DescriptionGridHeader = "Αναζήτηση βάση Κατασκευαστή (Make)"
                 ElseIf NewDataAVGView.Columns(e.ColumnIndex).HeaderText = "Range" Or NewDataAVGView.Columns(e.ColumnIndex).Name = "Range" Then
                     xcolumnname1 = NewDataAVGView.Columns(e.ColumnIndex).HeaderText.ToUpper().Trim()
@@ -279,12 +284,16 @@ Partial Public Class MainForm
                         End If
                     End If
 
+                    ExecutionError = String.Empty
                     MyDataTable = ExecuteSPToDataTable(ExecutionError, "SeekingRangeSP",
                                 "SeekingRange", SourceMinistryString,
                                 "GivingMake", KodikosKatasxeuastiStringValue,
                                          "GivingCarType", KodikosOximatosStringValue,
                                          Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
+                    If Not String.IsNullOrEmpty(ExecutionError) Then
+                        UpdateStatusLabel(2, $"⚠Προβλημα στην εύρεση Range >> {ExecutionError}", Color.LightCoral)
+                    End If
                     DescriptionGridHeader = "Αναζήτηση βάση Range"
                 ElseIf NewDataAVGView.Columns(e.ColumnIndex).HeaderText = "Κωδικός Καυσίμου" Or NewDataAVGView.Columns(e.ColumnIndex).Name = "Κωδικός Καυσίμου" Then
                     DescriptionGridHeader = "Αναζήτηση βάση Κωδικό Καυσίμου"
@@ -380,6 +389,7 @@ Partial Public Class MainForm
                         ' With Manual, the form opens at its Location instead of a system-chosen
                         ' position.
                         SelectionFormInstance.StartPosition = FormStartPosition.Manual
+                        SelectionFormInstance.Location = CellPoint
                     End If
 
                     ' Shown modeless with this form as owner, so it stays above the main form and
