@@ -53,7 +53,7 @@ Partial Public Class MainForm
                 Dim validcolumnname = column.Name
 
                 ' Determine if the selected column exists within DailyTaxEditableFieldsDict
-                If Not WorkingModule.DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Keys.Any(Function(key) key.Contains(validcolumnname)) Then
+                If Not WorkingModule.DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Keys.Any(Function(key) key.Contains(validcolumnname.Trim.ToUpper())) Then
                     UpdateStatusLabel(1, $"⚠Η κολώνα '{validcolumnname}' δεν είναι επεξεργάσιμη για αλλαγή στοιχείων ! ", Color.LightCyan)
                     ' Simulate cell click
                     Dim tempEventArgs As New DataGridViewCellEventArgs(e.ColumnIndex, e.RowIndex)
@@ -234,7 +234,11 @@ Partial Public Class MainForm
 
                     ' The make lookup never sends the row's make as a criterion; only the search
                     ' word carries it.
+                    ExecutionError = String.Empty
                     ResultDt = ExecuteSPToDataTable(ExecutionError, "SeekingMakeSP", "SeekingMake", MinistryWordSelection, "GivingCOUNTRYFACTORY", COUNTRYFACTORY, "GivingFuel", Fuel, "GivingModel", ModelStringValue, "GivingRange", RangeStringValue, "GivingCarType", KODIKOS_OXIMATOSStringValue)
+                    If Not String.IsNullOrEmpty(ExecutionError) Then
+                        UpdateStatusLabel(2, $"⚠Προβλημα στην εύρεση Make >> {ExecutionError}", Color.LightCoral)
+                    End If
                     WorkingTablename = "Αναζήτηση βάση Κατασκευαστή (Make)"
 
                 ElseIf NewDataAVGView.Columns(e.ColumnIndex).HeaderText = "Range" Or NewDataAVGView.Columns(e.ColumnIndex).Name = "Range" Then
@@ -253,7 +257,11 @@ Partial Public Class MainForm
 
                     ' The range lookup uses only the search word, the make and the vehicle code;
                     ' factory and fuel are ignored even when they are set.
+                    ExecutionError = String.Empty
                     ResultDt = ExecuteSPToDataTable(ExecutionError, "SeekingRangeSP", "SeekingRange", MinistryWordSelection, "GivingMake", MakeStringValue, "GivingCarType", KODIKOS_OXIMATOSStringValue)
+                    If Not String.IsNullOrEmpty(ExecutionError) Then
+                        UpdateStatusLabel(2, $"⚠Προβλημα στην εύρεση Range >> {ExecutionError}", Color.LightCoral)
+                    End If
                     WorkingTablename = "Αναζήτηση βάση Range"
 
                 ElseIf NewDataAVGView.Columns(e.ColumnIndex).HeaderText = "Κωδικός Καυσίμου" Or NewDataAVGView.Columns(e.ColumnIndex).Name = "Κωδικός Καυσίμου" Then
@@ -338,6 +346,7 @@ Partial Public Class MainForm
 
                     If Not SelectionFormInstance.StayHereCheckBoxSelection Then
                         SelectionFormInstance.StartPosition = FormStartPosition.Manual
+                        SelectionFormInstance.Location = screenLocation
                     End If
 
 
