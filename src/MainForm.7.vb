@@ -180,15 +180,20 @@ Partial Public Class MainForm
 
                         If NewID <> -1 Then
 
-                            ' TotalRecordsAdded sums what the update procedure returns, which is 0
-                            ' when it returns nothing. The final figure therefore counts updated
-                            ' tax rows rather than inserts.
-                            TotalRecordsAdded += UpdateSpecificDailyTaxIDFromAllRevSP(My.Settings.VehicleStatsConnectionString, v, NewID, UpdatedFromAllRevCode)
-
                             ' Each row is unticked right after its insert. If the loop stops on a
                             ' later row and the user runs the update again, this row is not
                             ' inserted a second time.
                             If NewDataAVGView.Columns.Contains("Selected") Then Item.Cells("Selected").Value = False
+
+                            ' TotalRecordsAdded sums what the update procedure returns, which is 0
+                            ' when it returns nothing. The final figure therefore counts updated
+                            ' tax rows rather than inserts.
+                            Try
+                                TotalRecordsAdded += UpdateSpecificDailyTaxIDFromAllRevSP(My.Settings.VehicleStatsConnectionString, v, NewID, UpdatedFromAllRevCode)
+                            Catch ex As Exception
+                                UpdateAllRevFromDailyTaxData = False
+                                UpdateStatusLabel(2, "⚠ Αδυναμία εκτέλεσης εντολής (UpdateSpecificDailyTaxIDFromAllRevSP) λόγω προβλήματος : " & ex.Message, Color.IndianRed)
+                            End Try
 
                             'Αφού έγινε όλη η διαδικασία ΦΟΡΤΩΜΑΤΟΣ και παραγωγής των νεων εγγραφών στην Βάση 
                             'ΚΑΝΩ UPDATE ΚΑΙ ΤΟΝ ΠΙΝΑΚΑ ΤΩΝ ΕΓΓΡΑΦΩΝ ΤΩΝ ΟΧΗΜΑΤΩΝ ΑΠΟ ΤΟ ΤΑΧΙΣ (DAILYTAXDATA) 
@@ -252,7 +257,6 @@ Partial Public Class MainForm
 
                                 If NewDataAVGView.Columns.Contains("ID") Then
                                     Item.Cells("GeneralIssues").Value = GeneralError.UnableToUpdateAllRevs
-                                    Item.Cells("GeneralIssues").Value = LoggingReferenceCode.UpdatingAllRevDataFromTaxData
                                 End If
 
                             End If
@@ -292,7 +296,7 @@ Partial Public Class MainForm
 
                 Application.DoEvents()
 
-                MessageBox.Show("Η ενημέρωση των εγγραφών στον AllRev ολοκληρώθηκε με επιτυχία.", "Επιτυχία", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                If UpdateAllRevFromDailyTaxData Then MessageBox.Show("Η ενημέρωση των εγγραφών στον AllRev ολοκληρώθηκε με επιτυχία.", "Επιτυχία", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
             Else
                 UpdateAllRevFromDailyTaxData = False
