@@ -39,12 +39,12 @@ Partial Public Class MainForm
                     vbNewLine & "Δεν μπορεί να γίνει κάποια ενημέρωση στον βασικό πίνακα AllRev." & vbNewLine & vbNewLine &
                     "Επιθυμείτε να δείτε σε ποίες εγγραφές πρέπει να γίνει επιβεβαίωση ? "
 
-            ' With MsgBoxStyle.Critical alone only an OK button is shown.
-            Dim res = MsgBox(MSG, MsgBoxStyle.Critical, "Επιλογή από τον χρήστη")
+            ' With MsgBoxStyle.YesNo the user can decline to view the records.
+            Dim res = MsgBox(MSG, MsgBoxStyle.YesNo + MsgBoxStyle.Critical, "Επιλογή από τον χρήστη")
 
             LoggingRepositoryObject.LogMessage(Now, LoggingReferenceCode.UpdatingAllRevDataFromTaxData.ToString, MSG)
 
-            If res = vbOK Then
+            If res = vbYes Then
 
                 ChangesFormInstance = New ChangesForm
 
@@ -85,6 +85,7 @@ Partial Public Class MainForm
                 RemoveHandler NewDataAVGView.CurrentCellDirtyStateChanged, AddressOf NewDataAVGView_CurrentCellDirtyStateChanged
                 RemoveHandler NewDataAVGView.CellContentClick, AddressOf NewDataAVGView_CellContentClick
                 RemoveHandler NewDataAVGView.DataError, AddressOf NewDataAVGView_DataError
+                Try
 
                 ' Each selected row becomes one record. Country is the first three characters of
                 ' the factory code read as an integer, so "012AB" gives "12". Factory is the last
@@ -131,7 +132,7 @@ Partial Public Class MainForm
 
                             Dim UpdatedFromAllRevCodeTemp As Integer = ΝewTempID.UserUpdatedDataFromUpdatedFromAllRevCode()
 
-                            If String.IsNullOrEmpty(UpdatedFromAllRevCodeTemp) Then
+                            If UpdatedFromAllRevCodeTemp = 0 Then
                                 UpdateStatusLabel(1, "⚠Αδυναμία λυψης κωδικού από τον πίνακα κατά την εκτέλεση της εντολής 'UserUpdatedDataFromUpdatedFromAllRevCode'", Color.IndianRed)
                                 Return
                             End If
@@ -173,6 +174,7 @@ Partial Public Class MainForm
                                     If NewDataAVGView.Columns.Contains("ID") = True Then
                                         myrow.Cells("ID").Value = tempid
                                         myrow.Cells("Selected").Value = False
+                                        myrow.Cells("GeneralIssues").Value = LoggingReferenceCode.UpdatingAllRevDataFromTaxData
                                         myrow.Cells("UpdatedFromAllRevCode").Value = UpdatedFromAllRevCodeTemp
                                         myrow.Cells("UpdatedFromAllRevDate").Value = Now
                                         myrow.Cells("Κωδικός Οχήματος").Value = ΝewTempID.TypeForReporting  ' At this point it becames the same...
@@ -194,7 +196,6 @@ Partial Public Class MainForm
                                 Else
                                     If NewDataAVGView.Columns.Contains("ID") = True Then
                                         myrow.Cells("GeneralIssues").Value = GeneralError.UnableToUpdateAllRevs
-                                        myrow.Cells("GeneralIssues").Value = LoggingReferenceCode.UpdatingAllRevDataFromTaxData
                                     End If
                                 End If
 
@@ -219,11 +220,13 @@ Partial Public Class MainForm
                 ' Refresh is where NoCorrelationIsNeeded is recomputed from the IDs written above.
                 ToolStripRefresh.Enabled = True
 
+                Finally
                 AddHandler NewDataAVGView.DataBindingComplete, AddressOf Me.NewDataAVGView_DataBindingComplete
                 AddHandler NewDataAVGView.CellValueChanged, AddressOf NewDataAVGView_CellValueChanged
                 AddHandler NewDataAVGView.CurrentCellDirtyStateChanged, AddressOf NewDataAVGView_CurrentCellDirtyStateChanged
                 AddHandler NewDataAVGView.CellContentClick, AddressOf NewDataAVGView_CellContentClick
                 AddHandler NewDataAVGView.DataError, AddressOf NewDataAVGView_DataError
+                End Try
 
                 SelectAllCHK.Checked = False
 
@@ -389,7 +392,7 @@ Partial Public Class MainForm
             Next
 
             ' 2) push changes in two hops: grid <-> binding source, then commit
-            cm = TryCast(Me.BindingContext(bs), CurrencyManager)
+            If bs IsNot Nothing Then cm = TryCast(Me.BindingContext(bs), CurrencyManager)
 
             ' Commits any pending cell edit and, if the source is a binding source, may raise ListChanged
             NewDataAVGView.EndEdit()
