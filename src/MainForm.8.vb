@@ -45,7 +45,7 @@ Partial Public Class MainForm
                 ' correlation get True and the others get DBNull, never False.
                 dr("NoCorrelationIsNeeded") = If(hasKey, True, DBNull.Value)
             Next
-            Dim currencyManager As CurrencyManager = TryCast(BindingContext(bs), CurrencyManager)
+            Dim currencyManager As CurrencyManager = TryCast(BindingContext(If(bs, NewDataAVGView.DataSource)), CurrencyManager)
             NewDataAVGView.EndEdit()
 
             If bs IsNot Nothing Then
