@@ -122,7 +122,7 @@ Partial Public Class MainForm
     Private Sub LoadCreateRulesForm(ByVal drv As DataRowView, ByVal ID As Integer, ByVal CanDeleteRule As Boolean)
         ' The form receives CurrentRow, not the row view. The header-click handler sets the
         ' current cell first so that the two match.
-        Dim CreateForm = New CreateRulesForm(NewDataAVGView.CurrentRow, ID, CanDeleteRule)
+        Using CreateForm = New CreateRulesForm(NewDataAVGView.CurrentRow, ID, CanDeleteRule)
 
 
         Dim c As MsgBoxResult
@@ -177,9 +177,9 @@ Partial Public Class MainForm
         ' Kwatt number code information for charging for electric cars
         CreateForm.KWatt = drv("Kwatt").ToString
         ' Get the keyword to alter make and model based on Kwatt code number from the Charging Prices from Local category we scanned earlier
-        If String.IsNullOrEmpty(KWattWordDefineWhenAlteringElectric) AndAlso String.IsNullOrEmpty(ModelAlteringRulesBasedOnFuelObject.AppendToModel.ToString) Then
+        If String.IsNullOrEmpty(KWattWordDefineWhenAlteringElectric) AndAlso Not String.IsNullOrEmpty(ModelAlteringRulesBasedOnFuelObject.AppendToModel.ToString) Then
             CreateForm.KWattWordDefineWhenAlteringElectric = ModelAlteringRulesBasedOnFuelObject.AppendToModel.ToString
-        ElseIf String.IsNullOrEmpty(KWattWordDefineWhenAlteringElectric) Then
+        ElseIf Not String.IsNullOrEmpty(KWattWordDefineWhenAlteringElectric) Then
             CreateForm.KWattWordDefineWhenAlteringElectric = KWattWordDefineWhenAlteringElectric
         Else
             CreateForm.KWattWordDefineWhenAlteringElectric = "kW"
@@ -261,6 +261,7 @@ Partial Public Class MainForm
             End If
         End If
 
+        End Using
     End Sub
 
     ''' <summary>
@@ -330,7 +331,7 @@ Partial Public Class MainForm
 
         ' Opened without a grid row and with deletion allowed. Any rule deleted here is undone
         ' below on every matching grid row.
-        Dim CreateForm = New CreateRulesForm(Nothing, -1, True)
+        Using CreateForm = New CreateRulesForm(Nothing, -1, True)
         CreateForm.ShowDialog(Me)
 
         ' No per-row confirmation is asked. All rows holding the deleted rule ID are restored
@@ -361,6 +362,7 @@ Partial Public Class MainForm
         End If
 
 
+        End Using
     End Sub
 
     Private Sub eisagogioximatwndiagwnismou_Click(sender As Object, e As EventArgs) Handles eisagogioximatwndiagwnismou.Click
