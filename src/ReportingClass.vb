@@ -71,7 +71,7 @@ Public Class ReportingClass
             ' Any failure loading or placing the logo is swallowed, so the report is still
             ' produced without it.
             Try
-                Dim bmp As Bitmap = My.Resources.lanvomex_logo155_1
+                Using bmp As Bitmap = My.Resources.lanvomex_logo155_1
                 Using ms As New MemoryStream()
                     bmp.Save(ms, ImageFormat.Png)
                     Dim logo = iTextSharp.text.Image.GetInstance(ms.ToArray())
@@ -82,6 +82,7 @@ Public Class ReportingClass
                     Dim posY As Single = pageH - doc.TopMargin - logo.ScaledHeight
                     logo.SetAbsolutePosition(posX, posY)
                     writer.DirectContent.AddImage(logo)
+                End Using
                 End Using
             Catch
             End Try
