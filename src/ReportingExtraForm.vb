@@ -329,6 +329,10 @@ Public Class ReportingExtraForm
                     targetRangeF.Style.Fill.BackgroundColor = XLColor.FromHtml("#404040")
                 End If
 
+                If ws.Cell(r, "B").IsEmpty() Then
+                    ws.Range($"B{r}:E{r}").Style.Fill.BackgroundColor = XLColor.FromHtml("#404040")
+                End If
+
             Next
             'Βαψιμο
             Dim maxRow2 = endRow
