@@ -827,7 +827,7 @@ Public Class ReportingForm
             stats = sorted
         End If
 
-        Dim labelsJs = String.Join(",", stats.Select(Function(x) $"'{x.Key}'"))
+        Dim labelsJs = String.Join(",", stats.Select(Function(x) $"'{x.Key.Replace("\", "\\").Replace("'", "\'")}'"))
         Dim valuesJs = String.Join(",", stats.Select(Function(x) x.Value))
 
         Dim html = $"<!DOCTYPE html>
@@ -875,7 +875,7 @@ Public Class ReportingForm
 
     ''' <summary>
     ''' Takes a text snapshot of the grid: header texts, and each cell as a string, with null cells
-    ''' as "". Any exception is swallowed and returns False.
+    ''' as "". Any exception is added to ExecutionError and returns False.
     ''' </summary>
     Private Function ExportDataToPDFFile(Spread As Boolean, HeaderTitle As String, PathToExportData As String, TodaysDay As String, ReportDate As String) As Boolean
         Try
@@ -909,6 +909,7 @@ Public Class ReportingForm
             MyReporting.ExportDailyTerritoryReport(Spread, PathToExportData, TodaysDay, ReportDate, HeaderTitle, ColumnNames, DGVData, CompanyName, InstructionString)
 
         Catch ex As Exception
+            ExecutionError &= " " & PathToExportData & ": " & ex.Message
             Return False
         End Try
 
@@ -944,7 +945,7 @@ Public Class ReportingForm
         Dim endMonth As String = endDate.ToString("MMMM", System.Globalization.CultureInfo.InvariantCulture).ToUpper()
         Dim yearString As String = startDate.ToString("yy")
 
-        If startDate.Month = endDate.Month Then
+        If startDate.Month = endDate.Month AndAlso startDate.Year = endDate.Year Then
             ' Same month
             Return $"{startMonth} '{yearString}"
         Else
@@ -1362,6 +1363,7 @@ Public Class ReportingForm
                     Threading.Thread.Sleep(50)
                 End Try
             End While
+            UpdateStatusLabel(1, "⚠ Αδυναμία αντιγραφής στοιχείων στο Clipboard", Color.IndianRed)
         Catch ex As Exception
             UpdateStatusLabel(1, "⚠ Αδυναμία αντιγραφής στοιχείων λόγω προβλήματος : " & ex.Message, Color.IndianRed)
         End Try
