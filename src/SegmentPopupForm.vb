@@ -75,7 +75,10 @@ Partial Public Class SegmentPopupForm : Inherits Form
                 Dim btn As New Button()
                 btn.Text = $"{opt.RangeValue}  {opt.Score}" + "%"
 
-                Dim textSize = TextRenderer.MeasureText(btn.Text, New Font("Segoe UI", 7, FontStyle.Bold))
+                Dim textSize As Size
+                Using measureFont As New Font("Segoe UI", 7, FontStyle.Bold)
+                    textSize = TextRenderer.MeasureText(btn.Text, measureFont)
+                End Using
                 ' Width is the text width plus 24, clamped to 105..460. A 100 px text gives 124; a
                 ' 50 px text gives 74, raised to 105.
                 btn.Width = Math.Min(Math.Max(textSize.Width + 24, ChipMinWidth), ChipMaxWidth)
@@ -211,13 +214,14 @@ Partial Public Class SegmentPopupForm : Inherits Form
     End Sub
 
     Private Sub MakeRoundedButton(btn As Button, radius As Integer)
-        Dim path As New GraphicsPath()
-        path.AddArc(0, 0, radius, radius, 180, 90)
-        path.AddArc(btn.Width - radius, 0, radius, radius, 270, 90)
-        path.AddArc(btn.Width - radius, btn.Height - radius, radius, radius, 0, 90)
-        path.AddArc(0, btn.Height - radius, radius, radius, 90, 90)
-        path.CloseAllFigures()
-        btn.Region = New Region(path)
+        Using path As New GraphicsPath()
+            path.AddArc(0, 0, radius, radius, 180, 90)
+            path.AddArc(btn.Width - radius, 0, radius, radius, 270, 90)
+            path.AddArc(btn.Width - radius, btn.Height - radius, radius, radius, 0, 90)
+            path.AddArc(0, btn.Height - radius, radius, radius, 90, 90)
+            path.CloseAllFigures()
+            btn.Region = New Region(path)
+        End Using
     End Sub
 
 #End Region
