@@ -37,6 +37,7 @@ Public Class SegmentationForm
     Private makeValue As String = String.Empty
     Private modelValue As String = String.Empty
     Private rangeValue As String = String.Empty
+    Private boldGridFont As Font
 
     Private Sub ExitToolTipButton_Click(sender As Object, e As EventArgs) Handles ExitToolTipButton.Click
         Me.Close()
@@ -112,6 +113,11 @@ Public Class SegmentationForm
                 SegmentPopUpFormObject.Close()
             End If
         End If
+    End Sub
+
+    Private Sub SegmentationForm_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        If boldGridFont IsNot Nothing Then boldGridFont.Dispose()
+        boldGridFont = Nothing
     End Sub
 
     ''' <summary>
@@ -202,6 +208,7 @@ Public Class SegmentationForm
                 MonthCalendar1.AddBoldedDate(EndDate)
                 MonthCalendar1.UpdateBoldedDates()
                 Label2.Text = "Ημερομηνία τέλους : " & EndDate.ToShortDateString
+                pickedStart = Start
                 pickedEnd = EndDate
                 isPickingStart = True
             End If
@@ -586,10 +593,11 @@ Public Class SegmentationForm
                 '    https://stackoverflow.com/questions/8871947/temporarily-suppress-event-handler-of-wpf-window
                 ' 2. Change Values and Apply the corect text change, apply the check Boxs status.
 
-                Dim rowIndexLocal = e.RowIndex
-                ' Row and column indices are captured at click time. The handler writes to
-                ' whatever row sits at that index when a value is chosen, so sorting or filtering
-                ' the grid while the popup is open changes which row that is.
+                Dim boundRowLocal As DataRow = DirectCast(SegmentationDGV.Rows(e.RowIndex).DataBoundItem, DataRowView).Row
+                ' The bound data row and the column index are captured at click time. The handler
+                ' looks the grid row up again when a value is chosen, so sorting the grid while the
+                ' popup is open does not change which record is written; a row hidden by the
+                ' filter is left untouched.
                 Dim columnIndexLocal = e.ColumnIndex
 
                 Dim cellRectAtShowTime As Rectangle = SegmentationDGV.GetCellDisplayRectangle(e.ColumnIndex, e.RowIndex, True)
@@ -605,6 +613,8 @@ Public Class SegmentationForm
                 ' whether the chosen value is recorded as a Make fix or a Range fix.
                 AddHandler SegmentPopUpFormObject.ValueSelected,
                     Sub(selectedValue As String)
+                        Dim rowIndexLocal As Integer = FindGridRowIndex(boundRowLocal)
+                        If rowIndexLocal < 0 Then Exit Sub
                         Dim cellLocal As DataGridViewCell = SegmentationDGV.Rows(rowIndexLocal).Cells(columnIndexLocal)
                         ' 2. Read previous text (with null/whitespace handling)
                         Dim oldText As String = If(cellLocal.Value Is Nothing, "", cellLocal.Value.ToString().Trim())
@@ -940,18 +950,20 @@ Public Class SegmentationForm
         Dim isFixedMake As Boolean = SafeBool(row.Cells("FIXEDMAKE").Value)
         Dim isFixedRange As Boolean = SafeBool(row.Cells("FIXEDRANGE").Value)
 
+        If boldGridFont Is Nothing Then boldGridFont = New Font(SegmentationDGV.Font, FontStyle.Bold)
+
         ' --- 1. Highlight fixed cells (Make or Range) ---
         If isFixedMake OrElse isFixedRange Then
             e.CellStyle.BackColor = Color.Yellow
             e.CellStyle.ForeColor = Color.Black
-            e.CellStyle.Font = New Font(SegmentationDGV.Font, FontStyle.Bold)
+            e.CellStyle.Font = boldGridFont
         End If
 
         ' --- 2. Highlight Make column if ISSUEINMAKE = 1 ---
         If SafeBool(row.Cells("ISSUEINMAKE").Value) AndAlso
            SegmentationDGV.Columns(e.ColumnIndex).Name = "Make" Then
             e.CellStyle.ForeColor = Color.Red
-            e.CellStyle.Font = New Font(SegmentationDGV.Font, FontStyle.Bold)
+            e.CellStyle.Font = boldGridFont
         End If
     End Sub
 
@@ -970,6 +982,14 @@ Public Class SegmentationForm
 
         ' If it's text like "1"
         Return value.ToString().Trim() = "1"
+    End Function
+
+    Private Function FindGridRowIndex(boundRow As DataRow) As Integer
+        For Each dgvRow As DataGridViewRow In SegmentationDGV.Rows
+            Dim rowView As DataRowView = TryCast(dgvRow.DataBoundItem, DataRowView)
+            If rowView IsNot Nothing AndAlso rowView.Row Is boundRow Then Return dgvRow.Index
+        Next
+        Return -1
     End Function
 
     ''' <summary>
