@@ -91,7 +91,7 @@ Module ThingsToBeAddedModule
                     FROM #REPORTING AS t
                     JOIN (
                             SELECT TOP (
-                                SELECT MAX([Πλήθος Ταξινομήσεων]) 
+                                SELECT ISNULL(MAX([Πλήθος Ταξινομήσεων]), 0) 
                                 FROM #REPORTING
                             )
                             ROW_NUMBER() OVER (ORDER BY (SELECT NULL)) AS n
@@ -274,7 +274,10 @@ Module ThingsToBeAddedModule
                                     ORDER BY Registrationdate;
                                     ';
 
-                                    EXEC (@sql);
+                                    IF @cols IS NULL
+                                        SELECT CAST(NULL AS date) AS Registrationdate WHERE 1 = 0;
+                                    ELSE
+                                        EXEC (@sql);
                                 END;
                                 "
 
@@ -392,8 +395,8 @@ Module ThingsToBeAddedModule
         Dim output As Boolean = False
 
         Try
-            ' The duplicate check compares every field with =, so a NULL in any compared parameter
-            ' never matches and always leads to a new row. [4X4] and [NEW USED] are not compared,
+            ' The duplicate check compares every field so that a NULL parameter matches a NULL
+            ' column. [4X4] and [NEW USED] are not compared,
             ' so a row that differs only in those returns the existing ID. Return -1 (with NewID
             ' -1) means @TYPE_FOR_REPORTING is not a CarCode, or that CarCode's [Type for
             ' Reporting] is NULL; a NULL argument also ends here. Return 0 means NewID holds an
@@ -447,19 +450,11 @@ Module ThingsToBeAddedModule
                                         -------------------------------------------------------
                                         SELECT @ExistingID = ID
                                         FROM dbo.Allrev
-                                        WHERE COUNTRY = @COUNTRY
-                                          AND FACTORY = @FACTORY
-                                          AND CODE = @CODE
-                                          AND [TYPE] = @TYPE
-                                          AND [TYPE FOR REPORTING] = @TYPE_FOR_REPORTING
-                                          AND MAKE = @MAKE
-                                          AND MODEL = @MODEL
-                                          AND [RANGE] = @RANGE
-                                          AND CC = @CC
-                                          AND GVW = @GVW
-                                          AND SEATS = @SEATS
-                                          AND DOORS = @DOORS
-                                          AND FUEL = @FUEL;
+                                        WHERE EXISTS (
+                                            SELECT COUNTRY, FACTORY, CODE, [TYPE], [TYPE FOR REPORTING], MAKE, MODEL, [RANGE], CC, GVW, SEATS, DOORS, FUEL
+                                            INTERSECT
+                                            SELECT @COUNTRY, @FACTORY, @CODE, @TYPE, @TYPE_FOR_REPORTING, @MAKE, @MODEL, @RANGE, @CC, @GVW, @SEATS, @DOORS, @FUEL
+                                        );
 
                                         -------------------------------------------------------
                                         -- If record exists → return existing ID
