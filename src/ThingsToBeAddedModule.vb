@@ -244,6 +244,12 @@ Module ThingsToBeAddedModule
                                         GROUP BY State
                                     ) AS s;
 
+                                    IF @cols IS NULL
+                                    BEGIN
+                                        SELECT CAST(NULL AS date) AS Registrationdate WHERE 1 = 0;
+                                        RETURN;
+                                    END;
+
                                     SET @sql = N'
                                     SELECT Registrationdate, ' + @cols + '
                                     FROM (
@@ -431,9 +437,9 @@ BEGIN
       AND DAILYANDTENDER.[Ημερομηνία Ταξινόμησης] <= @DateEndImported
       AND
       (
-          (@GVWlow IS NULL AND @GVWhigh IS NULL)
-          OR
-          (DAILYANDTENDER.[Μεικτό Βάρος] >= @GVWlow AND DAILYANDTENDER.[Μεικτό Βάρος] <= @GVWhigh)
+          (@GVWlow IS NULL OR DAILYANDTENDER.[Μεικτό Βάρος] >= @GVWlow)
+          AND
+          (@GVWhigh IS NULL OR DAILYANDTENDER.[Μεικτό Βάρος] <= @GVWhigh)
       );
 
     SELECT
@@ -595,7 +601,7 @@ END;
                                         -- 2) Insert new row and return new ID
                                         -------------------------------------------------------
                                         SELECT @NewID = ISNULL(MAX(ID), 0) + 1
-                                        FROM dbo.Allrev;
+                                        FROM dbo.Allrev WITH (UPDLOCK, HOLDLOCK);
 
                                         INSERT INTO dbo.Allrev
                                         (
