@@ -75,9 +75,9 @@ Public Class UtilitiesForm
             ' Machine name lower-cased plus a 14-digit timestamp to the second, e.g. "ws-7_"
             ' followed by yyyyMMddHHmmss; two backups in the same second get the same name.
             BackupName = Environment.MachineName.ToLower.ToString & "_" & DateTime.Now.ToString("yyyyMMddHHmmss")
-            ' In the Azure branch the uploaded file is BackupLocation\Azure rather than the
-            ' timestamped name.
-            TheFullname = Path.Combine(LoadAKRegistrationSettingsObject.BackupLocation, DBNAME)
+            ' In the Azure branch the bacpac is exported to and uploaded from the timestamped
+            ' name with a .bacpac extension.
+            TheFullname = Path.Combine(LoadAKRegistrationSettingsObject.BackupLocation, BackupName & ".bacpac")
         Else
             BackupName = Environment.MachineName.ToLower.ToString & "_" & DateTime.Now.ToString("yyyyMMddHHmmss")
             TheFullname = Path.Combine(LoadAKRegistrationSettingsObject.BackupLocation, BackupName)
@@ -85,7 +85,7 @@ Public Class UtilitiesForm
         Try
             Cursor.Current = Cursors.WaitCursor
             If ISConnectedToAzure = True Then
-                If ExportAzureSqlToBacpac("C:\Program Files\Microsoft SQL Server\170\DAC\bin\SqlPackage.exe", "sqlserver.example", "VehicleStats", "<AZURE_SQL_USER>", "<AZURE_SQL_PASSWORD>", "C:\Backups\Alex.bacpac") Then
+                If ExportAzureSqlToBacpac("C:\Program Files\Microsoft SQL Server\170\DAC\bin\SqlPackage.exe", "sqlserver.example", "VehicleStats", "<AZURE_SQL_USER>", "<AZURE_SQL_PASSWORD>", TheFullname) Then
                     If UploadTheBackupFile(TheFullname) Then
                         MsgBox("Το αρχείο της βάσης " & DBNAME & " έχει αποσταλεί με επιτυχία.", MsgBoxStyle.Information, "Επιτυχία αποστολής")
                     Else
