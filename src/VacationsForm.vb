@@ -74,8 +74,9 @@ Public Class VacationsForm
             ValidateData = False
             UpdateStatusLabel(1, "⚠ Αδυναμία φόρτωσης αργιών !", Color.LightCoral)
 
-            ' On an empty or missing result the grid keeps its previous DataSource. After the last
-            ' active holiday is deactivated, the old rows stay on screen.
+            ' On an empty or missing result the grid is cleared, so rows that are no longer
+            ' active do not stay on screen.
+            dgv.DataSource = Nothing
             Exit Sub
 
         End If
@@ -181,6 +182,9 @@ Public Class VacationsForm
                 End If
 
             End If
+
+            AddHandler VacationsDGV.SelectionChanged, AddressOf VacationsDGV_SelectionChanged
+            VacationsDGV_SelectionChanged(VacationsDGV, EventArgs.Empty)
         End If
 
     End Sub
@@ -373,7 +377,7 @@ Public Class VacationsForm
         Dim Insertquery As String = "INSERT INTO [dbo].[VacationTable] ([VacationDate], [Notes], [Active], [DeactivatedDate], [UserDeactivated], [ImportedDate], [UserImported]) " &
         "VALUES (@VacationDate, @Notes, @Active, @DeactivatedDate, @UserDeactivated, @ImportedDate, @UserImported)"
 
-        ' Rows are inserted one by one with no transaction, so an error partway leaves the earlier
+        ' Rows are inserted one by one in a single transaction, so an error partway leaves no
         ' rows stored and returns False. The grid is then not reloaded.
         Try
             ' Establish a connection to the SQL Server database
@@ -381,6 +385,9 @@ Public Class VacationsForm
 
                 ' Open the database connection to perform data manipulation
                 connection.Open()
+
+                ' Uncommitted work is rolled back when the connection is disposed
+                Dim transaction As SqlTransaction = connection.BeginTransaction()
 
                 ' Iterate through each line of the vacation data in the rich text box
                 For Each line As String In importdata.Lines
@@ -410,7 +417,7 @@ Public Class VacationsForm
 
                     Dim notes As String = parts(1).Trim()
 
-                    Using command As New SqlCommand(Insertquery, connection)
+                    Using command As New SqlCommand(Insertquery, connection, transaction)
                         ' SqlDbType.Date stores only the day part.
                         command.Parameters.Add("@VacationDate", SqlDbType.Date).Value = vacationDate.Date
                         command.Parameters.Add("@Notes", SqlDbType.NVarChar).Value = notes
@@ -424,6 +431,8 @@ Public Class VacationsForm
                         command.ExecuteNonQuery()
                     End Using
                 Next
+
+                transaction.Commit()
 
             End Using
 
