@@ -388,7 +388,7 @@ Public Class LoadNewDataForm
             ' this import.
             Dim UpdatedFromAllRevCode As Integer = CarCodeKvdikosOximatos.UpdatingDailyTaxKvdikosOximatosFromCarCode
             UpdateScreenLog(vbNewLine, Color.Black)
-            If IsNumeric(UpdatedFromAllRevCode) Then
+            If UpdatedFromAllRevCode > 0 Then
 
                 Dim TMP_Error As String = String.Empty
                 MSG = "Έναρξη ενημέρωσης κωδικών οχημάτων παρακαλώ περιμένετε..."

@@ -82,11 +82,11 @@ Partial Public Class MainForm
 
                 Dim VehicleFromTaxToAllRev As New VehicleInfoFromTaxToAllRevClass
                 ' Vehicle codes are refreshed before the new records are read. The returned code
-                ' must be numeric to be passed to the stored procedure; otherwise nothing is
-                ' loaded and only the status message is shown.
+                ' must be above 0 (0 when no code is flagged or the query fails) to be passed to
+                ' the stored procedure; otherwise nothing is loaded and only the status message is shown.
                 Dim UpdatedFromAllRevCode = VehicleFromTaxToAllRev.UpdatingDailyTaxKvdikosOximatosFromCarCode()
 
-                If IsNumeric(UpdatedFromAllRevCode) = True Then
+                If UpdatedFromAllRevCode > 0 Then
 
                     Dim ErrMsg As String = String.Empty
                     Dim SpecificDTUpdated As DataTable = ExecuteSPToDataTable(ErrMsg, "UpdateSpecificDailyTaxFromAllRevSP", "UpdatedFromAllRevCode",
