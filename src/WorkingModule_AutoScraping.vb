@@ -221,7 +221,11 @@ Partial Public Module WorkingModule
                 Dim TotalRecords As Integer = 0
 
                 While Not TextFieldParserInstance.EndOfData
-                    CurrentCSVRow = TextFieldParserInstance.ReadFields()
+                    Try
+                        CurrentCSVRow = TextFieldParserInstance.ReadFields()
+                    Catch ex As Microsoft.VisualBasic.FileIO.MalformedLineException
+                        CurrentCSVRow = New String() {}
+                    End Try
                     LineNumber += 1
 
                     ' Only lines whose first field is all digits after trimming are loaded. Header
@@ -486,10 +490,11 @@ Partial Public Module WorkingModule
                         adapter.Fill(resultTable)
                         If resultTable IsNot Nothing Then
                             If resultTable.Rows.Count > 0 Then
-                                ' Only the first group's count is read. When several source files
-                                ' share the date, the query has no ORDER BY, so which file's count
-                                ' comes first is not fixed.
-                                returnValue = Convert.ToInt32(resultTable.Rows(0)("RecordCount"))
+                                ' The counts of every source file that shares the date are added
+                                ' together.
+                                For Each countRow As DataRow In resultTable.Rows
+                                    returnValue += Convert.ToInt32(countRow("RecordCount"))
+                                Next
                             End If
                         End If
                         connection.Close()
@@ -1012,7 +1017,7 @@ Partial Public Module WorkingModule
                                         vacationNotes(vacationDate) &= " | "
                                     End If
                                     vacationNotes(vacationDate) &= note
-                                Else
+                                ElseIf Not vacationNotes.ContainsKey(vacationDate) Then
                                     vacationNotes(vacationDate) = note
                                 End If
                             End If
@@ -1080,6 +1085,7 @@ Partial Public Module WorkingModule
             SQLConnectionInstance.CloseConnection()
 
         Catch ex As Exception
+            SQLConnectionInstance.CloseConnection()
             Return False
 
         End Try
