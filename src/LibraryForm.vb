@@ -212,9 +212,11 @@ Public Class LibraryForm
         host = New ToolStripControlHost(monthPanel) With {.AutoSize = False, .Width = monthPanel.Width,
             .Height = monthPanel.Height}
         ' AutoClose is False so the dropdown stays open while the inner combo list or the up/down
-        ' control has focus. It closes only through the OK and Cancel paths.
+        ' control has focus. It closes through the OK and Cancel paths, or with the form.
         drop = New ToolStripDropDown() With {.AutoClose = False}
         drop.Items.Add(host)
+        AddHandler Me.FormClosed, Sub() drop.Close()
+        AddHandler Me.Disposed, Sub() drop.Dispose()
     End Sub
     Private Sub ShowMonthDropDown(sender As Object, e As EventArgs)
         Dim r As Rectangle = tsddMonth.Bounds
