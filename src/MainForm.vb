@@ -34,8 +34,7 @@ Partial Public Class MainForm
         WorkingModule.DailyTaxEditableFieldsObject = New DailyTaxEditableFieldsClass()
         Dim ErrorMessage As String
         ' Each lookup below runs only if the previous one succeeded. Any failure leaves the
-        ' toolbar disabled, and SavedCursor is restored only at the end of the fully successful
-        ' path.
+        ' toolbar disabled; SavedCursor is restored at the end in every case.
         If Not WorkingModule.DailyTaxEditableFieldsObject.LoadEditableFields(My.Settings.VehicleStatsConnectionString) Then
             UpdateStatusLabel(1, "⚠" & WorkingModule.DailyTaxEditableFieldsObject.ErrorMessage, Color.IndianRed)
             MainToolStrip.Enabled = False
@@ -102,6 +101,7 @@ Partial Public Class MainForm
                 End If
             End If
         End If
+        Me.Cursor = SavedCursor
     End Sub
 
     Public Function LoadDistinctColumns(ByRef ErrorMessage As String) As Boolean
