@@ -66,10 +66,10 @@ Partial Public Class MainForm
         End If
 
 
-        ' A code of two or more characters that is missing from CarRelationDictionary is reported
-        ' as missing. The length warning is reached only for codes longer than two characters that
-        ' are in the dictionary. Codes of zero or one character pass both checks.
-        If CarTypeCodeImported.Trim().Length >= 2 AndAlso Not CarRelationDictionary.ContainsKey(CarTypeCodeImported.Trim().ToUpper()) Then
+        ' A code that is missing from CarRelationDictionary is reported as missing. The length
+        ' warning is reached only for codes longer than two characters that are in the dictionary.
+        ' An empty code passes both checks.
+        If CarTypeCodeImported.Trim().Length >= 1 AndAlso Not CarRelationDictionary.ContainsKey(CarTypeCodeImported.Trim().ToUpper()) Then
             ErrorLogging &= String.Format("Η εγγραφή στην γραμμή {0} δεν έχει καταχωρημένο κωδικό οχήματος.{1}", row.Index, vbCrLf)
             row.Cells("GeneralIssues").Value = GeneralError.MissingFromReferencesTable
             row.Cells("IssuesInformation").Value &= String.Format("Δεν υπάρχει καταχώρηση για τον κωδικό οχήματος >{0}< στο πίνακα CarCodes.{1}", CarTypeCodeImported, vbCrLf)
@@ -107,7 +107,6 @@ Partial Public Class MainForm
             row.Cells("Make").Value = RuleResultCar.Item2
             row.Cells("Model").Value = RuleResultCar.Item3
             row.Cells("Range").Value = RuleResultCar.Item4
-            row.Cells("IssuesInformation").Value &= "Άλλαξε ο κατασκευαστής,μοντέλο,Range βάση των κανόνων." & vbCrLf
             row.Cells("Make").Style.BackColor = Color.White
             row.Cells("Model").Style.BackColor = Color.White
             row.Cells("Range").Style.BackColor = Color.White
@@ -117,8 +116,7 @@ Partial Public Class MainForm
             row.Cells("Model").ToolTipText = "Ο κωδικός μοντέλου από το αρχείο του υπουργείου ήταν " & ModelImported
             row.Cells("Range").ToolTipText = "Ο κωδικός range από το αρχείο του υπουργείου ήταν " & RangeImported
             row.Cells("RuleID").Value = RuleResultCar.Item5
-            ' This adds a second note after the one above. The rule number is named only when
-            ' Item6 is non-empty.
+            ' The rule number is named only when Item6 is non-empty.
             If String.IsNullOrEmpty(RuleResultCar.Item6) Then
                 row.Cells("IssuesInformation").Value &= "Άλλαξε ο κατασκευαστής,μοντέλο,Range βάση των κανόνων." & vbCrLf
             Else
@@ -232,9 +230,9 @@ Partial Public Class MainForm
                     FuelAltered = True
 
                     AlterUserSelectionsOnCellsDictionary(row.DataGridView.Columns("Κωδικός Καυσίμου"), RowAsDataView, Nothing, Nothing, FuelAltered, True)
-                    ' Uses the current Model cell, which the car rules above may already have
-                    ' replaced.
-                    ExecuteUpdateOnkWat(row, CarTypeCodeImported, CarTypeCodeAndWebData, row.Cells("Model").Value.ToString(), "", ErrorLogging, False, True)
+                    ' Built from the rule's model (or the imported one), so a suffix added above is
+                    ' not added twice.
+                    ExecuteUpdateOnkWat(row, CarTypeCodeImported, CarTypeCodeAndWebData, If(Altered, RuleResultCar.Item3, ModelImported), "", ErrorLogging, False, True)
                 End If
             End If
         End If
@@ -286,7 +284,7 @@ Partial Public Class MainForm
                                 ' Substring tests, so "1150" also counts as containing "150".
                                 If row.Cells("Model").Value.Contains(Integer.Parse(KWattValue.Split(New Char() {"."c, ","c})(0)).ToString()) Or row.Cells("Model").Value.ToString().ToUpper().Contains(element.Value.AppendToModel.ToString().ToUpper()) Then
                                     Dim UserMessage As String = "Η εγγραφή που υπάρχει ήδη " & row.Cells("Model").Value.ToString() & vbCrLf & "περιέχει την λέξη " & Integer.Parse(KWattValue.Split(New Char() {"."c, ","c})(0)).ToString() & vbCrLf & "είτε την λέξη " & element.Value.AppendToModel & vbCrLf & "οι οποίες θα προστεθούν στο τέλος της model που υπάρχει ήδη και θα σχηματιστεί αυτό " & vbCrLf & ImportingNewModel.Trim() & " " & Integer.Parse(KWattValue.Split(New Char() {"."c, ","c})(0)).ToString() & " " & element.Value.AppendToModel & vbCrLf & vbCrLf & "Ελέξτε την λέξη και αποφασίσετε για την τελική επιλογή."
-                                    UserAnswer = CType(MsgBox(UserMessage, MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, "Επιλογή από τον χρήστη"), DialogResult)
+                                    UserAnswer = CType(MsgBox(UserMessage, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, "Επιλογή από τον χρήστη"), DialogResult)
                                     If UserAnswer = DialogResult.OK Then
                                         ApplyChange = True
                                     ElseIf UserAnswer = DialogResult.Cancel Then
