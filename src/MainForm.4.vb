@@ -249,6 +249,10 @@ Partial Public Class MainForm
                         ExecuteRules.Enabled = False
                         Me.Cursor = Cursors.Default
                         _suppressHandlers = False
+                        AddHandler NewDataAVGView.CellValueChanged, AddressOf NewDataAVGView_CellValueChanged
+                        AddHandler NewDataAVGView.CurrentCellDirtyStateChanged, AddressOf NewDataAVGView_CurrentCellDirtyStateChanged
+                        AddHandler NewDataAVGView.CellContentClick, AddressOf NewDataAVGView_CellContentClick
+                        AddHandler NewDataAVGView.DataError, AddressOf NewDataAVGView_DataError
                         Exit Sub
                     End If
 
@@ -449,7 +453,7 @@ Partial Public Class MainForm
     End Sub
     Private Sub CreateNewColumns(InputDGV As DataGridView, NewColumnName As String, ColumnLength As Byte)
 
-        If Not NewDataAVGView.Columns.Contains(NewColumnName) Then
+        If Not InputDGV.Columns.Contains(NewColumnName) Then
             ' Create new DataGridView Column
             Dim newColumn = New DataGridViewTextBoxColumn()
 
