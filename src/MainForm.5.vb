@@ -238,6 +238,7 @@ Partial Public Class MainForm
             RowOfSelectedCell.EndEdit()
         Catch ex As Exception
             UpdateStatusLabel(1, "⚠Exception Error At OnSelectionValuePicked : " & ex.Message, Color.IndianRed)
+            _suppressHandlers = False
             Exit Sub
         End Try
 
