@@ -128,6 +128,7 @@ Partial Public Class MainForm
                 Application.DoEvents()
 
                 Dim TotalRecordsAdded As Integer = 0
+                Try
 
                 For Each Item As DataGridViewRow In Me.NewDataAVGView.Rows
                     If Item.IsNewRow Then Continue For
@@ -168,7 +169,7 @@ Partial Public Class MainForm
 
                         Dim UpdatedFromAllRevCode As Integer = v.UserUpdatedDataFromUpdatedFromAllRevCode()
 
-                        If String.IsNullOrEmpty(UpdatedFromAllRevCode) Then
+                        If UpdatedFromAllRevCode = 0 Then
                             UpdateStatusLabel(1, "⚠Αδυναμία λυψης κωδικού από τον πίνακα κατά την εκτέλεση της εντολής 'UserUpdatedDataFromUpdatedFromAllRevCode'", Color.IndianRed)
                             Exit Sub
                         End If
@@ -283,11 +284,13 @@ Partial Public Class MainForm
 
                 ToolStripRefresh.Enabled = True
 
+                Finally
                 AddHandler NewDataAVGView.DataBindingComplete, AddressOf NewDataAVGView_DataBindingComplete
                 AddHandler NewDataAVGView.CellValueChanged, AddressOf NewDataAVGView_CellValueChanged
                 AddHandler NewDataAVGView.CurrentCellDirtyStateChanged, AddressOf NewDataAVGView_CurrentCellDirtyStateChanged
                 AddHandler NewDataAVGView.CellContentClick, AddressOf NewDataAVGView_CellContentClick
                 AddHandler NewDataAVGView.DataError, AddressOf NewDataAVGView_DataError
+                End Try
 
                 SelectAllCHK.Checked = False
 
