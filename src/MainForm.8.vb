@@ -196,7 +196,7 @@ Partial Public Class MainForm
 
     Private Sub LoadCreateRulesForm(ByVal drv As DataRowView, ByVal ID As Integer, ByVal CanDeleteRule As Boolean)
 
-        Dim form = New CreateRulesForm(NewDataAVGView.CurrentRow, ID, CanDeleteRule)
+        Using form = New CreateRulesForm(NewDataAVGView.CurrentRow, ID, CanDeleteRule)
 
         Dim dt As DataTable = form.GetCriteriaNamings(Nothing)
         Dim Dict = New Dictionary(Of Integer, String)
@@ -344,6 +344,7 @@ Partial Public Class MainForm
 
             End If
         End If
+        End Using
     End Sub
 
     Public Sub UndoRuleInAllDataGridBasedOnRow(ByVal gridRow As DataGridViewRow)
@@ -406,7 +407,7 @@ Partial Public Class MainForm
 
     Private Sub RulesFormButton_Click(sender As Object, e As EventArgs) Handles RulesFormButton.Click
         ' A Nothing row with -1 opens the rules form for general editing, not tied to a grid row.
-        Dim form = New CreateRulesForm(Nothing, -1, True)
+        Using form = New CreateRulesForm(Nothing, -1, True)
         form.ShowDialog(Me)
         ' A rule deleted from this standalone form reverts the grid rows that still carry its ID,
         ' the same way a deletion from a row does.
@@ -441,6 +442,7 @@ Partial Public Class MainForm
             End Try
 
         End If
+        End Using
     End Sub
 
     Private Sub eisagogioximatwndiagwnismou_Click(sender As Object, e As EventArgs) Handles eisagogioximatwndiagwnismou.Click

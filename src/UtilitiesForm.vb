@@ -24,8 +24,9 @@ Public Class UtilitiesForm
     End Sub
 
     Private Sub ButtonCreateRules_Click(sender As Object, e As EventArgs) Handles ButtonCreateRules.Click
-        Dim frm As New CreateRulesForm(Nothing, -1, True)
-        frm.ShowDialog(Me)
+        Using frm As New CreateRulesForm(Nothing, -1, True)
+            frm.ShowDialog(Me)
+        End Using
     End Sub
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
