@@ -204,13 +204,14 @@ Partial Public Class SegmentPopupForm : Inherits Form
     End Sub
 
     Private Sub MakeRoundedForm(radius As Integer)
-        Dim path As New GraphicsPath()
-        path.AddArc(0, 0, radius, radius, 180, 90)
-        path.AddArc(Width - radius, 0, radius, radius, 270, 90)
-        path.AddArc(Width - radius, Height - radius, radius, radius, 0, 90)
-        path.AddArc(0, Height - radius, radius, radius, 90, 90)
-        path.CloseAllFigures()
-        Region = New Region(path)
+        Using path As New GraphicsPath()
+            path.AddArc(0, 0, radius, radius, 180, 90)
+            path.AddArc(Width - radius, 0, radius, radius, 270, 90)
+            path.AddArc(Width - radius, Height - radius, radius, radius, 0, 90)
+            path.AddArc(0, Height - radius, radius, radius, 90, 90)
+            path.CloseAllFigures()
+            Region = New Region(path)
+        End Using
     End Sub
 
     Private Sub MakeRoundedButton(btn As Button, radius As Integer)
