@@ -234,7 +234,7 @@ Module ThingsToBeAddedModule
                                     FROM #REPORTING AS t
                                     JOIN (
                                             SELECT TOP (
-                                                SELECT MAX([Πλήθος Ταξινομήσεων]) 
+                                                SELECT ISNULL(MAX([Πλήθος Ταξινομήσεων]), 0) 
                                                 FROM #REPORTING
                                             )
                                             ROW_NUMBER() OVER (ORDER BY (SELECT NULL)) AS n
@@ -573,8 +573,7 @@ Module ThingsToBeAddedModule
             ' EnsureCreateXLSForGrapphReportSP installs, so whichever of the two methods runs last
             ' decides the procedure's definition. The two new parameters default to NULL, so
             ' callers that pass only the first four still get the unfiltered result. GVW filter:
-            ' when both bounds are NULL, every weight passes. When only one bound is given, the
-            ' comparison with the NULL bound is never true, so no rows are returned. The bounds
+            ' a NULL bound leaves that side open, so with both NULL every weight passes. The bounds
             ' are inclusive: with 3500 and 7500, weights of exactly 3500 and 7500 are kept. Unlike
             ' the first version, table names here have no database prefix, so they resolve in the
             ' connection's current database.
@@ -634,9 +633,9 @@ BEGIN
       AND DAILYANDTENDER.[Ημερομηνία Ταξινόμησης] <= @DateEndImported
       AND
       (
-          (@GVWlow IS NULL AND @GVWhigh IS NULL)
-          OR
-          (DAILYANDTENDER.[Μεικτό Βάρος] >= @GVWlow AND DAILYANDTENDER.[Μεικτό Βάρος] <= @GVWhigh)
+          (@GVWlow IS NULL OR DAILYANDTENDER.[Μεικτό Βάρος] >= @GVWlow)
+          AND
+          (@GVWhigh IS NULL OR DAILYANDTENDER.[Μεικτό Βάρος] <= @GVWhigh)
       );
 
     SELECT
@@ -647,7 +646,7 @@ BEGIN
     FROM #REPORTING AS t
     JOIN
     (
-        SELECT TOP (SELECT MAX([Πλήθος Ταξινομήσεων]) FROM #REPORTING)
+        SELECT TOP (SELECT ISNULL(MAX([Πλήθος Ταξινομήσεων]), 0) FROM #REPORTING)
             ROW_NUMBER() OVER (ORDER BY (SELECT NULL)) AS n
         FROM sys.all_objects
     ) AS Num

@@ -83,7 +83,7 @@ Module ThingsToBeAddedModule
                     FROM #REPORTING AS t
                     JOIN (
                             SELECT TOP (
-                                SELECT MAX([Πλήθος Ταξινομήσεων]) 
+                                SELECT ISNULL(MAX([Πλήθος Ταξινομήσεων]), 0) 
                                 FROM #REPORTING
                             )
                             ROW_NUMBER() OVER (ORDER BY (SELECT NULL)) AS n
@@ -219,7 +219,7 @@ Module ThingsToBeAddedModule
                                     FROM #REPORTING AS t
                                     JOIN (
                                             SELECT TOP (
-                                                SELECT MAX([Πλήθος Ταξινομήσεων]) 
+                                                SELECT ISNULL(MAX([Πλήθος Ταξινομήσεων]), 0) 
                                                 FROM #REPORTING
                                             )
                                             ROW_NUMBER() OVER (ORDER BY (SELECT NULL)) AS n
@@ -450,7 +450,7 @@ BEGIN
     FROM #REPORTING AS t
     JOIN
     (
-        SELECT TOP (SELECT MAX([Πλήθος Ταξινομήσεων]) FROM #REPORTING)
+        SELECT TOP (SELECT ISNULL(MAX([Πλήθος Ταξινομήσεων]), 0) FROM #REPORTING)
             ROW_NUMBER() OVER (ORDER BY (SELECT NULL)) AS n
         FROM sys.all_objects
     ) AS Num
@@ -525,8 +525,8 @@ END;
 
         Try
 
-            ' A NULL argument makes its equality test unknown, so a call with any NULL field never
-            ' matches an existing row and always inserts a new one.
+            ' The duplicate check compares every field so that a NULL argument matches a NULL
+            ' column.
             Dim sqlText As String =
                                 "
                                 CREATE OR ALTER PROCEDURE [dbo].[InsertDataFromDailyTaxToAllRevsSP]
@@ -573,19 +573,11 @@ END;
                                         -------------------------------------------------------
                                         SELECT @ExistingID = ID
                                         FROM dbo.Allrev
-                                        WHERE COUNTRY = @COUNTRY
-                                          AND FACTORY = @FACTORY
-                                          AND CODE = @CODE
-                                          AND [TYPE] = @TYPE
-                                          AND [TYPE FOR REPORTING] = @TYPE_FOR_REPORTING
-                                          AND MAKE = @MAKE
-                                          AND MODEL = @MODEL
-                                          AND [RANGE] = @RANGE
-                                          AND CC = @CC
-                                          AND GVW = @GVW
-                                          AND SEATS = @SEATS
-                                          AND DOORS = @DOORS
-                                          AND FUEL = @FUEL;
+                                        WHERE EXISTS (
+                                            SELECT COUNTRY, FACTORY, CODE, [TYPE], [TYPE FOR REPORTING], MAKE, MODEL, [RANGE], CC, GVW, SEATS, DOORS, FUEL
+                                            INTERSECT
+                                            SELECT @COUNTRY, @FACTORY, @CODE, @TYPE, @TYPE_FOR_REPORTING, @MAKE, @MODEL, @RANGE, @CC, @GVW, @SEATS, @DOORS, @FUEL
+                                        );
 
                                         -------------------------------------------------------
                                         -- If record exists → return existing ID
