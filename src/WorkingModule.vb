@@ -244,7 +244,12 @@ Public Module WorkingModule
                 parser.HasFieldsEnclosedInQuotes = True
 
                 While Not parser.EndOfData
-                    Dim fields() As String = parser.ReadFields()
+                    Dim fields() As String
+                    Try
+                        fields = parser.ReadFields()
+                    Catch ex As Microsoft.VisualBasic.FileIO.MalformedLineException
+                        fields = New String() {}
+                    End Try
                     currentLine += 1
 
                     If fields.Count > 0 Then
@@ -1038,6 +1043,7 @@ Public Module WorkingModule
             End If
             SQLC.CloseConnection()
         Catch ex As Exception
+            SQLC.CloseConnection()
             Return 0
         End Try
         Return RowsUpdated
