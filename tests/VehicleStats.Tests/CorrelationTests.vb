@@ -53,6 +53,9 @@ Public Class CorrelationTests
             Assert.True(NewID > 0)
             Assert.Equal(NewID, Form.InsertVehicleRecord(ConnectionString, Vehicle))
             Assert.Equal(2, Form.UpdateSpecificDailyTaxIDFromAllRevSP(ConnectionString, Vehicle, NewID, Vehicle.UserUpdatedDataFromUpdatedFromAllRevCode()))
+            ' A blank field is sent as NULL and still finds the row it made.
+            Vehicle.Doors = ""
+            Assert.Equal(Form.InsertVehicleRecord(ConnectionString, Vehicle), Form.InsertVehicleRecord(ConnectionString, Vehicle))
         End Using
         Dim Err As String = String.Empty
         Dim Linked = WorkingModule.ExecuteSPToDataTable(Err, "GetAnyAvaliableNewVehicleFromAllRevsSP", "DateImportedFromMinistry", Day).Select("ImportedFromFile = '" & FileName & "'")

@@ -18,6 +18,7 @@ Public Class ImportTests
             "01$PC$04512$T01$TOYOTA$YARIS$2550$1490$1565$5$01$120$EURO6$1$5$20260714$3",
             "02$PC$04513$27C$ΦΙΑΤ$PANDA$2300$1242$1.400$4$01$115$EURO6$2$5$20260715$x",
             "03$PC$04514$T03$BMW$X1$2300$1242$1400$4$01$115$EURO6$2$5$14/07/2026$1",
+            "05$PC$04514$T03$""BMW$X1$2300$1242$1400$4$01$115$EURO6$2$5$20260714$1",
             "04$PC$04514$T03$BMW$X1"}, Greek)
 
         Dim Loaded As DataTable = WorkingModule.LoadNewVehiclesFromCSV(FilePath)
@@ -94,7 +95,14 @@ Public Class ImportTests
                 Form.LoadToolTipButton.PerformClick()
             End Using
             Assert.Contains("Το αρχείο περιέχει : 4" & Environment.NewLine, Form.Logging.Text)
+            ' No backup folder can be made and the user cancels the choice of one: the old rows stay, and the file is not loaded again.
+            WorkingModule.UserAppDataPath = "/dev/null"
+            Using Answers As New UserAnswers(Path.Combine(Folder, "imp_v2_0901.txt"))
+                Form.LoadToolTipButton.PerformClick()
+                Assert.Contains("Browse For Folder", Answers.Seen)
+            End Using
         Finally
+            WorkingModule.UserAppDataPath = Nothing
             WorkingModule.IsAdmin = False
             Form.Close()
         End Try

@@ -97,7 +97,8 @@ Public NotInheritable Class UserAnswers
 
     Private Sub Answer(sender As Object, e As EventArgs)
         For Each Dialog As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.Visible).ToList()
-            If Dialog.GetType().Name = "DialogForm" Then
+            ' With no file left to pick, a file or folder dialog is answered by its first button, Cancel.
+            If Dialog.GetType().Name = "DialogForm" AndAlso FilesToPick.Count > 0 Then
                 Dim Picker As Object = Dialog.GetType().GetField("owner", Members).GetValue(Dialog)
                 Seen.Add(CType(Picker, FileDialog).InitialDirectory)
                 CType(GetType(FileDialog).GetField("fileNameComboBox", Members).GetValue(Picker), ComboBox).Text = FilesToPick.Dequeue()
