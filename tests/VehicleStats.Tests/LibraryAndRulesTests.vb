@@ -107,6 +107,8 @@ Public Class LibraryAndRulesTests
                            CallPrivate(Form, "SegmentationDGV_CellClick", Grid, New DataGridViewCellEventArgs(Grid.Columns(Column).Index, RowOf(ID).Index))
                            Application.DoEvents()
                            Dim Popup As SegmentPopupForm = Application.OpenForms.OfType(Of SegmentPopupForm)().Single()
+                           ' The two rows swap places while the popup is open; the pick still goes to the clicked vehicle.
+                           Grid.Sort(Grid.Columns("ID"), If(CInt(Grid.Rows(0).Cells("ID").Value) < CInt(Grid.Rows(1).Cells("ID").Value), System.ComponentModel.ListSortDirection.Descending, System.ComponentModel.ListSortDirection.Ascending))
                            Dim Chips As List(Of Button) = Popup.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of Button)().ToList()
                            Dim Chip As Button = Chips.First(Function(b) b.Text.StartsWith(Value & " "))
                            Assert.Equal(Color.LightGreen, Chip.BackColor)
