@@ -17,7 +17,7 @@ Public Class LibraryForm
     Private ReadOnly gr As New CultureInfo("el-GR")
     Private ReadOnly en As CultureInfo = CultureInfo.InvariantCulture
     Private dtAll As New DataTable
-    Private ΕditModeVariable As Boolean = False
+    Private EditModeVariable As Boolean = False
     Private Sub LibraryForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim ver As Version = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version
         Me.Text = "Φόρμα AllRev Πίνακα : " & ver.Major & "." & ver.Minor & "." & ver.Build & "." & ver.Revision
@@ -437,7 +437,7 @@ Public Class LibraryForm
     ''' it saves, then reloads from the database.
     ''' </summary>
     Private Sub ButtonLock_Click(sender As Object, e As EventArgs) Handles ButtonLock.Click
-        ΕditModeVariable = Not ΕditModeVariable
+        EditModeVariable = Not EditModeVariable
         Dim FromExit As Boolean = False
         Dim AllowADDRows As Boolean = True
 
@@ -448,7 +448,7 @@ Public Class LibraryForm
         MainDataGridView.EditMode = DataGridViewEditMode.EditOnKeystrokeOrF2
         MainDataGridView.SelectionMode = DataGridViewSelectionMode.CellSelect
 
-        If ΕditModeVariable Then
+        If EditModeVariable Then
             EditTable = CreateEditableTableFromCurrentView()
             ButtonLock.BackgroundImage = ImageList1.Images(0)
             ButtonLock.ImageAlign = ContentAlignment.MiddleLeft
@@ -456,7 +456,7 @@ Public Class LibraryForm
             ' With nothing to edit, the flag is reset so the next click tries to enter edit mode
             ' again rather than to save.
             If EditTable Is Nothing OrElse EditTable.Rows.Count = 0 Then
-                ΕditModeVariable = False
+                EditModeVariable = False
                 MessageBox.Show("Δεν υπάρχουν εγγραφές για επεξεργασία.")
                 Exit Sub
             End If

@@ -17,7 +17,7 @@ Partial Public Class MainForm
     Private Sub ValidateRow(ByVal row As DataGridViewRow, ByVal MakeDictionary As Dictionary(Of String, List(Of String)),
             ByVal ModelDictionary As Dictionary(Of String, List(Of String)), ByVal RangeDictionary As Dictionary(Of String, List(Of String)),
                             ByVal FuelRulesDictionary As Dictionary(Of Integer, FuelChargingInfoClass), ByVal ApplyOnlyWhenIAmCommingBackFromRules As Boolean, ByRef ErrorLogging As String)
-        Dim kωδικός_Εργοστασίου As String = ""
+        Dim κωδικός_Εργοστασίου As String = ""
         Dim Make As String = ""
         Dim OriginalMake As String = ""
         Dim Model As String = ""
@@ -42,7 +42,7 @@ Partial Public Class MainForm
 
         ' CInt throws on an empty or non-numeric cell. It drops leading zeros, so "007" becomes
         ' "7".
-        kωδικός_Εργοστασίου = CInt(row.Cells("Κωδικός Εργοστασίου").Value).ToString.Trim
+        κωδικός_Εργοστασίου = CInt(row.Cells("Κωδικός Εργοστασίου").Value).ToString.Trim
         Make = row.Cells("Make").Value?.ToString.Trim
         OriginalMake = row.Cells("OriginalMake").Value?.ToString.Trim
         Model = row.Cells("Model").Value?.ToString.Trim
@@ -229,7 +229,7 @@ Partial Public Class MainForm
                         End If
                     Catch ex As Exception
                         ' A failure in one rule is shown, and the loop moves on to the next rule.
-                        MsgBox("Αποτυχία αλλάγης κωδικού καυσίμου : " + ex.Message + vbNewLine + kωδικός_Εργοστασίου, MsgBoxStyle.Critical, "Error")
+                        MsgBox("Αποτυχία αλλάγης κωδικού καυσίμου : " + ex.Message + vbNewLine + κωδικός_Εργοστασίου, MsgBoxStyle.Critical, "Error")
                     End Try
 
                 Next

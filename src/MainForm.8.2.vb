@@ -107,44 +107,44 @@ Partial Public Class MainForm
                         If SelectCondition = True Then
 
                             ' Construct a new ID
-                            Dim ΝewTempID As New VehicleInfoFromTaxToAllRevClass
+                            Dim NewTempID As New VehicleInfoFromTaxToAllRevClass
 
-                            ΝewTempID.Country = CInt(Mid(myrow.Cells("Κωδικός Εργοστασίου").Value, 1, 3)).ToString
-                            ΝewTempID.Factory = myrow.Cells("Κωδικός Εργοστασίου").Value.Substring(myrow.Cells("Κωδικός Εργοστασίου").Value.Length - 2)
+                            NewTempID.Country = CInt(Mid(myrow.Cells("Κωδικός Εργοστασίου").Value, 1, 3)).ToString
+                            NewTempID.Factory = myrow.Cells("Κωδικός Εργοστασίου").Value.Substring(myrow.Cells("Κωδικός Εργοστασίου").Value.Length - 2)
 
-                            ΝewTempID.Code = myrow.Cells("Κωδικός Τύπου").Value.ToString
-                            ΝewTempID.TypeVal = myrow.Cells("OriginalΚωδικόςΟχήματος").Value.ToString
-                            ΝewTempID.TypeForReporting = myrow.Cells("Κωδικός Οχήματος").Value.ToString
+                            NewTempID.Code = myrow.Cells("Κωδικός Τύπου").Value.ToString
+                            NewTempID.TypeVal = myrow.Cells("OriginalΚωδικόςΟχήματος").Value.ToString
+                            NewTempID.TypeForReporting = myrow.Cells("Κωδικός Οχήματος").Value.ToString
 
-                            ΝewTempID.Make = myrow.Cells("Make").Value.ToString
-                            ΝewTempID.Model = myrow.Cells("Model").Value.ToString
-                            ΝewTempID.Range = myrow.Cells("Range").Value.ToString
+                            NewTempID.Make = myrow.Cells("Make").Value.ToString
+                            NewTempID.Model = myrow.Cells("Model").Value.ToString
+                            NewTempID.Range = myrow.Cells("Range").Value.ToString
 
-                            ΝewTempID.CC = If(String.IsNullOrEmpty(myrow.Cells("Κυλινδρισμός").Value?.ToString()) OrElse IsNumeric(myrow.Cells("Κυλινδρισμός").Value) = False, 0, CInt(myrow.Cells("Κυλινδρισμός").Value))
-                            ΝewTempID.GVW = If(String.IsNullOrEmpty(myrow.Cells("Μεικτό Βάρος").Value?.ToString()) OrElse IsNumeric(myrow.Cells("Μεικτό Βάρος").Value) = False, 0, CInt(myrow.Cells("Μεικτό Βάρος").Value))
-                            ΝewTempID.Seats = If(String.IsNullOrEmpty(myrow.Cells("Αριθμός Επιβατών").Value?.ToString()) OrElse IsNumeric(myrow.Cells("Αριθμός Επιβατών").Value) = False, 0, CInt(myrow.Cells("Αριθμός Επιβατών").Value))
-                            ΝewTempID.Doors = myrow.Cells("Πόρτες").Value.ToString
+                            NewTempID.CC = If(String.IsNullOrEmpty(myrow.Cells("Κυλινδρισμός").Value?.ToString()) OrElse IsNumeric(myrow.Cells("Κυλινδρισμός").Value) = False, 0, CInt(myrow.Cells("Κυλινδρισμός").Value))
+                            NewTempID.GVW = If(String.IsNullOrEmpty(myrow.Cells("Μεικτό Βάρος").Value?.ToString()) OrElse IsNumeric(myrow.Cells("Μεικτό Βάρος").Value) = False, 0, CInt(myrow.Cells("Μεικτό Βάρος").Value))
+                            NewTempID.Seats = If(String.IsNullOrEmpty(myrow.Cells("Αριθμός Επιβατών").Value?.ToString()) OrElse IsNumeric(myrow.Cells("Αριθμός Επιβατών").Value) = False, 0, CInt(myrow.Cells("Αριθμός Επιβατών").Value))
+                            NewTempID.Doors = myrow.Cells("Πόρτες").Value.ToString
 
-                            ΝewTempID.Fuel = CInt(myrow.Cells("Κωδικός Καυσίμου").Value).ToString
-                            ΝewTempID.V4x4 = GetMonthYearCodeFor4x4(myrow.Cells("Ημερομηνία Ταξινόμησης").Value)
-                            ΝewTempID.NewUSED = "Κ"
-                            ΝewTempID.ImportedFromFile = myrow.Cells("ImportedFromFile").Value.ToString
+                            NewTempID.Fuel = CInt(myrow.Cells("Κωδικός Καυσίμου").Value).ToString
+                            NewTempID.V4x4 = GetMonthYearCodeFor4x4(myrow.Cells("Ημερομηνία Ταξινόμησης").Value)
+                            NewTempID.NewUSED = "Κ"
+                            NewTempID.ImportedFromFile = myrow.Cells("ImportedFromFile").Value.ToString
 
-                            Dim UpdatedFromAllRevCodeTemp As Integer = ΝewTempID.UserUpdatedDataFromUpdatedFromAllRevCode()
+                            Dim UpdatedFromAllRevCodeTemp As Integer = NewTempID.UserUpdatedDataFromUpdatedFromAllRevCode()
 
                             If UpdatedFromAllRevCodeTemp = 0 Then
                                 UpdateStatusLabel(1, "⚠Αδυναμία λυψης κωδικού από τον πίνακα κατά την εκτέλεση της εντολής 'UserUpdatedDataFromUpdatedFromAllRevCode'", Color.IndianRed)
                                 Return
                             End If
 
-                            Dim tempid = InsertVehicleRecord(My.Settings.VehicleStatsConnectionString, ΝewTempID)
+                            Dim tempid = InsertVehicleRecord(My.Settings.VehicleStatsConnectionString, NewTempID)
 
                             ' The update runs only when the insert returned an ID. UpdatedCounter
                             ' adds whatever count the update procedure returns, so it can differ
                             ' from the number of rows inserted.
                             If Not tempid = -1 Then
                                 ' only if the previous command was successfull (id is not null)... 
-                                UpdatedCounter += UpdateSpecificDailyTaxIDFromAllRevSP(My.Settings.VehicleStatsConnectionString, ΝewTempID, tempid, UpdatedFromAllRevCodeTemp)
+                                UpdatedCounter += UpdateSpecificDailyTaxIDFromAllRevSP(My.Settings.VehicleStatsConnectionString, NewTempID, tempid, UpdatedFromAllRevCodeTemp)
 
                                 ' Clearing Selected at once stops a second click from inserting
                                 ' the same row again.
@@ -164,7 +164,7 @@ Partial Public Class MainForm
                                     drv("GeneralIssues") = LoggingReferenceCode.UpdatingAllRevDataFromTaxData
                                     drv("UpdatedFromAllRevCode") = UpdatedFromAllRevCodeTemp
                                     drv("UpdatedFromAllRevDate") = Now()
-                                    drv("Κωδικός Οχήματος") = ΝewTempID.TypeForReporting
+                                    drv("Κωδικός Οχήματος") = NewTempID.TypeForReporting
 
                                     ' Commits the row edit so the DataTable holds the new ID
                                     ' before refresh reads it.
@@ -177,7 +177,7 @@ Partial Public Class MainForm
                                         myrow.Cells("GeneralIssues").Value = LoggingReferenceCode.UpdatingAllRevDataFromTaxData
                                         myrow.Cells("UpdatedFromAllRevCode").Value = UpdatedFromAllRevCodeTemp
                                         myrow.Cells("UpdatedFromAllRevDate").Value = Now
-                                        myrow.Cells("Κωδικός Οχήματος").Value = ΝewTempID.TypeForReporting  ' At this point it becames the same...
+                                        myrow.Cells("Κωδικός Οχήματος").Value = NewTempID.TypeForReporting  ' At this point it becames the same...
                                     End If
                                 End If
 
