@@ -20,8 +20,7 @@ Public Class CorrelationTests
         Using Form As New MainForm
             Form.Show()
             Application.DoEvents()
-            Dim Calendar As MonthCalendar = CType(GetPrivate(Form, "CalendarDailyTax"), MonthCalendar)
-            CallPrivate(Calendar, "OnDateSelected", New DateRangeEventArgs(Day, Day))
+            CallPrivate(GetPrivateProperty(Form, "CalendarDailyTax"), "OnDateSelected", New DateRangeEventArgs(Day, Day))
             Application.DoEvents()
 
             Dim Bmw As DataGridViewRow = Row(Form.NewDataAVGView, "BMW")
@@ -71,7 +70,7 @@ Public Class CorrelationTests
         Using Answers As New UserAnswers(), Form As New MainForm
             Form.Show()
             Application.DoEvents()
-            CallPrivate(CType(GetPrivate(Form, "CalendarDailyTax"), MonthCalendar), "OnDateSelected", New DateRangeEventArgs(Day, Day))
+            CallPrivate(GetPrivateProperty(Form, "CalendarDailyTax"), "OnDateSelected", New DateRangeEventArgs(Day, Day))
             Row(Form.NewDataAVGView, "SEAT").Cells("Selected").Value = True
             CallPrivate(Form, "ToolStripUpdateAllRev_Click", Form, EventArgs.Empty)
             Assert.Equal(2, Answers.Answered)
@@ -93,7 +92,7 @@ Public Class CorrelationTests
         Using Answers As New UserAnswers() With {.Cancel = True}, Form As New MainForm
             Form.Show()
             Application.DoEvents()
-            CallPrivate(CType(GetPrivate(Form, "CalendarDailyTax"), MonthCalendar), "OnDateSelected", New DateRangeEventArgs(Day, Day))
+            CallPrivate(GetPrivateProperty(Form, "CalendarDailyTax"), "OnDateSelected", New DateRangeEventArgs(Day, Day))
             Application.DoEvents()
             Dim Grid As DataGridView = Form.NewDataAVGView
             CType(GetPrivateField(Form, "ViewRecordsNeededForCorrelationsCHK"), CheckBox).Checked = False ' all rows shown

@@ -1,6 +1,5 @@
 Imports System.Data.SqlClient
 Imports System.Drawing
-Imports System.Reflection
 
 ''' <summary>Allrev library, segmentation, manual correction and ministry-file listing (registrations of May 2026).</summary>
 Public Class LibraryAndRulesTests
@@ -109,8 +108,7 @@ Public Class LibraryAndRulesTests
                            Dim Popup As SegmentPopupForm = Application.OpenForms.OfType(Of SegmentPopupForm)().Single()
                            ' The two rows swap places while the popup is open; the pick still goes to the clicked vehicle.
                            Grid.Sort(Grid.Columns("ID"), If(CInt(Grid.Rows(0).Cells("ID").Value) < CInt(Grid.Rows(1).Cells("ID").Value), System.ComponentModel.ListSortDirection.Descending, System.ComponentModel.ListSortDirection.Ascending))
-                           Dim Chips As List(Of Button) = Popup.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of Button)().ToList()
-                           Dim Chip As Button = Chips.First(Function(b) b.Text.StartsWith(Value & " "))
+                           Dim Chip As Button = Popup.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of Button)().First(Function(b) b.Text.StartsWith(Value & " "))
                            Assert.Equal(Color.LightGreen, Chip.BackColor)
                            Chip.PerformClick()
                            Application.DoEvents()
@@ -136,7 +134,7 @@ Public Class LibraryAndRulesTests
         Using Form As New MainForm
             Form.Show()
             Application.DoEvents()
-            CallPrivate(CType(GetPrivate(Form, "CalendarDailyTax"), MonthCalendar), "OnDateSelected", New DateRangeEventArgs(Day, Day))
+            CallPrivate(GetPrivateProperty(Form, "CalendarDailyTax"), "OnDateSelected", New DateRangeEventArgs(Day, Day))
             Application.DoEvents()
             Dim Grid As DataGridView = Form.NewDataAVGView
             Dim Row As DataGridViewRow = Grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) r.Cells("OriginalMake").Value.ToString() = "LIBSEL")
@@ -263,7 +261,7 @@ Public Class CarRulesTests
             Using Form As New MainForm
                 Form.Show()
                 Application.DoEvents()
-                CallPrivate(CType(GetPrivate(Form, "CalendarDailyTax"), MonthCalendar), "OnDateSelected", New DateRangeEventArgs(Day, Day))
+                CallPrivate(GetPrivateProperty(Form, "CalendarDailyTax"), "OnDateSelected", New DateRangeEventArgs(Day, Day))
                 Application.DoEvents()
                 Dim Row As DataGridViewRow = Form.NewDataAVGView.Rows.Cast(Of DataGridViewRow)().First(Function(r) r.Cells("OriginalMake").Value.ToString() = "LIBFIAT")
                 Assert.Equal({"FIAT", "PANDA", "PANDA CITY"}, {Row.Cells("Make").Value, Row.Cells("Model").Value, Row.Cells("Range").Value})

@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports System.Text
 Imports System.Text.RegularExpressions
 Imports iTextSharp.text.pdf
@@ -138,8 +137,7 @@ Public Class ReportTests
             Using Answers As New UserAnswers(), Form As New ReportingForm
                 Form.Show()
                 Application.DoEvents()
-                Dim Shown As DataTable = CType(Form.ReportingDGV.DataSource, DataTable)
-                Assert.Equal({900001, 900002}, Shown.Select("MAKE = 'REPDUP'").Select(Function(r) CInt(r("ID"))))
+                Assert.Equal({900001, 900002}, CType(Form.ReportingDGV.DataSource, DataTable).Select("MAKE = 'REPDUP'").Select(Function(r) CInt(r("ID"))))
                 Assert.Equal(1, Answers.Answered)
             End Using
         Finally
@@ -237,8 +235,6 @@ Public Class ReportTests
             Assert.Equal({"2026-06-06>2026-06-05", "2026-06-07>2026-06-08"}, Form.AlteredDatesFromUserSelection.Select(Function(p) $"{p.Key:yyyy-MM-dd}>{p.Value:yyyy-MM-dd}"))
         End Using
     End Sub
-
-    ''' <summary>While it lives, answers the program's modal dialogs as a user would: a message box with its first button (OK or Yes), the file picker with a file.</summary>
 
     ''' <summary>The text shown on a PDF's first page, "|" after each shown string, decoded through its font's ToUnicode map; the font must be the embedded DejaVuSans.</summary>
     Private Shared Function PdfText(pdfPath As String) As String

@@ -127,7 +127,7 @@ Public Class StartAndAdminTests
         End Using
     End Sub
 
-    ''' <summary>Release note 2.0.0.8 (4β): a tender vehicle deleted from the form can be entered again.</summary>
+    ''' <summary>A tender vehicle deleted from the form can be entered again.</summary>
     <Fact>
     Public Sub DeletedTenderVehicleCanBeEnteredAgain()
         Dim Vehicle As TenderClass = TenderVehicle()
@@ -180,8 +180,7 @@ Public Class StartAndAdminTests
             Using Form As New UtilitiesForm
                 SetPrivate(Form, "LoadAKRegistrationSettingsObject", Settings)
                 Assert.False(CBool(CallPrivate(Form, "UploadTheBackupFile", LocalFile)))
-                Dim Shown As Object = GetPrivateField(Form, "ErrorMessage")
-                Assert.Contains("Permission denied", CStr(Shown))
+                Assert.Contains("Permission denied", CStr(GetPrivateField(Form, "ErrorMessage")))
             End Using
         Finally
             VehicleStats.My.MySettings.Default("SftpPassword") = Password

@@ -61,7 +61,7 @@ Public Module FormAccess
         Return target.GetType().GetField(name, Members).GetValue(target)
     End Function
 
-    Public Function GetPrivate(target As Object, name As String) As Object
+    Public Function GetPrivateProperty(target As Object, name As String) As Object
         Return target.GetType().GetProperty(name, Members).GetValue(target)
     End Function
 
