@@ -29,11 +29,11 @@ Module Program
       Session.LoadMeta(pg)
     End Using
     If load IsNot Nothing Then Return LoadScript(load)
-    Dim l As New TcpListener(IPAddress.Loopback, Port)
-    l.Start()
+    Dim listener As New TcpListener(IPAddress.Loopback, Port)
+    listener.Start()
     Console.WriteLine($"SQL Server stand-in listening on 127.0.0.1:{Port} (PostgreSQL backend)")
     Do
-      Dim c = l.AcceptTcpClient()
+      Dim c = listener.AcceptTcpClient()
       Dim t As New Threading.Thread(Sub() Serve(c)) With {.IsBackground = True}
       t.Start()
     Loop
@@ -68,7 +68,7 @@ Module Program
   End Function
 
   Private Function ReadLogin(b As Byte(), ByRef user As String, ByRef pwd As String, ByRef db As String, ByRef host As String, ByRef app As String) As Integer
-    Dim f = Function(off As Integer, pw As Boolean) As String
+    Dim readString = Function(off As Integer, pw As Boolean) As String
               Dim o = BitConverter.ToUInt16(b, off), n = BitConverter.ToUInt16(b, off + 2)
               Dim bytes = b.Skip(o).Take(n * 2).ToArray()
               If pw Then
@@ -79,7 +79,7 @@ Module Program
               End If
               Return Encoding.Unicode.GetString(bytes)
             End Function
-    host = f(36, False) : user = f(40, False) : pwd = f(44, True) : app = f(48, False) : db = f(68, False)
+    host = readString(36, False) : user = readString(40, False) : pwd = readString(44, True) : app = readString(48, False) : db = readString(68, False)
     Return BitConverter.ToInt32(b, 8)
   End Function
 

@@ -453,11 +453,11 @@ Public Class Session
     For i = 0 To res.Cols.Count - 1
       Dim t = res.Cols(i).Type
       If t.Code = &H6A AndAlso t.Scale = 255 Then
-        Dim sc = 0
+        Dim maxScale = 0
         For Each r In res.Rows
-          If TypeOf r(i) Is Decimal Then sc = Math.Max(sc, (Decimal.GetBits(CDec(r(i)))(3) >> 16) And &HFF)
+          If TypeOf r(i) Is Decimal Then maxScale = Math.Max(maxScale, (Decimal.GetBits(CDec(r(i)))(3) >> 16) And &HFF)
         Next
-        t.Scale = CByte(Math.Min(sc, 18))
+        t.Scale = CByte(Math.Min(maxScale, 18))
       ElseIf t.Code = &HE7 AndAlso t.Len = -1 Then
         Dim mx = 1
         For Each r In res.Rows
@@ -600,8 +600,7 @@ Public Class Session
       Case TypeOf st Is SetVariableStatement
         Dim s = DirectCast(st, SetVariableStatement)
         Dim v = GetVar(s.Variable.Name)
-        Dim val = Eval(s.Expression, tr)
-        v.Value = Combine(v, s.AssignmentKind, val)
+        v.Value = Combine(v, s.AssignmentKind, Eval(s.Expression, tr))
         RowCount = 1
       Case TypeOf st Is SelectStatement : RunSelect(st, tr)
       Case TypeOf st Is InsertStatement
@@ -711,7 +710,6 @@ Public Class Session
           Dim what = If(el.TableElementType = TableElementType.Column, "COLUMN", "CONSTRAINT")
           Exec($"ALTER TABLE {tr.Name(s.SchemaObjectName)} DROP {what} IF EXISTS {Translator.Q(el.Name.Value)}", False)
         Next
-        ReloadMeta()
       Case TypeOf st Is AlterTableAlterColumnStatement
         Dim s = DirectCast(st, AlterTableAlterColumnStatement)
         Dim tbl = tr.Name(s.SchemaObjectName), col = Translator.Q(s.ColumnIdentifier.Value)
@@ -1064,10 +1062,6 @@ Public Class Session
     For Each p In pr.Parameters
       Dim a As New RpcArg With {.Name = p.Variable?.Name, .IsOutput = p.IsOutput}
       If TypeOf p.ParameterValue Is DefaultLiteral Then a.IsDefault = True Else a.Value = Eval(p.ParameterValue, tr)
-      If TypeOf p.ParameterValue Is VariableReference Then
-        Dim v As Var = Nothing
-        If sc.Vars.TryGetValue(DirectCast(p.ParameterValue, VariableReference).Name, v) Then a.Type = Nothing
-      End If
       args.Add(a)
     Next
     Dim rc = CallProc(name, args)
@@ -1235,9 +1229,6 @@ Public Class Session
     SyncLock MetaLock : Meta = m : End SyncLock
   End Sub
 
-  Private Sub ReloadMeta()
-  End Sub
-
   Private Sub SaveMeta(low As String, tm As TableMeta)
     ResetParams()
     Exec($"DELETE FROM tsql_meta WHERE tbl = {AddParam("nvarchar(300)", low)}", False)
@@ -1271,7 +1262,7 @@ Public Class Session
       p.WaitForExit()
       If p.ExitCode <> 0 Then Throw New TsqlError(3013, "BACKUP DATABASE is terminating abnormally. " & err.Trim(), 16)
     End Using
-    Dim pages = CLng(New FileInfo(path).Length \ 8192 + 1)
+    Dim pages = New FileInfo(path).Length \ 8192 + 1
     Info("100 percent processed.", 3211)
     Info($"BACKUP DATABASE successfully processed {pages} pages in {sw.Elapsed.TotalSeconds:0.000} seconds ({pages * 8192 / 1048576.0 / Math.Max(sw.Elapsed.TotalSeconds, 0.001):0.000} MB/sec).", 3014)
     Done(&HE0, 0, False)
@@ -1312,7 +1303,7 @@ Public Class Session
     Raw(Program.SetupSql)
     LoadMeta(Pg)
     SyncLock ProcCache : ProcCache.Clear() : End SyncLock
-    Dim pages = CLng(New FileInfo(path).Length \ 8192 + 1)
+    Dim pages = New FileInfo(path).Length \ 8192 + 1
     Info($"Processed {pages} pages for database '{db}', file '{db}' on file 1.", 4035)
     Info($"RESTORE DATABASE successfully processed {pages} pages in {sw.Elapsed.TotalSeconds:0.000} seconds ({pages * 8192 / 1048576.0 / Math.Max(sw.Elapsed.TotalSeconds, 0.001):0.000} MB/sec).", 3014)
     Done(&HE0, 0, False)
@@ -1332,8 +1323,7 @@ Public Class Session
       Dim r As New BinaryReader(New MemoryStream(payload), Encoding.Unicode)
       Dim types As New List(Of TdsType), rows As New List(Of Object())
       While r.BaseStream.Position < r.BaseStream.Length
-        Dim tok = r.ReadByte()
-        Select Case tok
+        Select Case r.ReadByte()
           Case &H81
             Dim n = r.ReadUInt16()
             If n = &HFFFF Then Continue While
@@ -1427,8 +1417,7 @@ Public Class Session
   Public Function RunRpc(name As String, args As List(Of RpcArg)) As Boolean
     Dim ok = True
     Try
-      Dim rc = CallProc(name, args)
-      Out.ReturnStatus(rc)
+      Out.ReturnStatus(CallProc(name, args))
     Catch ex As TsqlError
       SendError(ex) : ok = False
     Catch ex As ReturnSignal

@@ -435,13 +435,9 @@ Public Class Translator
 
   ' ---- statements ----
 
-  Public Function OutputCols(o As OutputClause, deleted As Boolean) As String
+  Public Function OutputCols(o As OutputClause) As String
     If o Is Nothing Then Return ""
-    Dim cols = o.SelectColumns.Select(Function(c)
-                                         Dim s = E(c)
-                                         s = Text.RegularExpressions.Regex.Replace(s, """(inserted|deleted)""\s*\.\s*", "")
-                                         Return s
-                                       End Function)
+    Dim cols = o.SelectColumns.Select(Function(c) Text.RegularExpressions.Regex.Replace(E(c), """(inserted|deleted)""\s*\.\s*", ""))
     Return " RETURNING " & String.Join(", ", cols)
   End Function
 
@@ -455,7 +451,7 @@ Public Class Translator
     Else
       sb.Append(" " & E(sp.InsertSource))
     End If
-    sb.Append(OutputCols(sp.OutputClause, False))
+    sb.Append(OutputCols(sp.OutputClause))
     Return sb.ToString()
   End Function
 
@@ -499,7 +495,7 @@ Public Class Translator
       If sp.FromClause IsNot Nothing Then sb.Append(" " & E(sp.FromClause))
       If sp.WhereClause IsNot Nothing Then sb.Append(" " & E(sp.WhereClause))
     End If
-    sb.Append(OutputCols(sp.OutputClause, False))
+    sb.Append(OutputCols(sp.OutputClause))
     Return sb.ToString()
   End Function
 
@@ -535,7 +531,7 @@ Public Class Translator
       sb.Append($"DELETE FROM {table}")
       If sp.WhereClause IsNot Nothing Then sb.Append(" " & E(sp.WhereClause))
     End If
-    sb.Append(OutputCols(sp.OutputClause, True))
+    sb.Append(OutputCols(sp.OutputClause))
     Return sb.ToString()
   End Function
 
