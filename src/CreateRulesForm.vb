@@ -567,13 +567,13 @@ Public Class CreateRulesForm
         CMBCarRulesAdditionsCharactersCodesRange.SelectionChangeCommitted, CheckBoxForRange.CheckedChanged,
         AdditionTextForModel.TextChanged, AdditionTextForModel.Leave, CMBCarRulesAdditionsCharactersCodesModel.SelectionChangeCommitted,
         CheckBoxForModel.CheckedChanged
-        ' ImportRules ends enabled only if this flag is still True at the end. A failing check
-        ' ANDs it with PartA, which is always False. A passing check ANDs it with PartB, which is
+        ' ImportRules ends enabled only if AllChecksPassed is still True at the end. A failing check
+        ' ANDs it with CheckFailed, which is always False. A passing check ANDs it with CheckPassed, which is
         ' always True. So one failure keeps it False for the rest of the run. Example: A picked
         ' and match A empty gives True And True, then True And False = False.
-        Dim OverallValidityPassedPartA As Boolean = False
-        Dim OverallValidityPassedPartB As Boolean = True
-        Dim OverallValidityFailedPartA As Boolean = True
+        Dim CheckFailed As Boolean = False
+        Dim CheckPassed As Boolean = True
+        Dim AllChecksPassed As Boolean = True
         Try
             ' The final labels are rebuilt before the checks, so every event wired here also
             ' refreshes the preview.
@@ -587,18 +587,18 @@ Public Class CreateRulesForm
             TranslateRule.Clear()
 
             If cmbCriteriaA.SelectedIndex = -1 Then
-                OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartA
+                AllChecksPassed = AllChecksPassed And CheckFailed
                 Label4.BackColor = Color.LightCoral
             Else
-                OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartB
+                AllChecksPassed = AllChecksPassed And CheckPassed
                 Label4.BackColor = Control.DefaultBackColor
             End If
 
             If cmbCriteriaMatchA.SelectedIndex = -1 Then
-                OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartA
+                AllChecksPassed = AllChecksPassed And CheckFailed
                 Label5.BackColor = Color.LightCoral
             Else
-                OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartB
+                AllChecksPassed = AllChecksPassed And CheckPassed
                 Label5.BackColor = Control.DefaultBackColor
             End If
 
@@ -606,40 +606,40 @@ Public Class CreateRulesForm
             ' skipped.
             If CheckBoxUseOfB.Checked = False Then
                 If cmbCriteriaB.SelectedIndex = -1 Then
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartA
+                    AllChecksPassed = AllChecksPassed And CheckFailed
                     Label9.BackColor = Color.LightCoral
                 Else
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartB
+                    AllChecksPassed = AllChecksPassed And CheckPassed
                     Label9.BackColor = Control.DefaultBackColor
                 End If
 
                 If cmbCriteriaMatchB.SelectedIndex = -1 Then
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartA
+                    AllChecksPassed = AllChecksPassed And CheckFailed
                     Label8.BackColor = Color.LightCoral
                 Else
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartB
+                    AllChecksPassed = AllChecksPassed And CheckPassed
                     Label8.BackColor = Control.DefaultBackColor
                 End If
 
                 If CriteriaBTextBoxResults.Text.Length = 0 Then
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartA
+                    AllChecksPassed = AllChecksPassed And CheckFailed
                     CriteriaBTextBoxResults.BackColor = Color.LightCoral
                 Else
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartB
+                    AllChecksPassed = AllChecksPassed And CheckPassed
                     CriteriaBTextBoxResults.BackColor = Control.DefaultBackColor
                 End If
             End If
 
             If CheckBoxForMake.Checked Then
                 If CMBCarRulesAdditionsCharactersCodesMake.SelectedIndex = -1 Then
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartA
+                    AllChecksPassed = AllChecksPassed And CheckFailed
                     CheckBoxForMake.BackColor = Color.LightCoral
                 Else
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartB
+                    AllChecksPassed = AllChecksPassed And CheckPassed
                     CheckBoxForMake.BackColor = Control.DefaultBackColor
                 End If
                 If String.IsNullOrEmpty(AdditionTextForMake.Text) Then
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartA
+                    AllChecksPassed = AllChecksPassed And CheckFailed
                     AdditionTextForMake.BackColor = Color.LightCoral
                 Else
                     AdditionTextForMake.BackColor = Control.DefaultBackColor
@@ -647,44 +647,44 @@ Public Class CreateRulesForm
             End If
             If CheckBoxForModel.Checked Then
                 If CMBCarRulesAdditionsCharactersCodesModel.SelectedIndex = -1 Then
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartA
+                    AllChecksPassed = AllChecksPassed And CheckFailed
                     CheckBoxForModel.BackColor = Color.LightCoral
                 Else
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartB
+                    AllChecksPassed = AllChecksPassed And CheckPassed
                     CheckBoxForModel.BackColor = Control.DefaultBackColor
                 End If
                 If String.IsNullOrEmpty(AdditionTextForModel.Text) Then
                     AdditionTextForModel.BackColor = Color.LightCoral
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartA
+                    AllChecksPassed = AllChecksPassed And CheckFailed
                 Else
                     AdditionTextForModel.BackColor = Control.DefaultBackColor
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartB
+                    AllChecksPassed = AllChecksPassed And CheckPassed
                 End If
             End If
             If CheckBoxForRange.Checked Then
                 If CMBCarRulesAdditionsCharactersCodesRange.SelectedIndex = -1 Then
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartA
+                    AllChecksPassed = AllChecksPassed And CheckFailed
                     CheckBoxForRange.BackColor = Color.LightCoral
                 Else
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartB
+                    AllChecksPassed = AllChecksPassed And CheckPassed
                     CheckBoxForRange.BackColor = Control.DefaultBackColor
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And True
+                    AllChecksPassed = AllChecksPassed And True
                 End If
 
                 If String.IsNullOrEmpty(AdditionTextForRange.Text) Then
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartA
+                    AllChecksPassed = AllChecksPassed And CheckFailed
                     AdditionTextForRange.BackColor = Color.LightCoral
                 Else
                     AdditionTextForRange.BackColor = Control.DefaultBackColor
-                    OverallValidityFailedPartA = OverallValidityFailedPartA And OverallValidityPassedPartB
+                    AllChecksPassed = AllChecksPassed And CheckPassed
                 End If
             End If
         Catch ex As Exception
-            OverallValidityFailedPartA = False
+            AllChecksPassed = False
         End Try
 
         ' A thrown check sets the flag False, so an error leaves the button disabled.
-        ImportRules.Enabled = OverallValidityFailedPartA
+        ImportRules.Enabled = AllChecksPassed
     End Sub
 
     Private Sub ImportRules_Click(sender As Object, e As EventArgs) Handles ImportRules.Click

@@ -124,10 +124,9 @@ Partial Public Class MainForm
     End Function
 
     ''' <summary>
-    ''' BelowTonnage, AboveTonnage and CarCode hold make, model and range, in that order, as AddItem
-    ''' stores them. Returns Nothing with a message when empty or inconsistent.
+    ''' Make, Model and Range are stored by AddItem. Returns Nothing with a message when empty or inconsistent.
     ''' </summary>
-    Public Function CheckMakeModelRange(dict As Dictionary(Of Integer, List(Of (CntAlreadyImported As Integer, CntShouldExistsPerID As Integer, BelowTonnage As String, AboveTonnage As String, CarCode As String))), ByRef message As String) As (String, String, String, Integer)?
+    Public Function CheckMakeModelRange(dict As Dictionary(Of Integer, List(Of (CntAlreadyImported As Integer, CntShouldExistsPerID As Integer, Make As String, Model As String, Range As String))), ByRef message As String) As (String, String, String, Integer)?
         message = String.Empty
 
         If dict Is Nothing OrElse dict.Count = 0 Then
@@ -144,9 +143,9 @@ Partial Public Class MainForm
         For Each kvp In dict
             If kvp.Value IsNot Nothing AndAlso kvp.Value.Count > 0 Then
                 Dim first = kvp.Value(0)
-                referenceMake = first.BelowTonnage
-                referenceModel = first.AboveTonnage
-                referenceRange = first.CarCode
+                referenceMake = first.Make
+                referenceModel = first.Model
+                referenceRange = first.Range
                 isInitialized = True
                 Exit For
             End If
@@ -164,9 +163,9 @@ Partial Public Class MainForm
                 ' An entry differs if its make or model, or its range, does not match, ignoring
                 ' case. Values added through AddItem are never Nothing, because null columns
                 ' become empty strings.
-                If Not (item.BelowTonnage.Equals(referenceMake, StringComparison.OrdinalIgnoreCase) AndAlso
-                    item.AboveTonnage.Equals(referenceModel, StringComparison.OrdinalIgnoreCase)) OrElse
-                    Not item.CarCode.Equals(referenceRange, StringComparison.OrdinalIgnoreCase) Then
+                If Not (item.Make.Equals(referenceMake, StringComparison.OrdinalIgnoreCase) AndAlso
+                    item.Model.Equals(referenceModel, StringComparison.OrdinalIgnoreCase)) OrElse
+                    Not item.Range.Equals(referenceRange, StringComparison.OrdinalIgnoreCase) Then
                     differentKeys.Add(kvp.Key)
                     ' Leaves only the inner loop, so each key is recorded once.
                     Exit For
@@ -187,7 +186,7 @@ Partial Public Class MainForm
 
     Public Sub AddItem(ByVal id As Integer, HowManyCntAlreadyImported As Integer, HowManyCntShouldExistsPerID As Integer, ByVal make As String, ByVal model As String, ByVal range As String)
         If Not ReturnedIDMakeModelDictionary.ContainsKey(id) Then
-            ReturnedIDMakeModelDictionary(id) = New List(Of (CntAlreadyImported As Integer, CntShouldExistsPerID As Integer, BelowTonnage As String, AboveTonnage As String, CarCode As String))()
+            ReturnedIDMakeModelDictionary(id) = New List(Of (CntAlreadyImported As Integer, CntShouldExistsPerID As Integer, Make As String, Model As String, Range As String))()
         End If
 
         ' Tuple of the counts and (make, model, range)

@@ -336,31 +336,31 @@ Partial Public Class MainForm
                 ' Items 2 to 4 always stay False. Tuples are immutable, so a new one is built once
                 ' the two flags are known.
                 Dim WhatIsChanged As New Tuple(Of Boolean, Boolean, Boolean, Boolean, Boolean)(False, False, False, False, False)
-                Dim Categ_Of_Car_ItemOneIsEditable As Boolean = WhatIsChanged.Item1
-                Dim Smallness_of_Car_ItemTwoIsEditable As Boolean = WhatIsChanged.Item2
-                Dim Engine_Power_ItemThreeIsEditable As Boolean = WhatIsChanged.Item3
-                Dim Fuel_ItemFourIsEditable As Boolean = WhatIsChanged.Item4
-                Dim Frame_Work_ItemFiveIsEditable As Boolean = WhatIsChanged.Item5
+                Dim IsCarCodeChanged As Boolean = WhatIsChanged.Item1
+                Dim IsMakeChanged As Boolean = WhatIsChanged.Item2
+                Dim IsModelChanged As Boolean = WhatIsChanged.Item3
+                Dim IsRangeChanged As Boolean = WhatIsChanged.Item4
+                Dim IsFuelCodeChanged As Boolean = WhatIsChanged.Item5
 
                 ' Only the presence of the key is tested; the Boolean stored in EditableFuelCode
                 ' is never read here. A fuel code found in it makes Item5 False.
                 If EditableFuelCode.ContainsKey(NewCar.InitialFuelCode) Then
-                    Frame_Work_ItemFiveIsEditable = False
+                    IsFuelCodeChanged = False
                 Else
-                    Frame_Work_ItemFiveIsEditable = True
+                    IsFuelCodeChanged = True
                 End If
 
                 ' The same applies to the vehicle code: finding it in EditableCarTypeCode makes
                 ' Item1 False.
                 If EditableCarTypeCode.ContainsKey(NewCar.CarCode) Then
-                    Categ_Of_Car_ItemOneIsEditable = False
+                    IsCarCodeChanged = False
                 Else
-                    Categ_Of_Car_ItemOneIsEditable = True
+                    IsCarCodeChanged = True
                 End If
 
-                WhatIsChanged = Tuple.Create(Categ_Of_Car_ItemOneIsEditable, Smallness_of_Car_ItemTwoIsEditable,
-                                             Engine_Power_ItemThreeIsEditable, Fuel_ItemFourIsEditable,
-                                             Frame_Work_ItemFiveIsEditable)
+                WhatIsChanged = Tuple.Create(IsCarCodeChanged, IsMakeChanged,
+                                             IsModelChanged, IsRangeChanged,
+                                             IsFuelCodeChanged)
 
                 NewCar.WhatIsChanged = WhatIsChanged
 
@@ -424,7 +424,7 @@ Partial Public Class MainForm
             If e.RowIndex >= 0 AndAlso NewDataAVGView.Columns(e.ColumnIndex).Name.Equals("Selected", StringComparison.OrdinalIgnoreCase) Then
 
                 ' Enable/disable the update button
-                Dim HasAnySelectionAs As Boolean = NewDataAVGView.Rows.Cast(Of DataGridViewRow)().
+                Dim HasAnySelection As Boolean = NewDataAVGView.Rows.Cast(Of DataGridViewRow)().
                                   Any(Function(r) Convert.ToBoolean(r.Cells("Selected").Value))
 
                 ' The count covers every grid row. With 1 selected row the message uses the
@@ -433,8 +433,8 @@ Partial Public Class MainForm
                                    .Count(Function(r) Convert.ToBoolean(r.Cells("Selected").Value))
 
                 ' The update button is enabled only while at least one row is checked.
-                ToolStripUpdateAllRev.Enabled = HasAnySelectionAs
-                If HasAnySelectionAs = True Then
+                ToolStripUpdateAllRev.Enabled = HasAnySelection
+                If HasAnySelection = True Then
                     UpdateStatusLabel(1, $"{If(selectedCount = 1, "Έχει ", "'Εχουν")} επιλεγεί {selectedCount.ToString()}{If(selectedCount = 1, " εγγραφή", " εγγραφές")} για ενημέρωση της βάσης.", Color.LightBlue)
                 Else
                     UpdateStatusLabel(1, "", System.Windows.Forms.Control.DefaultBackColor)
