@@ -39,7 +39,7 @@ Public Class DeleteMinistryFilesForm
         DeletedADV.CurrentCell = Nothing
     End Sub
 
-    Private Sub DataGridView1_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs) Handles DeletedADV.CellFormatting
+    Private Sub DeletedADV_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs) Handles DeletedADV.CellFormatting
         Dim dgv As DataGridView = CType(sender, DataGridView)
 
         ' Check if the row index is valid

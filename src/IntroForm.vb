@@ -7,7 +7,7 @@ Public Class IntroForm
     Private Sub ButtonEnter_Click(sender As Object, e As EventArgs) Handles ButtonEnter.Click
         MainForm.ShowDialog()
     End Sub
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles ExitButton.Click
+    Private Sub ExitButton_Click(sender As Object, e As EventArgs) Handles ExitButton.Click
         Me.Close()
     End Sub
     Private Sub ButtonLoadMinistryData_Click(sender As Object, e As EventArgs) Handles ButtonLoadMinistryData.Click
@@ -90,7 +90,7 @@ Public Class IntroForm
             Return False
         End Try
     End Function
-    Private Sub Button1_Click_1(sender As Object, e As EventArgs) Handles ButtonUtilities.Click
+    Private Sub ButtonUtilities_Click(sender As Object, e As EventArgs) Handles ButtonUtilities.Click
         UtilitiesForm.Width = Me.Width
         UtilitiesForm.Height = Me.Height
         UtilitiesForm.ShowDialog()

@@ -136,8 +136,7 @@ Public Class LibraryForm
             modelcmb.Enabled = Me.Enabled
             modelcmb.DropDownStyle = ComboBoxStyle.DropDownList
             ' Models are listed by make only; the vehicle code does not narrow this list.
-            Dim WDT As DataTable = GetDataTableBySendingACommand("SELECT DISTINCT MODEL FROM [Allrev] WHERE MAKE = '" & EscapeQuotes(makecmb.SelectedValue) & "' ORDER BY MODEL", ErrorLog)
-            modelcmb.DataSource = WDT
+            modelcmb.DataSource = GetDataTableBySendingACommand("SELECT DISTINCT MODEL FROM [Allrev] WHERE MAKE = '" & EscapeQuotes(makecmb.SelectedValue) & "' ORDER BY MODEL", ErrorLog)
             modelcmb.DisplayMember = "MODEL"
             modelcmb.ValueMember = "MODEL"
             modelcmb.AutoSize = True
@@ -241,10 +240,10 @@ Public Class LibraryForm
             UpdateStatusLabel(2, "", Color.Transparent)
             Application.DoEvents()
 
-            Dim ERRR As String = ""
-            Dim dt As DataTable = ExecuteSPToDataTable(ERRR, "GetAllRevDataAndAlsoDailyDataForSpecificMonthSP", "SelectedMonth", SelectedMonthKey)
+            Dim ErrorText As String = ""
+            Dim dt As DataTable = ExecuteSPToDataTable(ErrorText, "GetAllRevDataAndAlsoDailyDataForSpecificMonthSP", "SelectedMonth", SelectedMonthKey)
             If dt Is Nothing Then
-                MessageBox.Show("Αδυναμία λήψης στοιχείων λόγω λάθους : " & ERRR)
+                MessageBox.Show("Αδυναμία λήψης στοιχείων λόγω λάθους : " & ErrorText)
                 drop.Close()
                 Exit Sub
             End If
@@ -624,11 +623,11 @@ Public Class LibraryForm
 
                             Dim ChangesFromAllrev As New VehicleInfoFromTaxToAllRevClass With {.Make = makeVal.ToString, .Model = modelVal.ToString, .Range = rangeVal.ToString}
                             Dim ChangesFromDailyTax As New VehicleInfoFromTaxToAllRevClass
-                            Dim DailyTaxResultID = ChangesFromDailyTax.ChangesFromAllRevImportedToDailyTax()
+                            Dim UpdatedFromAllRevCode = ChangesFromDailyTax.ChangesFromAllRevImportedToDailyTax()
 
                             ' Only the registrations of a changed row are rewritten. The return values
                             ' are summed into TotalUpdatedDailyTaxRecords.
-                            TotalUpdatedDailyTaxRecords += UpdateDailyTaxMakeModelRangeByIDFromAllRevSP(My.Settings.VehicleStatsConnectionString, ChangesFromAllrev, CInt(row("ID", DataRowVersion.Original)), DailyTaxResultID)
+                            TotalUpdatedDailyTaxRecords += UpdateDailyTaxMakeModelRangeByIDFromAllRevSP(My.Settings.VehicleStatsConnectionString, ChangesFromAllrev, CInt(row("ID", DataRowVersion.Original)), UpdatedFromAllRevCode)
                             End If
                         Next
                         ' AcceptChanges runs only after a successful commit. On any failure the

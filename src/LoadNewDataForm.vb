@@ -28,7 +28,7 @@ Public Class LoadNewDataForm
     End Sub
     Private Sub LoadChartData()
 
-        Dim chartData As DataTable = GetSampleData()
+        Dim chartData As DataTable = GetDailyCountsOfLast90Days()
         BindCombinedCharts(chartData)
     End Sub
 
@@ -184,9 +184,9 @@ Public Class LoadNewDataForm
 
                 ' A non-empty note means the date falls on a holiday or weekend. The date goes
                 ' into the dialog, where the user picks a replacement date.
-                Dim ReversedDate As String = WorkingModule.GetVacationOrWeekendNote(r, _VacationNotesByDate)
-                If Not String.IsNullOrEmpty(ReversedDate) Then
-                    AlternationLoadingDatesForm.AlterDataGridView.Rows.Add(r, ReversedDate, Nothing)
+                Dim VacationNote As String = WorkingModule.GetVacationOrWeekendNote(r, _VacationNotesByDate)
+                If Not String.IsNullOrEmpty(VacationNote) Then
+                    AlternationLoadingDatesForm.AlterDataGridView.Rows.Add(r, VacationNote, Nothing)
                     FoundVacationPeriod = True
                 End If
             Next
@@ -872,7 +872,7 @@ Public Class LoadNewDataForm
     End Function
 
 
-    Private Function GetSampleData() As DataTable
+    Private Function GetDailyCountsOfLast90Days() As DataTable
         ' The casts give the column types GetMonthlySummary expects. The 90-day window is measured
         ' from the server's current date and time, not from midnight.
         Dim query As String = "SELECT DISTINCT CAST([Ημερομηνία Ταξινόμησης] AS datetime) AS [Ημερομηνία Ταξινόμησης],

@@ -86,21 +86,21 @@ Partial Public Class MainForm
                 Next
 
                 ' c is reused across rows, so CNTPerID here comes from the last row read.
-                Dim ts As (Dictionary(Of Integer, List(Of (Integer, Integer, String, String, String))), Dictionary(Of Integer, List(Of (Integer, Integer, String, String, String)))) = c.FilterAndCheck(c.CNTPerID, ReturnedIDMakeModelDictionary)
+                Dim FilterResult As (Dictionary(Of Integer, List(Of (Integer, Integer, String, String, String))), Dictionary(Of Integer, List(Of (Integer, Integer, String, String, String)))) = c.FilterAndCheck(c.CNTPerID, ReturnedIDMakeModelDictionary)
                 ' A result is taken directly only when exactly one ID with exactly one entry
                 ' remains.
-                If ts.Item1.Count = 1 Then
-                    Dim kv As KeyValuePair(Of Integer, List(Of (Integer, Integer, String, String, String))) = ts.Item1.Single
+                If FilterResult.Item1.Count = 1 Then
+                    Dim kv As KeyValuePair(Of Integer, List(Of (Integer, Integer, String, String, String))) = FilterResult.Item1.Single
 
                     If kv.Value.Count = 1 Then
-                        Dim op As (Integer, Integer, String, String, String) = kv.Value.Single
-                        ReturningResult = New Tuple(Of Boolean, String, String, String, Integer, String)(True, op.Item3, op.Item4, op.Item5, ts.Item1.Keys.First, "")
+                        Dim MatchEntry As (Integer, Integer, String, String, String) = kv.Value.Single
+                        ReturningResult = New Tuple(Of Boolean, String, String, String, Integer, String)(True, MatchEntry.Item3, MatchEntry.Item4, MatchEntry.Item5, FilterResult.Item1.Keys.First, "")
                     End If
                 Else
                     ' Otherwise the rules whose criteria all matched must agree on make, model and range.
-                    If ts.Item1.Count > 0 Then
+                    If FilterResult.Item1.Count > 0 Then
                         Dim ErrorMessage As String = String.Empty
-                        Dim result = CheckMakeModelRange(ts.Item1, ErrorMessage)
+                        Dim result = CheckMakeModelRange(FilterResult.Item1, ErrorMessage)
 
                         If Not result.HasValue Then
                             ' result is Nothing => meaning there is an issue

@@ -394,12 +394,12 @@ Partial Public Class MainForm
             If row Is Nothing Then Return
 
             ' check the ID cell
-            Dim nextid As Object = row.Cells("ID").Value
-            Dim removing As Boolean = (nextid Is Nothing _
-                               OrElse String.IsNullOrWhiteSpace(nextid.ToString()))
+            Dim RowIDValue As Object = row.Cells("ID").Value
+            Dim HasNoID As Boolean = (RowIDValue Is Nothing _
+                               OrElse String.IsNullOrWhiteSpace(RowIDValue.ToString()))
             ' A row with a non-blank ID is unchecked again. Writing False raises CellValueChanged,
             ' which recounts the selection.
-            If Not removing Then
+            If Not HasNoID Then
 
                 'A row that already has a key in the data table cannot be selected
                 row.Cells("Selected").Value = False

@@ -166,8 +166,8 @@ Partial Public Class MainForm
 
             ' Both parts come back as empty strings when the car code is unknown or the build
             ' fails, and they are still passed on.
-            Dim elaFinal As Tuple(Of String, String) = CreateURLFromCellClick(selectedRow)
-            GetDataFromWeb(elaFinal.Item1, elaFinal.Item2)
+            Dim UrlAndVehicleLabel As Tuple(Of String, String) = CreateURLFromCellClick(selectedRow)
+            GetDataFromWeb(UrlAndVehicleLabel.Item1, UrlAndVehicleLabel.Item2)
 
             NewDataAVGView.SelectionMode = DataGridViewSelectionMode.CellSelect
         End If
@@ -253,8 +253,8 @@ Partial Public Class MainForm
             Dim firstDataRow As DataGridViewRow = NewDataAVGView.Rows.Cast(Of DataGridViewRow)().FirstOrDefault(Function(rowI) DirectCast(rowI.DataBoundItem, System.Data.DataRowView)("UniqueID") = RowOfSelectedCell("UniqueID"))
 
             If firstDataRow Is Nothing Then Exit Sub
-            Dim elaFinal As Tuple(Of String, String) = CreateURLFromCellClick(firstDataRow)
-            ExecuteUpdateOnkWat(firstDataRow, firstDataRow.Cells("Κωδικός Οχήματος").Value?.ToString.Trim, elaFinal, row.Cells("Model").Value?.ToString.Trim, value, "", True, False, True)
+            Dim UrlAndVehicleLabel As Tuple(Of String, String) = CreateURLFromCellClick(firstDataRow)
+            ExecuteUpdateOnkWat(firstDataRow, firstDataRow.Cells("Κωδικός Οχήματος").Value?.ToString.Trim, UrlAndVehicleLabel, row.Cells("Model").Value?.ToString.Trim, value, "", True, False, True)
         End If
 
         Try
@@ -283,25 +283,25 @@ Partial Public Class MainForm
         Try
             If UserSelectionsOnCellsDictionary IsNot Nothing Then
                 If UserSelectionsOnCellsDictionary.ContainsKey(CInt(InputDRV("UniqueID"))) Then
-                    Dim elaEntry As CarRulesClass = UserSelectionsOnCellsDictionary(CInt(InputDRV("UniqueID")))
-                    Dim elaWhatChanges As Tuple(Of Boolean, Boolean, Boolean, Boolean, Boolean) = UserSelectionsOnCellsDictionary(CInt(InputDRV("UniqueID"))).WhatIsChanged
+                    Dim SelectionEntry As CarRulesClass = UserSelectionsOnCellsDictionary(CInt(InputDRV("UniqueID")))
+                    Dim WhatChanges As Tuple(Of Boolean, Boolean, Boolean, Boolean, Boolean) = UserSelectionsOnCellsDictionary(CInt(InputDRV("UniqueID"))).WhatIsChanged
 
                     ' All five values are copied from the row whichever column was edited.
-                    elaEntry.SetMake = InputDRV("Make").ToString.Trim
-                    elaEntry.SetModel = InputDRV("Model").ToString.Trim
-                    elaEntry.SetRange = InputDRV("Range").ToString.Trim
-                    elaEntry.SetFuelCode = InputDRV("Κωδικός Καυσίμου").ToString.Trim
-                    elaEntry.SetCarCode = InputDRV("Κωδικός Οχήματος").ToString.Trim
-                    If AlteredByUser.HasValue Then elaEntry.AlteredByUser = AlteredByUser.Value
-                    If AlteredByCarRules.HasValue Then elaEntry.AlteredByCarRules = AlteredByCarRules.Value
-                    If AlteredByFuelRules.HasValue Then elaEntry.AlteredByFuelRules = AlteredByFuelRules.Value
+                    SelectionEntry.SetMake = InputDRV("Make").ToString.Trim
+                    SelectionEntry.SetModel = InputDRV("Model").ToString.Trim
+                    SelectionEntry.SetRange = InputDRV("Range").ToString.Trim
+                    SelectionEntry.SetFuelCode = InputDRV("Κωδικός Καυσίμου").ToString.Trim
+                    SelectionEntry.SetCarCode = InputDRV("Κωδικός Οχήματος").ToString.Trim
+                    If AlteredByUser.HasValue Then SelectionEntry.AlteredByUser = AlteredByUser.Value
+                    If AlteredByCarRules.HasValue Then SelectionEntry.AlteredByCarRules = AlteredByCarRules.Value
+                    If AlteredByFuelRules.HasValue Then SelectionEntry.AlteredByFuelRules = AlteredByFuelRules.Value
 
                     'WhatIsChanged
-                    Dim IsCarCodeChanged As Boolean = elaWhatChanges.Item1
-                    Dim IsMakeChanged As Boolean = elaWhatChanges.Item2
-                    Dim IsModelChanged As Boolean = elaWhatChanges.Item3
-                    Dim IsRangeChanged As Boolean = elaWhatChanges.Item4
-                    Dim IsFuelCodeChanged As Boolean = elaWhatChanges.Item5
+                    Dim IsCarCodeChanged As Boolean = WhatChanges.Item1
+                    Dim IsMakeChanged As Boolean = WhatChanges.Item2
+                    Dim IsModelChanged As Boolean = WhatChanges.Item3
+                    Dim IsRangeChanged As Boolean = WhatChanges.Item4
+                    Dim IsFuelCodeChanged As Boolean = WhatChanges.Item5
                     ' With no column given, WhatIsChanged stays as it was.
                     If InputColumn IsNot Nothing Then
                         Select Case InputColumn.Name
@@ -318,11 +318,11 @@ Partial Public Class MainForm
                         End Select
                         ' Tuples are immutable, so a new one is built in the order CarCode, Make,
                         ' Model, Range, FuelCode.
-                        elaWhatChanges = System.Tuple.Create(IsCarCodeChanged, IsMakeChanged, IsModelChanged, IsRangeChanged, IsFuelCodeChanged)
-                        elaEntry.WhatIsChanged = elaWhatChanges
+                        WhatChanges = System.Tuple.Create(IsCarCodeChanged, IsMakeChanged, IsModelChanged, IsRangeChanged, IsFuelCodeChanged)
+                        SelectionEntry.WhatIsChanged = WhatChanges
                     End If
 
-                    UserSelectionsOnCellsDictionary(CInt(InputDRV("UniqueID"))) = elaEntry
+                    UserSelectionsOnCellsDictionary(CInt(InputDRV("UniqueID"))) = SelectionEntry
                 Else
                     UpdateStatusLabel(1, "⚠Δεν υπάρχει η καταχώρηση για τον UniqueID : " + InputDRV("UniqueID").ToString, Color.IndianRed)
                 End If
@@ -340,7 +340,6 @@ Partial Public Class MainForm
         Dim DefaultValue As Tuple(Of Boolean, Boolean, Boolean, Boolean, Boolean) = New Tuple(Of Boolean, Boolean, Boolean, Boolean, Boolean)(False, False, False, False, False)
 
         If UserSelectionsOnCellsDictionary.ContainsKey(UniqueID) Then
-            Dim elaEntry As CarRulesClass = UserSelectionsOnCellsDictionary(UniqueID)
             Return UserSelectionsOnCellsDictionary(UniqueID).WhatIsChanged
         End If
 

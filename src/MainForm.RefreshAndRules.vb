@@ -81,7 +81,7 @@ Partial Public Class MainForm
         Return False
     End Function
 
-    Private Sub DataGridView1_RowHeaderMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles NewDataAVGView.RowHeaderMouseClick
+    Private Sub NewDataAVGView_RowHeaderMouseClick(sender As Object, e As DataGridViewCellMouseEventArgs) Handles NewDataAVGView.RowHeaderMouseClick
 
         If e.RowIndex < 0 Then Return
 

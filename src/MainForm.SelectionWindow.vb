@@ -118,23 +118,23 @@ Partial Public Class MainForm
                 WantedLabelOrButtonToBePassedInSelectForm = NewDataAVGView.Columns(e.ColumnIndex).Name
                 ' Stays six empty strings when the column is none of the five lookup columns.
                 Dim SeekingFormElements As Tuple(Of String, String, String, String, String, String) = New Tuple(Of String, String, String, String, String, String)("", "", "", "", "", "")
-                Dim xcolumnname1 As String = String.Empty
+                Dim WorkingColumnName As String = String.Empty
                 Dim seekingdomaincontent As String = String.Empty
                 ' Either the header text or the column name may match. The dictionary key below
                 ' always comes from the header text.
                 If NewDataAVGView.Columns(e.ColumnIndex).HeaderText = "Model" Or NewDataAVGView.Columns(e.ColumnIndex).Name = "Model" Then
-                    xcolumnname1 = NewDataAVGView.Columns(e.ColumnIndex).HeaderText.ToUpper().Trim()
+                    WorkingColumnName = NewDataAVGView.Columns(e.ColumnIndex).HeaderText.ToUpper().Trim()
                     seekingdomaincontent = "Μοντέλου"
                     ' The tuple order is searched value, factory code, fuel code, make, model,
                     ' range. It is built before the Seeking flags clear any values, so the window
                     ' always gets the row's full values.
                     SeekingFormElements = New Tuple(Of String, String, String, String, String, String)(ModelStringValue, CType(KodikosErgostasiouValueNullable.Value, String), CType(NewFuelCodeValueNullable.Value, String), KodikosKatasxeuastiStringValue, ModelStringValue, RangeStringValue)
                     ' To Συγκεκριμένο Ακρωνύμιο της στήλης
-                    If DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Keys.Any(Function(x) x.Trim.ToUpper = xcolumnname1.Trim.ToUpper) Then
+                    If DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Keys.Any(Function(x) x.Trim.ToUpper = WorkingColumnName.Trim.ToUpper) Then
                         ' The lookup key is the header text, upper-cased and trimmed, so
                         ' dictionary keys must be stored that way unless the dictionary's comparer
                         ' ignores case. The Any check above matches case-insensitively.
-                        NewSeekingObject = DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Item(xcolumnname1.Trim.ToUpper)
+                        NewSeekingObject = DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Item(WorkingColumnName.Trim.ToUpper)
                         ' SeekingFactoryCode
                         If NewSeekingObject.SeekingFactoryCode = False Then
                             ' A False flag passes Nothing for that parameter instead of the row's
@@ -212,12 +212,12 @@ Partial Public Class MainForm
                     End If
                     DescriptionGridHeader = "Αναζήτηση βάση Model"
                 ElseIf NewDataAVGView.Columns(e.ColumnIndex).HeaderText = "Make" Or NewDataAVGView.Columns(e.ColumnIndex).Name = "Make" Then
-                    xcolumnname1 = NewDataAVGView.Columns(e.ColumnIndex).HeaderText.ToUpper().Trim()
+                    WorkingColumnName = NewDataAVGView.Columns(e.ColumnIndex).HeaderText.ToUpper().Trim()
                     seekingdomaincontent = "Κατασκευαστή"
                     SeekingFormElements = New Tuple(Of String, String, String, String, String, String)(KodikosKatasxeuastiStringValue, CType(KodikosErgostasiouValueNullable.Value, String), CType(NewFuelCodeValueNullable.Value, String), KodikosKatasxeuastiStringValue, ModelStringValue, RangeStringValue)
                     ' To Συγκεκριμένο Ακρωνύμιο της στήλης
-                    If DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Keys.Any(Function(x) x.Trim.ToUpper = xcolumnname1.Trim.ToUpper) Then
-                        NewSeekingObject = DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Item(xcolumnname1.Trim.ToUpper)
+                    If DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Keys.Any(Function(x) x.Trim.ToUpper = WorkingColumnName.Trim.ToUpper) Then
+                        NewSeekingObject = DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Item(WorkingColumnName.Trim.ToUpper)
                         ' SeekingFactoryCode
                         If NewSeekingObject.SeekingFactoryCode = False Then
                             KodikosErgostasiouValueNullable = Nothing
@@ -258,12 +258,12 @@ Partial Public Class MainForm
                     End If
                     DescriptionGridHeader = "Αναζήτηση βάση Κατασκευαστή (Make)"
                 ElseIf NewDataAVGView.Columns(e.ColumnIndex).HeaderText = "Range" Or NewDataAVGView.Columns(e.ColumnIndex).Name = "Range" Then
-                    xcolumnname1 = NewDataAVGView.Columns(e.ColumnIndex).HeaderText.ToUpper().Trim()
+                    WorkingColumnName = NewDataAVGView.Columns(e.ColumnIndex).HeaderText.ToUpper().Trim()
                     seekingdomaincontent = "Range"
                     SeekingFormElements = New Tuple(Of String, String, String, String, String, String)(RangeStringValue, CType(KodikosErgostasiouValueNullable.Value, String), CType(NewFuelCodeValueNullable.Value, String), KodikosKatasxeuastiStringValue, ModelStringValue, RangeStringValue)
                     ' To Συγκεκριμένο Ακρωνύμιο της στήλης
-                    If DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Keys.Any(Function(x) x.Trim.ToUpper = xcolumnname1.Trim.ToUpper) Then
-                        NewSeekingObject = DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Item(xcolumnname1.Trim.ToUpper)
+                    If DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Keys.Any(Function(x) x.Trim.ToUpper = WorkingColumnName.Trim.ToUpper) Then
+                        NewSeekingObject = DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Item(WorkingColumnName.Trim.ToUpper)
                         ' SeekingFactoryCode
                         If NewSeekingObject.SeekingFactoryCode = False Then
                             KodikosErgostasiouValueNullable = Nothing
@@ -299,23 +299,23 @@ Partial Public Class MainForm
                     DescriptionGridHeader = "Αναζήτηση βάση Κωδικό Καυσίμου"
                     seekingdomaincontent = "Κωδικό Καυσίμου"
 
-                    xcolumnname1 = NewDataAVGView.Columns(e.ColumnIndex).HeaderText.ToUpper().Trim()
+                    WorkingColumnName = NewDataAVGView.Columns(e.ColumnIndex).HeaderText.ToUpper().Trim()
 
                     SeekingFormElements = New Tuple(Of String, String, String, String, String, String)(CType(NewFuelCodeValueNullable.Value, String), "", "", "", "", "")
 
-                    If DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Keys.Any(Function(x) x.Trim.ToUpper = xcolumnname1.Trim.ToUpper) Then
-                        NewSeekingObject = DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Item(xcolumnname1.Trim.ToUpper)
+                    If DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Keys.Any(Function(x) x.Trim.ToUpper = WorkingColumnName.Trim.ToUpper) Then
+                        NewSeekingObject = DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Item(WorkingColumnName.Trim.ToUpper)
                     End If
 
                 ElseIf NewDataAVGView.Columns(e.ColumnIndex).HeaderText = "Κωδικός Οχήματος" Or NewDataAVGView.Columns(e.ColumnIndex).Name = "Κωδικός Οχήματος" Then
                     DescriptionGridHeader = "Αναζήτηση βάση Κωδικό Οχήματος"
                     seekingdomaincontent = "Κωδικό Οχήματος"
-                    xcolumnname1 = NewDataAVGView.Columns(e.ColumnIndex).HeaderText.ToUpper().Trim()
+                    WorkingColumnName = NewDataAVGView.Columns(e.ColumnIndex).HeaderText.ToUpper().Trim()
 
                     SeekingFormElements = New Tuple(Of String, String, String, String, String, String)(KodikosOximatosStringValue, "", "", "", "", "")
 
-                    If DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Keys.Any(Function(x) x.Trim.ToUpper = xcolumnname1.Trim.ToUpper) Then
-                        NewSeekingObject = DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Item(xcolumnname1.Trim.ToUpper)
+                    If DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Keys.Any(Function(x) x.Trim.ToUpper = WorkingColumnName.Trim.ToUpper) Then
+                        NewSeekingObject = DailyTaxEditableFieldsObject.DailyTaxEditableFieldsDict.Item(WorkingColumnName.Trim.ToUpper)
                     End If
 
                 End If
@@ -356,7 +356,7 @@ Partial Public Class MainForm
         .DailyTaxEditableFieldsObject = NewSeekingObject,
        .RetrieveSeekingValueFromWEBpageGetBoolean = _RetrieveSeekingValueFromWEBpageGetBoolean,
         .RetrieveSeekingValueFromWEBpageGet = _RetriveInfoFromWebPage,
-        .WorkingColumn = xcolumnname1,
+        .WorkingColumn = WorkingColumnName,
         .AliasWorkingColumn = seekingdomaincontent,
         .DistinctMakeModelRangeDictionary = DistinctMakeModelRangeDictionary,
         .CanFuelBeAltered =

@@ -17,15 +17,15 @@ Public Module ScrapperModule
     ''' <summary>
     ''' Fetches the page at url and returns the text of the cell that follows the cell whose text
     ''' is seekingLabel (whitespace collapsed, case ignored, a trailing ":" ignored), trimmed.
-    ''' n is the time limit of the fetch in milliseconds (0 or less: 100 seconds). Returns an
+    ''' timeoutMs is the time limit of the fetch in milliseconds (0 or less: 100 seconds). Returns an
     ''' empty string, never Nothing, when the label is empty, the page cannot be had in time, the
     ''' page is empty (the site's answer for an unknown type) or the label is not on it; callers
     ''' test the result with IsNullOrEmpty and call ToString on it.
     ''' </summary>
-    Public Function GetSeekingValue(ByVal url As String, ByVal seekingLabel As String, ByVal n As Integer) As String
+    Public Function GetSeekingValue(ByVal url As String, ByVal seekingLabel As String, ByVal timeoutMs As Integer) As String
         If String.IsNullOrWhiteSpace(url) OrElse String.IsNullOrWhiteSpace(seekingLabel) Then Return String.Empty
         Try
-            Dim html As String = DownloadPage(url, If(n > 0, n, 100000))
+            Dim html As String = DownloadPage(url, If(timeoutMs > 0, timeoutMs, 100000))
             If String.IsNullOrWhiteSpace(html) Then Return String.Empty
 
             Dim doc As New HtmlDocument()

@@ -1147,12 +1147,12 @@ Public Class SegmentationForm
                             Dim VehicleSearchFromBasicInfo As New VehicleInfoFromTaxToAllRevClass
 
                             'Update DailyTax from AllRev (updated information) Via SP
-                            Dim NumberOfFilteredEntries As Integer = VehicleSearchFromBasicInfo.ChangesFromAllRevImportedToDailyTax()
+                            Dim UpdatedFromAllRevCode As Integer = VehicleSearchFromBasicInfo.ChangesFromAllRevImportedToDailyTax()
 
                             ' Runs for every row that passed the checks above, whether or not the
                             ' Allrev UPDATE ran. It is given the connection string rather than
                             ' this connection and transaction.
-                            affectedRows += WorkingModule.UpdateDailyTaxMakeModelRangeByIDFromAllRevSP(My.Settings.VehicleStatsConnectionString, CarInfoToUpdate, id, NumberOfFilteredEntries)
+                            affectedRows += WorkingModule.UpdateDailyTaxMakeModelRangeByIDFromAllRevSP(My.Settings.VehicleStatsConnectionString, CarInfoToUpdate, id, UpdatedFromAllRevCode)
 
                         End If
                     Next

@@ -17,7 +17,7 @@ Module ThingsToBeAddedModule
     ''' </summary>
     Public Function EnsureCreateXLSForGrapphReportSP(ByVal connString As String, ByRef Errorlog As String) As Boolean
 
-        Dim boolTT As Boolean = False
+        Dim Created As Boolean = False
 
         Try
             ' The join to the numbered rows repeats each #REPORTING row once per registration. A
@@ -140,13 +140,13 @@ Module ThingsToBeAddedModule
                     sqlCommand.ExecuteNonQuery()
                 End Using
             End Using
-            boolTT = True
+            Created = True
         Catch ex As Exception
             Errorlog = ex.Message
-            boolTT = False
+            Created = False
         End Try
 
-        Return boolTT
+        Return Created
 
     End Function
 
@@ -157,7 +157,7 @@ Module ThingsToBeAddedModule
     ''' </summary>
     Public Function EnsureCreateXLSForGrapphWithLocationCodesReportSP(ByVal connString As String, ByRef Errorlog As String) As Boolean
 
-        Dim boolTT As Boolean = False
+        Dim Created As Boolean = False
 
         Try
             ' The pivot columns are the region names of PC rows, ordered by total count with the
@@ -275,13 +275,13 @@ Module ThingsToBeAddedModule
                     sqlCommand.ExecuteNonQuery()
                 End Using
             End Using
-            boolTT = True
+            Created = True
         Catch ex As Exception
             Errorlog = ex.Message
-            boolTT = False
+            Created = False
         End Try
 
-        Return boolTT
+        Return Created
 
     End Function
 
@@ -375,7 +375,7 @@ Module ThingsToBeAddedModule
     ''' </summary>
     Public Function EnsureCreateXLSForGrapphReportSPV2(ByVal connString As String, ByRef Errorlog As String) As Boolean
 
-        Dim boolTT As Boolean = False
+        Dim Created As Boolean = False
 
         Try
             ' This redefines CreateXLSForGrapphReportSP, the same procedure name the first
@@ -504,14 +504,14 @@ END;
                 End Using
             End Using
 
-            boolTT = True
+            Created = True
 
         Catch ex As Exception
             Errorlog = ex.Message
-            boolTT = False
+            Created = False
         End Try
 
-        Return boolTT
+        Return Created
 
     End Function
 
@@ -521,7 +521,7 @@ END;
     ''' </summary>
     Public Function EnsureCreateOrAlterInsertDataFromDailyTaxToAllRevsSP(ByVal connString As String, ByRef Errorlog As String) As Boolean
 
-        Dim boolTT As Boolean = False
+        Dim Created As Boolean = False
 
         Try
 
@@ -667,16 +667,16 @@ END;
                 End Using
             End Using
 
-            boolTT = True
+            Created = True
 
         Catch ex As Exception
             ' ToString puts the exception type and stack trace into Errorlog, not only the message
             ' as the other functions do.
             Errorlog = ex.ToString()
-            boolTT = False
+            Created = False
         End Try
 
-        Return boolTT
+        Return Created
 
     End Function
 

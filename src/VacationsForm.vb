@@ -210,9 +210,9 @@ Public Class VacationsForm
         Dim DeactivationStatus As Boolean = False
 
         ' Update Name
-        Dim UpdateName As String = "UPDATE [dbo].[VacationTable] SET Active = 0, DeactivatedDate = GETDATE(), UserDeactivated=@UserDeactivated WHERE VacationDate = @VacationDate AND Active = 1;"
+        Dim UpdateQuery As String = "UPDATE [dbo].[VacationTable] SET Active = 0, DeactivatedDate = GETDATE(), UserDeactivated=@UserDeactivated WHERE VacationDate = @VacationDate AND Active = 1;"
 
-        Dim SQLStoredValue As String = Environment.MachineName  ' Get the Windows machine name
+        Dim WindowsMachineName As String = Environment.MachineName  ' Get the Windows machine name
 
         Try
 
@@ -226,13 +226,13 @@ Public Class VacationsForm
 
                 Try
 
-                    Using command As New SqlCommand(UpdateName, connection, transaction)
+                    Using command As New SqlCommand(UpdateQuery, connection, transaction)
 
                         ' Define parameters for update
                         command.Parameters.AddWithValue("@VacationDate", VacationDate)
                         ' Mid is 1-based and keeps at most the length taken from the
                         ' LoggingMachineName entry. A shorter machine name is kept whole.
-                        command.Parameters.AddWithValue("@UserDeactivated", Mid(SQLStoredValue.Trim, 1, LoggingCommandsAndActionsDictionary("LoggingMachineName")))
+                        command.Parameters.AddWithValue("@UserDeactivated", Mid(WindowsMachineName.Trim, 1, LoggingCommandsAndActionsDictionary("LoggingMachineName")))
 
                         'Execute update
                         command.ExecuteNonQuery()
