@@ -9,7 +9,7 @@ Partial Public Class MainForm
 
         'Πρωτα ελέγχω αν έχουν γίνει επιλογές στον πίνακα των δεδομένων με τα στοιχεία από το υπουργείο. 
         'Για να είναι εντάξει το πέρασμα στην ενημέρωσης της βάσης δεδομένων με τα στοιχεία του AllRev, 
-        'ο χρήστης θα πρεπει να έχει τσεκάρει στον πίνακα τουλαχιστον ένα αντικείμενο (step .3) 
+        'ο χρήστης θα πρεπει να έχει τσεκάρει στον πίνακα τουλαχιστον ένα αντικείμενο
 
 
         'Απαγορεύεται Αντικείμενο με Αποφασισμένο Κωδικό Τύπου (ds) το πεδίο Κωδικός Οχήματος να είναι συμπληρωμένο
@@ -326,11 +326,11 @@ Partial Public Class MainForm
             ' The timestamp runs to the second, e.g. 20240315_143005.
             Dim FullFilename As String = "ReportOfChangesDuringUpdateOnAllRev_" & Date.Now.ToString("yyyyMMdd_HHmmss") & ".xlsx"
 
-            Dim fullPath As String = Path.Combine("C:\VehicleStats\ExportChangesOnAllRevUpdate", FullFilename)
+            Dim fullPath As String = Path.Combine(ExportDirectoryOfChangesCommitedBeforeUpdatingAllRev, FullFilename)
 
             ' CreateDirectory does nothing when the folder already exists, so it runs on every
             ' export.
-            Directory.CreateDirectory("C:\VehicleStats\ExportChangesOnAllRevUpdate")
+            Directory.CreateDirectory(ExportDirectoryOfChangesCommitedBeforeUpdatingAllRev)
 
             Dim bresult = ChangesFormInstance.ExportDataGridViewToExcel(ChangesFormInstance.ChangesDGV, fullPath, False)
 

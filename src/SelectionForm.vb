@@ -485,8 +485,7 @@ Public Class SelectionForm
         If e.Button = MouseButtons.Left Then
             ' The label value is reported only when the table column is MODEL, ignoring case.
             If SelectionFormObject.DailyTaxEditableFieldsObject.ColumnNameInTable.ToUpper = "MODEL" Then
-                Dim variableprotos As String = Convert.ToString(ModelLabel.Text.Trim)
-                RaiseEvent ValuePicked(Me, variableprotos)
+                RaiseEvent ValuePicked(Me, ModelLabel.Text.Trim)
 
             Else
                 MessageBox.Show("Επιτρέπεται εισαγωγή μόνο για την κόλώνα 'MODEL'", "Προσοχή", MessageBoxButtons.OK, MessageBoxIcon.Warning)

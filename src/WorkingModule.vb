@@ -50,8 +50,7 @@ Public Module WorkingModule
     Public Const CSVFileExtentionConst As String = "csv"
     Public Const ExportDirectoryOfChangesCommitedBeforeUpdatingAllRev As String = "C:\VehicleStats\ExportChangesOnAllRevUpdate"
     ''' <summary>
-    ''' Same separator as the literal passed to SetDelimiters in LoadNewVehiclesFromCSV; changing
-    ''' one does not change the other.
+    ''' The separator of the ministry files that LoadNewVehiclesFromCSV reads.
     ''' </summary>
     Private Const CsvCharSplitterConst As String = "$"
 #End Region
@@ -239,7 +238,7 @@ Public Module WorkingModule
             ' garble the Greek text.
             Using parser As New Microsoft.VisualBasic.FileIO.TextFieldParser(FilePath, Encoding.GetEncoding(1253))
                 parser.TextFieldType = FileIO.FieldType.Delimited
-                parser.SetDelimiters("$")
+                parser.SetDelimiters(CsvCharSplitterConst)
                 ' Quoted fields may contain the '$' separator without being split.
                 parser.HasFieldsEnclosedInQuotes = True
 
@@ -1266,7 +1265,7 @@ Public Module WorkingModule
         Dim tableMSGText As String = String.Empty
         Dim resultMSG As MsgBoxResult
         Dim YearToUpdate As Integer
-        Dim qyear As Integer
+        Dim HolidayCount As Integer
 
         ' Only run this check if TODAY is after Dec 10th
         Dim now As Date = Date.Now
@@ -1287,10 +1286,10 @@ Public Module WorkingModule
                     cmd.Parameters.Add("@NextYear", SqlDbType.Int).Value = YearToUpdate
 
                     conn.Open()
-                    qyear = Convert.ToInt32(cmd.ExecuteScalar())
+                    HolidayCount = Convert.ToInt32(cmd.ExecuteScalar())
 
                     ' check for Christmas, New Year, Orthodox Easter , Epiphany
-                    If qyear = 0 Or qyear < 5 Then
+                    If HolidayCount = 0 Or HolidayCount < 5 Then
                         ' No vacations for next year => prompt user
                         tableMSGText =
                         "Δεν υπάρχουν καταχωρημένες αργίες για το έτος " & YearToUpdate.ToString() & "." & vbCrLf & vbCrLf &
