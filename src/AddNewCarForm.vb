@@ -398,9 +398,9 @@ Public Class AddNewCarForm
 
     'Call the import to PendingVehicles
     If Not TenderObject.ImportTenderRecord(TenderObject, My.Settings.VehicleStatsConnectionString, Output) Then ' writing to SQL, failed
-        MsgBox(Output.ToString, vbCritical, "Αποτυχία Εισαγωγής Εγγραφής")
+        MsgBox(Output, vbCritical, "Αποτυχία Εισαγωγής Εγγραφής")
     Else
-        MsgBox(Output.ToString, vbInformation, "Επιτυχία Εισαγωγής Εγγραφής")
+        MsgBox(Output, vbInformation, "Επιτυχία Εισαγωγής Εγγραφής")
         ' Reset clears the inputs and reloads the grid, so the new record appears.
         InitAllContents()
     End If

@@ -95,9 +95,9 @@ Public Class CreateRulesForm
             CarRulesAdditionsCharactersCodesDT = GetCarRulesAdditionsCharactersCodes()
             If CarRulesAdditionsCharactersCodesDT Is Nothing Then Return
 
-            InitLabelType.Text = GetCell("OriginalΚωδικόςΟχήματος").ToString
-            InitLabelMake.Text = GetCell("OriginalMake").ToString
-            InitLabelModel.Text = GetCell("OriginalModel").ToString
+            InitLabelType.Text = GetCell("OriginalΚωδικόςΟχήματος")
+            InitLabelMake.Text = GetCell("OriginalMake")
+            InitLabelModel.Text = GetCell("OriginalModel")
 
             cmbCriteriaA.DropDownStyle = ComboBoxStyle.DropDownList
             cmbCriteriaA.DataSource = CriteriaDT
@@ -139,10 +139,10 @@ Public Class CreateRulesForm
             CMBCarRulesAdditionsCharactersCodesRange.ValueMember = "CharacterAdditionCode"
             CMBCarRulesAdditionsCharactersCodesRange.SelectedIndex = -1
 
-            FinalLabelType.Text = GetCell("Κωδικός Οχήματος").ToString
-            FinalLabelMake.Text = GetCell("Make").ToString
-            FinalLabelModel.Text = GetCell("Model").ToString
-            FinalLabelRange.Text = GetCell("Range").ToString
+            FinalLabelType.Text = GetCell("Κωδικός Οχήματος")
+            FinalLabelMake.Text = GetCell("Make")
+            FinalLabelModel.Text = GetCell("Model")
+            FinalLabelRange.Text = GetCell("Range")
 
             Try
                 LoadRulesData()
@@ -165,7 +165,7 @@ Public Class CreateRulesForm
         End If
         ' GetCell runs only when KWatt is non-empty. With no row passed it would dereference
         ' Nothing, so KWatt must stay empty in that mode.
-        If Not String.IsNullOrEmpty(KWatt) AndAlso IsRelatedToKWatFuelCode.ContainsKey(GetCell("Κωδικός Καυσίμου").ToString) Then
+        If Not String.IsNullOrEmpty(KWatt) AndAlso IsRelatedToKWatFuelCode.ContainsKey(GetCell("Κωδικός Καυσίμου")) Then
             PictureBox1.Visible = True
 
             FinalLabelModel.BackColor = Color.LightCoral
@@ -405,7 +405,7 @@ Public Class CreateRulesForm
         ' Unchecking restores the row value and clears the chosen join code, so the preview
         ' matches what will be saved.
         If PassSender.Checked = False Then
-            FinalLabelMake.Text = GetCell("Make").ToString
+            FinalLabelMake.Text = GetCell("Make")
             AdditionTextForMake.Text = ""
             AdditionTextForMake.Enabled = PassSender.Checked
             FinalLabelMake.BackColor = Control.DefaultBackColor
@@ -439,7 +439,7 @@ Public Class CreateRulesForm
                 ' "ABC-GT". Any exception leaves the label as it was.
                 Dim OutputCharacter = CarRulesAdditionsCharactersCodesDT.Select("CharacterAdditionCode = " & CMBCarRulesAdditionsCharactersCodesMake.SelectedValue.ToString & "").FirstOrDefault()?.Item("OutputCharacter")
 
-                FinalLabelMake.Text = GetCell("Make").ToString + OutputCharacter + AdditionTextForMake.Text.ToString.Trim()
+                FinalLabelMake.Text = GetCell("Make") + OutputCharacter + AdditionTextForMake.Text.ToString.Trim()
                 FinalLabelMake.BackColor = Color.Yellow
             End If
         Catch ex As Exception
@@ -453,7 +453,7 @@ Public Class CreateRulesForm
             If CheckBoxForModel.Checked AndAlso CMBCarRulesAdditionsCharactersCodesModel.SelectedIndex > -1 Then
                 Dim OutputCharacter = CarRulesAdditionsCharactersCodesDT.Select("CharacterAdditionCode = " & CMBCarRulesAdditionsCharactersCodesModel.SelectedValue.ToString & "").FirstOrDefault()?.Item("OutputCharacter")
 
-                FinalLabelModel.Text = GetCell("Model").ToString + OutputCharacter + AdditionTextForModel.Text.ToString.Trim()
+                FinalLabelModel.Text = GetCell("Model") + OutputCharacter + AdditionTextForModel.Text.ToString.Trim()
                 FinalLabelModel.BackColor = Color.Yellow
             End If
         Catch ex As Exception
@@ -468,7 +468,7 @@ Public Class CreateRulesForm
 
                 ' DataGridView column lookup by name ignores case, so "range" reaches the Range
                 ' cell.
-                FinalLabelRange.Text = GetCell("range").ToString + OutputCharacter + AdditionTextForRange.Text.ToString.Trim()
+                FinalLabelRange.Text = GetCell("range") + OutputCharacter + AdditionTextForRange.Text.ToString.Trim()
                 FinalLabelRange.BackColor = Color.Yellow
             End If
         Catch ex As Exception
@@ -490,7 +490,7 @@ Public Class CreateRulesForm
         CMBCarRulesAdditionsCharactersCodesModel.Enabled = PassSender.Checked
 
         If PassSender.Checked = False Then
-            FinalLabelModel.Text = GetCell("model").ToString
+            FinalLabelModel.Text = GetCell("model")
             AdditionTextForModel.Text = ""
             AdditionTextForModel.Enabled = PassSender.Checked
             FinalLabelModel.BackColor = Control.DefaultBackColor
@@ -528,7 +528,7 @@ Public Class CreateRulesForm
         CMBCarRulesAdditionsCharactersCodesRange.Enabled = PassSender.Checked
 
         If PassSender.Checked = False Then
-            FinalLabelRange.Text = GetCell("range").ToString
+            FinalLabelRange.Text = GetCell("range")
             AdditionTextForRange.Text = ""
             AdditionTextForRange.Enabled = PassSender.Checked
             FinalLabelRange.BackColor = Control.DefaultBackColor
@@ -711,9 +711,9 @@ Public Class CreateRulesForm
 
         ' The set values come from the row, not from the final labels. The additions and join
         ' codes are sent separately.
-        NewRule.SetMake = GetCell("Make").ToString
-        NewRule.SetModel = GetCell("model").ToString
-        NewRule.SetRange = GetCell("Range").ToString
+        NewRule.SetMake = GetCell("Make")
+        NewRule.SetModel = GetCell("model")
+        NewRule.SetRange = GetCell("Range")
 
         NewRule.AlteringMake = CheckBoxForMake.Checked
         NewRule.AdditionsToMake = If(CheckBoxForMake.Checked, AdditionTextForMake.Text, Nothing)

@@ -102,13 +102,13 @@ Public Class DeleteMinistryFilesForm
         End If
         Dim selectedRow As DataGridViewRow = DeletedADV.SelectedRows(0)
 
-        Dim lastColumnValues As List(Of String) = GetLastColumnValues(selectedRow.Cells(1).Value.ToString.ToString)
+        Dim lastColumnValues As List(Of String) = GetLastColumnValues(selectedRow.Cells(1).Value.ToString)
         If lastColumnValues.Count = 0 Then
             MessageBox.Show("Δεν βρέθηκαν εγγραφές για διαγραφή.")
             Return
         End If
 
-        Dim lastColumnString As String = "Έχετε επιλέξει για διαγραφή το αρχείο '" & selectedRow.Cells(1).Value.ToString.ToString & " που περιλαμβάνει " & If(lastColumnValues.Count = 1, " την παρακάτω ημερομηνία ταξινόμησης ", "τις παρακάτω ημερομηνίες ταξινόμησης ") & vbNewLine & vbNewLine _
+        Dim lastColumnString As String = "Έχετε επιλέξει για διαγραφή το αρχείο '" & selectedRow.Cells(1).Value.ToString & " που περιλαμβάνει " & If(lastColumnValues.Count = 1, " την παρακάτω ημερομηνία ταξινόμησης ", "τις παρακάτω ημερομηνίες ταξινόμησης ") & vbNewLine & vbNewLine _
                                                                         & String.Join(vbNewLine, lastColumnValues) & vbNewLine & vbNewLine & "Παρακαλώ επιβεβαιώστε την διαγραφή αυτών των αρχείων." & vbNewLine & "ΠΡΟΣΟΧΗ: Η διαγραφή είναι μη αναστρέψιμη!"
 
 

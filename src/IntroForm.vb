@@ -82,8 +82,7 @@ Public Class IntroForm
                     command.Parameters.AddWithValue("@TableName", tableName)
                     connection.Open()
 
-                    Dim result As Integer = Convert.ToInt32(command.ExecuteScalar())
-                    Return result > 0 ' If result is greater than 0, table exists
+                    Return Convert.ToInt32(command.ExecuteScalar()) > 0 ' If the count is greater than 0, table exists
                 End Using
             End Using
         Catch ex As Exception
@@ -166,7 +165,7 @@ Public Class IntroForm
                 Catch ex As Exception
                     Me.Cursor = Cursors.Default
                     VerNumber.Text = Me.Text
-                    MessageBox.Show("Αποτυχία ανανέωσης IP." & vbCrLf & ex.Message & vbCrLf & Error_Message.ToString())
+                    MessageBox.Show("Αποτυχία ανανέωσης IP." & vbCrLf & ex.Message & vbCrLf & Error_Message)
                     canProceed = False
                     Dim failMsg As String = "H IP σου δεν έχει καταχωρήθεί στο Azure Portal." _
                             & If(result.ClientIp <> "", vbCrLf & "Detected IP: " & result.ClientIp, "") _
@@ -201,7 +200,7 @@ Public Class IntroForm
                     MessageBoxIcon.Error)
                     canProceed = False
                 Else
-                    IsAdmin = AdminRightsDT.AsEnumerable().Any(Function(row) row.Field(Of String)("PCName").ToString().Trim().ToUpper().ToString().Trim() = PCName.ToUpper.ToString.Trim())
+                    IsAdmin = AdminRightsDT.AsEnumerable().Any(Function(row) row.Field(Of String)("PCName").Trim().ToUpper().Trim() = PCName.ToUpper.Trim())
                     VerNumber.ForeColor = If(IsAdmin, Color.Green, Color.Black)
                 End If
             ElseIf CheckSQLConnection(My.Settings.VehicleStatsConnectionString) Then

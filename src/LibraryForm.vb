@@ -621,7 +621,7 @@ Public Class LibraryForm
                                 LoggingRepositoryObject.LogMessage(DateTime.Now, LoggingReferenceCode.ChangeMakeModelRangeFromAllRev.ToString,
    "Αλλαγή στον πίνακα AllRev για ID=" & row("ID", DataRowVersion.Original).ToString & ", MAKE: " & editOriginalMake & " -> " & makeVal & ", MODEL: " & editOriginalModel & " -> " & modelVal & ", RANGE: " & editOriginalRange & " -> " & rangeVal & " στις " & DateTime.Now.ToString & " από το μηχάνημα " & Mid(Environment.MachineName.Trim, 1, LoggingCommandsAndActionsDictionary("LoggingMachineName")))
 
-                            Dim ChangesFromAllrev As New VehicleInfoFromTaxToAllRevClass With {.Make = makeVal.ToString, .Model = modelVal.ToString, .Range = rangeVal.ToString}
+                            Dim ChangesFromAllrev As New VehicleInfoFromTaxToAllRevClass With {.Make = makeVal, .Model = modelVal, .Range = rangeVal}
                             Dim ChangesFromDailyTax As New VehicleInfoFromTaxToAllRevClass
                             Dim UpdatedFromAllRevCode = ChangesFromDailyTax.ChangesFromAllRevImportedToDailyTax()
 

@@ -28,8 +28,7 @@ Public Class LoadNewDataForm
     End Sub
     Private Sub LoadChartData()
 
-        Dim chartData As DataTable = GetDailyCountsOfLast90Days()
-        BindCombinedCharts(chartData)
+        BindCombinedCharts(GetDailyCountsOfLast90Days())
     End Sub
 
     ''' <summary>
@@ -232,7 +231,7 @@ Public Class LoadNewDataForm
         'Check How many records are in PreviousYear State
         If Complete = True AndAlso PrevYearOrUnknownDateList.Count > 0 Then
             UpdateScreenLog(MSGDateStatus, Color.Red)
-            MSG = "To αρχείο που έχετε επιλέξει '" & selectedFilePath.ToString & " περιλαμβάνει " & tmpDailyTaxDT.Rows.Count.ToString & " εγγραφές " & vbNewLine & vbNewLine & " Κάποιες από τις ημερομηνίες ταξινομήσεων που είναι εκτός ορίων. Αναλυτικά. " & vbNewLine & vbNewLine & MSGDateStatus.ToString.Replace(vbTab, "") & vbNewLine & vbNewLine & "Αναφορικά με τις εγγραφές που ανήκουν στο προυγούμενο έτος (" & WorkingModule.DateState.PreviousYear.ToString & ") ή άγνωστες (" & WorkingModule.DateState.Unknown.ToString & ") αυτές ΘΑ ΔΙΑΓΡΑΦΤΟΥΝ όποια και να είναι η επιλογή που θα πράξετε."
+            MSG = "To αρχείο που έχετε επιλέξει '" & selectedFilePath & " περιλαμβάνει " & tmpDailyTaxDT.Rows.Count.ToString & " εγγραφές " & vbNewLine & vbNewLine & " Κάποιες από τις ημερομηνίες ταξινομήσεων που είναι εκτός ορίων. Αναλυτικά. " & vbNewLine & vbNewLine & MSGDateStatus.Replace(vbTab, "") & vbNewLine & vbNewLine & "Αναφορικά με τις εγγραφές που ανήκουν στο προυγούμενο έτος (" & WorkingModule.DateState.PreviousYear.ToString & ") ή άγνωστες (" & WorkingModule.DateState.Unknown.ToString & ") αυτές ΘΑ ΔΙΑΓΡΑΦΤΟΥΝ όποια και να είναι η επιλογή που θα πράξετε."
             ' vbCritical alone shows only an OK button, so this box works as a notice. The message
             ' tells the user these rows will be removed either way.
             Answer = MsgBox(MSG, vbCritical, "Επιλογή από τον χρήστη")
@@ -397,7 +396,7 @@ Public Class LoadNewDataForm
                 Dim dt As DataTable = ExecuteSPToDataTable(TMP_Error, "UpdateDailyTaxCarCodeFromCarCodesSP", "ImportedFromFile", FileNameForSearching, "UpdatedFromAllRevCode", UpdatedFromAllRevCode, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                 If Not String.IsNullOrEmpty(TMP_Error) Then
                     Complete = False
-                    UpdateStatusLabel(1, "⚠Αδυναμία εκτέλεσης της ExecuteSPToDataTableSP " & TMP_Error.ToString & ErrorModuleLog, Color.IndianRed)
+                    UpdateStatusLabel(1, "⚠Αδυναμία εκτέλεσης της ExecuteSPToDataTableSP " & TMP_Error & ErrorModuleLog, Color.IndianRed)
                 Else
                     ' The procedure must return at least one row with a RowsUpdated column.
                     ' Otherwise the step counts as failed, even when no error text came back.
@@ -542,7 +541,7 @@ Public Class LoadNewDataForm
         Next d
 
         ' Step 2: build your result list
-        Dim results = groupedDates _
+        Return groupedDates _
                     .Select(Function(x) New DateStateSummaryClass With {
                                 .Date = x.DateOfRegistration,
                                 .State = dateStateMap(x.DateOfRegistration),
@@ -550,8 +549,6 @@ Public Class LoadNewDataForm
                     .OrderByDescending(Function(s) s.RowCount) _
                     .ThenBy(Function(s) s.Date) _
                     .ToList
-
-            Return results
 
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -627,7 +624,6 @@ Public Class LoadNewDataForm
         Dim filePath As String = String.Empty
         Dim Complete As Boolean = True
         Dim DeletedRowsCount As Integer = 0
-        Dim result As New Tuple(Of Boolean, Integer)(False, 0)
 
         Try
             'Διαγραφή των εγγραφών που έχουν φορτωθεί με το ίδιο αρχείο 
@@ -704,8 +700,7 @@ Public Class LoadNewDataForm
             Complete = False
             LoggingRepositoryObject.LogMessage(DateTime.Now, LoggingReferenceCode.LoadingNewMinistryData.ToString, "Exception Error at BackupAndDelete :  " & ex.Message)
         End Try
-        result = Tuple.Create(Complete, DeletedRowsCount)
-        Return result
+        Return Tuple.Create(Complete, DeletedRowsCount)
     End Function
     ''' <summary>
     ''' EXISTS gives 1 or 0, which Convert turns into True or False. Any error is swallowed and

@@ -95,7 +95,7 @@ Partial Public Class MainForm
 
                     If String.IsNullOrEmpty(ErrMsg) = False Then
                         IsDateFromPicker = False
-                        UpdateStatusLabel(1, $"⚠Αδυναμία εκτέλεσης της UpdateSpecificDailyTaxFromAllRevSP {ErrMsg.ToString}{ErrorModuleLog}", Color.IndianRed)
+                        UpdateStatusLabel(1, $"⚠Αδυναμία εκτέλεσης της UpdateSpecificDailyTaxFromAllRevSP {ErrMsg}{ErrorModuleLog}", Color.IndianRed)
                     Else
                         ' The refresh counts as done only when no error text came back and the
                         ' result has at least one row with a RowsUpdated column. An empty or

@@ -129,12 +129,12 @@ Partial Public Class MainForm
             Dim bs = NewDataBindingSource
             If Not bs.SupportsFiltering Then Return
 
-            ExecuteRules.Enabled = CType(sender, CheckBox).Checked
+            ExecuteRules.Enabled = chk.Checked
 
             ' When checked, only rows with NoCorrelationIsNeeded NULL are shown. An empty string
             ' removes the filter.
-            Dim filterName As String = If(CType(sender, CheckBox).Checked, "[NoCorrelationIsNeeded] Is NULL", String.Empty)
-            If CType(sender, CheckBox).Checked Then
+            Dim filterName As String = If(chk.Checked, "[NoCorrelationIsNeeded] Is NULL", String.Empty)
+            If chk.Checked Then
                 ExecuteRules.BackColor = Color.LightGreen
             Else
                 ExecuteRules.BackColor = Control.DefaultBackColor

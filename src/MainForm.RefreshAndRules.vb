@@ -226,8 +226,7 @@ Partial Public Class MainForm
 
                 If String.IsNullOrWhiteSpace(UrlAndVehicleLabel.Item1) Then Exit Sub
 
-                Dim CriteriaValue = ScrapperModule.GetSeekingValue(UrlAndVehicleLabel.Item1, CriteriaSelection, ValueSeekingInWebtaoConst)
-                Dim ResultOfCriteriaApplied = CriteriaValue.ToString
+                Dim ResultOfCriteriaApplied = ScrapperModule.GetSeekingValue(UrlAndVehicleLabel.Item1, CriteriaSelection, ValueSeekingInWebtaoConst)
 
                 ' Empty scraped values are left out. A repeated criteria ID would make Add throw,
                 ' so criteria IDs must be unique.
@@ -454,8 +453,6 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub NewDataAVGView_FilterStringChanged(sender As Object, e As AdvancedDataGridView.FilterEventArgs) Handles NewDataAVGView.FilterStringChanged
-        Dim str As String = NewDataAVGView.FilterString
-
         NewDataAVGView.Refresh()
         ' Highlighting is applied again after filtering, because the rows now shown need their
         ' colours set again.

@@ -137,7 +137,7 @@ Partial Public Class MainForm
         row.Cells("SeekingInfosFromWebTao").Value = SeekingInfosFromWebTao
         ' All three values empty is treated as a failed lookup. NoSiteFound then skips the whole
         ' fuel and kW block.
-        If CType({SeekingInfosFromWebTao.Item1, SeekingInfosFromWebTao.Item2, SeekingInfosFromWebTao.Item3}, String()).All(Function(s) String.IsNullOrEmpty(s)) Then
+        If {SeekingInfosFromWebTao.Item1, SeekingInfosFromWebTao.Item2, SeekingInfosFromWebTao.Item3}.All(Function(s) String.IsNullOrEmpty(s)) Then
             row.Cells("GeneralIssues").Value = GeneralError.InternetError
             row.Cells("IssuesInformation").Value &= "Αδυναμία εύρεσης κωδικού οχήματος από το webtao.yme.gov.gr " & vbCrLf
             ErrorLogging &= String.Format("Η εγγραφή στην γραμμή {0} δεν μπορεί να αναζητηθεί στην σελίδα webtao.yme.gov.gr{1}", row.Index, vbCrLf)
@@ -151,7 +151,7 @@ Partial Public Class MainForm
         ' Case-insensitive. A mismatch is only reported; no cell value is changed.
         If Not String.IsNullOrEmpty(SeekingInfosFromWebTao.Item3) AndAlso CarRelationDictionary.ContainsKey(CarTypeCodeImported.Trim().ToUpper()) Then
 
-            If SeekingInfosFromWebTao.Item3.ToUpper().ToString() <> CarRelationDictionary(CarTypeCodeImported.Trim().ToUpper())(0).ToUpper().ToString() Then
+            If SeekingInfosFromWebTao.Item3.ToUpper() <> CarRelationDictionary(CarTypeCodeImported.Trim().ToUpper())(0).ToUpper().ToString() Then
                 row.Cells("GeneralIssues").Value = GeneralError.Unknown
                 row.Cells("IssuesInformation").Value &= "Υπάρχει διαφορά στον κωδικό του οχήματος από το αρχείο του υπουργείου και την σελίδα webtao.yme.gov.gr" & vbCrLf
                 ErrorLogging &= String.Format("Η εγγραφή στην γραμμή {0} είναι διαφορετική στον κωδικό του οχήματος από το αρχείο του υπουργείου και την σελίδα webtao.yme.gov.gr{1}", row.Index, vbCrLf)

@@ -43,7 +43,7 @@ Public Class ReformatInputFilesClass
 
                 ReleationsOfDictionary = New Dictionary(Of String, String)
 
-                ReleationsOfDictionary = LoadDictionaryFromView(My.Settings.VehicleStatsConnectionString.ToString(), AKRegistrationSettingObject.RegistrationsRelationsView, "FieldName", "FormattedField")
+                ReleationsOfDictionary = LoadDictionaryFromView(My.Settings.VehicleStatsConnectionString, AKRegistrationSettingObject.RegistrationsRelationsView, "FieldName", "FormattedField")
                 If ReleationsOfDictionary Is Nothing Then
                     CanContinue = False
                 End If
@@ -64,12 +64,12 @@ Public Class ReformatInputFilesClass
 
                             UpdateScreenLog("Οι εγγραφές που θα παραχθούν μετά απο φιλτράρισμα είναι : " & RegistrationRows.Count.ToString, Color.Black)
 
-                            If Not Directory.Exists(Path.Combine(AKRegistrationSettingObject.MainDirectory.ToString, AKRegistrationSettingObject.ReformatDirectory.ToString)) Then
-                                Directory.CreateDirectory(Path.Combine(AKRegistrationSettingObject.MainDirectory.ToString, AKRegistrationSettingObject.ReformatDirectory.ToString))
-                                UpdateScreenLog("Δημιουργία φακέλου : " & AKRegistrationSettingObject.ReformatDirectory.ToString, Color.Black)
+                            If Not Directory.Exists(Path.Combine(AKRegistrationSettingObject.MainDirectory, AKRegistrationSettingObject.ReformatDirectory)) Then
+                                Directory.CreateDirectory(Path.Combine(AKRegistrationSettingObject.MainDirectory, AKRegistrationSettingObject.ReformatDirectory))
+                                UpdateScreenLog("Δημιουργία φακέλου : " & AKRegistrationSettingObject.ReformatDirectory, Color.Black)
                             End If
 
-                            Dim ReformattedFile As String = Path.Combine(AKRegistrationSettingObject.MainDirectory.ToString, AKRegistrationSettingObject.ReformatDirectory.ToString, AKRegistrationSettingObject.ReformatFileName.ToString & Path.GetFileNameWithoutExtension(InputFile) & ".csv")
+                            Dim ReformattedFile As String = Path.Combine(AKRegistrationSettingObject.MainDirectory, AKRegistrationSettingObject.ReformatDirectory, AKRegistrationSettingObject.ReformatFileName & Path.GetFileNameWithoutExtension(InputFile) & ".csv")
 
                             If CreateOutPut(RegistrationRows, ReformattedFile) Then
                                 UpdateScreenLog("Το αρχείο παράχθηκε στην παρακάτω διεύθυνση : " & ReformattedFile, Color.Black)
@@ -131,16 +131,16 @@ Public Class ReformatInputFilesClass
             FileReader.Dispose()
 
             TotalLines = FileRawContent.Split(New Char() {vbLf}) 'Split lines with Char Enter
-            Headers = TotalLines(0).Split(New Char() {AKRegistrationSettingObject.MinistrySeparator.Trim.ToString})  'Split header with choosen Char
+            Headers = TotalLines(0).Split(New Char() {AKRegistrationSettingObject.MinistrySeparator.Trim})  'Split header with choosen Char
 
-            HeaderOfMinistryFileFromIni = GetMinistryHeader(My.Settings.VehicleStatsConnectionString.ToString)
+            HeaderOfMinistryFileFromIni = GetMinistryHeader(My.Settings.VehicleStatsConnectionString)
 
             If TotalLines(0).Trim <> HeaderOfMinistryFileFromIni.Trim Then
                 Memo &= ">> Warning , Headers of File are not the same with Init.ini " & vbCrLf &
                         "File : " & TotalLines(0).Trim & vbCrLf &
                         "Init : " & HeaderOfMinistryFileFromIni.Trim
             Else
-                Headers = HeaderOfMinistryFileFromIni.Split(New Char() {AKRegistrationSettingObject.MinistrySeparator.Trim.ToString})
+                Headers = HeaderOfMinistryFileFromIni.Split(New Char() {AKRegistrationSettingObject.MinistrySeparator.Trim})
             End If
 
             For Each HeaderOfFile As String In Headers
@@ -152,12 +152,12 @@ Public Class ReformatInputFilesClass
                 CurrentLineNumber = CurrentLineNumber + 1
                 row = dtOutput.NewRow
 
-                If line.Replace(Convert.ToString(vbCr), "") <> HeaderOfMinistryFileFromIni Then
-                    Linedata = line.Replace(Convert.ToString(vbCr), "")
+                If line.Replace(vbCr, "") <> HeaderOfMinistryFileFromIni Then
+                    Linedata = line.Replace(vbCr, "")
 
                     If Not String.IsNullOrWhiteSpace(Linedata) Then
-                        If KeepDistinctString(Linedata).Replace(AKRegistrationSettingObject.PaulesSeparator.Trim.ToString, "").Replace(AKRegistrationSettingObject.MinistrySeparator.Trim.ToString, "").Length <> 0 Then
-                            row.ItemArray = Linedata.Split(New Char() {AKRegistrationSettingObject.MinistrySeparator.Trim.ToString})
+                        If KeepDistinctString(Linedata).Replace(AKRegistrationSettingObject.PaulesSeparator.Trim, "").Replace(AKRegistrationSettingObject.MinistrySeparator.Trim, "").Length <> 0 Then
+                            row.ItemArray = Linedata.Split(New Char() {AKRegistrationSettingObject.MinistrySeparator.Trim})
                             dtOutput.Rows.Add(row)
                         End If
                     End If
@@ -215,7 +215,7 @@ Public Class ReformatInputFilesClass
                         If LoadDictionaryFromView.ContainsKey(key) Then
                             IsValid = False
                             LoadDictionaryFromView = Nothing
-                            UpdateScreenLog("Υπάρχουν διπλές περιγραφές στην κολώνα '[FieldName]' συγκεκριμένα το '" & key.ToString & "' από το View με όνομα " & viewName.ToString & vbCrLf & "Διορθώστε το πρόβλημα και ξαναδοκιμάστε.", Color.Red)
+                            UpdateScreenLog("Υπάρχουν διπλές περιγραφές στην κολώνα '[FieldName]' συγκεκριμένα το '" & key & "' από το View με όνομα " & viewName & vbCrLf & "Διορθώστε το πρόβλημα και ξαναδοκιμάστε.", Color.Red)
                         Else
                             LoadDictionaryFromView.Item(key) = value
 
@@ -238,7 +238,7 @@ Public Class ReformatInputFilesClass
             ' Print Headers of OutPut file based on Mandatory Field
             '  A.[FieldName] IN (SELECT [StringExtracted] FROM Headers)
             For Each Value As String In ReleationsOfDictionary.Values
-                LineData &= Value.ToString & AKRegistrationSettingObject.MinistrySeparator.Trim.ToString
+                LineData &= Value.ToString & AKRegistrationSettingObject.MinistrySeparator.Trim
             Next
 
             outputFileWriter.WriteLine(LineData.Remove(LineData.Length - 1))
@@ -250,7 +250,7 @@ Public Class ReformatInputFilesClass
                 For Each Key As String In ReleationsOfDictionary.Keys
 
                     If DR.Table.Columns.Contains(Key) Then LineData &= DR(Key).ToString
-                    LineData &= AKRegistrationSettingObject.MinistrySeparator.Trim.ToString
+                    LineData &= AKRegistrationSettingObject.MinistrySeparator.Trim
 
                 Next
 
@@ -275,7 +275,7 @@ Public Class ReformatInputFilesClass
     Private Function KeepDistinctString(ByVal InputString As String) As String
         Try
             KeepDistinctString = String.Empty
-            For index = 0 To InputString.ToString.Length - 1
+            For index = 0 To InputString.Length - 1
                 If KeepDistinctString.Contains(InputString(index)) = False Then
                     KeepDistinctString = KeepDistinctString + InputString(index)
                 End If

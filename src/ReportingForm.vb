@@ -1266,7 +1266,7 @@ Public Class ReportingForm
             ' A failure is shown here and returned as False. The caller adds its own message as
             ' well.
             MessageBox.Show("Πρόβλημα στην εξαγωγή του αρχείου (XLS) μέσω της ExportGridToExcel " & vbCrLf & vbCrLf &
-                            ex.Message.ToString, "Πληροφορία", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                            ex.Message, "Πληροφορία", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Response = False
         End Try
         Return Response
@@ -1334,7 +1334,7 @@ Public Class ReportingForm
             ButtonOpenXLS.Enabled = Clipboardbutton.Enabled
             If Not String.IsNullOrEmpty(ErrorString) Then
                 MessageBox.Show("Πρόβλημα στην παραγωγή των Reports " & vbCrLf & vbCrLf &
-                                           ErrorString.ToString, "Πληροφορία", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                           ErrorString, "Πληροφορία", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
         Catch ex As Exception
             UpdateStatusLabel(2, "⚠ Αδυναμία παραγωγής στοιχείων λόγω προβλήματος : " & ex.Message & ErrorString, Color.IndianRed)

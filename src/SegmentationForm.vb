@@ -102,8 +102,8 @@ Public Class SegmentationForm
 
         CheckBoxFilterSegmentation.Checked = False
 
-        UpdateStatusLabel(CSByte(2), "", Control.DefaultBackColor)
-        UpdateStatusLabel(CSByte(1), "", Control.DefaultBackColor)
+        UpdateStatusLabel(2, "", Control.DefaultBackColor)
+        UpdateStatusLabel(1, "", Control.DefaultBackColor)
         CheckBoxFilterSegmentation.Enabled = ButtonSegment.Enabled
     End Sub
 
@@ -313,8 +313,8 @@ Public Class SegmentationForm
         CheckBoxFilterSegmentation.Checked = False
 
         'Update Label
-        UpdateStatusLabel(CSByte(2), "", Control.DefaultBackColor)
-        UpdateStatusLabel(CSByte(1), "", Control.DefaultBackColor)
+        UpdateStatusLabel(2, "", Control.DefaultBackColor)
+        UpdateStatusLabel(1, "", Control.DefaultBackColor)
         ' Keeps the filter box disabled until the count below succeeds.
         CheckBoxFilterSegmentation.Enabled = ButtonSegment.Enabled
         UpdateStatusLabel(1, "Παραγωγή στοιχείων....", Color.Azure)
@@ -354,9 +354,9 @@ Public Class SegmentationForm
             LabelInfo.Text &= "Πατώντας αριστερό κλικ πάνω στα κυανά κελιά εμφανίζεται νέα φόρμα με στοιχεία που βοηθούν στην ορθότερη επιλογή Range (με μεγαλύτερο ποσοστό πιθανόν να είναι η ορθή επιλογή), καθώς και αλλαγή στο Make σε όποια χρειάζεται." & vbCrLf & vbCrLf
             LabelInfo.Text &= "Πατώντας δεξί κλικ πάνω στα κυανά κελιά ενεργοποιείται η διαδικασία εισαγωγής της εγγραφής στον πίνακα των Segments. (συνήθως νέο μοντέλο.)" & vbCrLf & vbCrLf
 
-            UpdateStatusLabel(CSByte(1), "Φορτώθηκαν " & ReportingDGVDT.Rows.Count.ToString & " εγγραφές.", Color.LightGreen)
+            UpdateStatusLabel(1, "Φορτώθηκαν " & ReportingDGVDT.Rows.Count.ToString & " εγγραφές.", Color.LightGreen)
         Else
-            UpdateStatusLabel(CSByte(1), "Δεν φορτώθηκαν εγγραφές.", Color.Coral)
+            UpdateStatusLabel(1, "Δεν φορτώθηκαν εγγραφές.", Color.Coral)
         End If
 
         Cursor = Cursors.Default
@@ -418,7 +418,7 @@ Public Class SegmentationForm
         Dim ValidDataExists As Boolean = False
         Dim Segment_UpdateFromChoosenFromPopUp As Boolean = False
 
-        UpdateStatusLabel(CSByte(2), "", Control.DefaultBackColor)
+        UpdateStatusLabel(2, "", Control.DefaultBackColor)
 
         If _suppressHandlers Then Exit Sub
 
@@ -622,7 +622,7 @@ Public Class SegmentationForm
 
                         ' If values are the same, do nothing (avoid marking as changed/cyan)
                         If String.Equals(oldText, newText, StringComparison.OrdinalIgnoreCase) Then
-                            UpdateStatusLabel(CSByte(2),
+                            UpdateStatusLabel(2,
                                     "⚠Η παλία με την νέα τιμή είναι ίδιες, δεν μπορεί να γίνει μεταβολή των στοιχείων.",
                                     Color.Coral)
                             Beep()
@@ -665,7 +665,7 @@ Public Class SegmentationForm
                 SegmentPopUpFormObject.Show()
             End If
         Else
-            UpdateStatusLabel(CSByte(2), "⚠Δεν Επιτρέπονται μεταβολές σε αυτήν την κολώνα παρά μόνο στις Make και Range", Color.Coral)
+            UpdateStatusLabel(2, "⚠Δεν Επιτρέπονται μεταβολές σε αυτήν την κολώνα παρά μόνο στις Make και Range", Color.Coral)
             Beep()
         End If
     End Sub
@@ -717,7 +717,7 @@ Public Class SegmentationForm
         Catch ex As Exception
             AllRevWebPath = String.Empty
             FileNameSavedHtml = String.Empty
-            UpdateStatusLabel(CSByte(2), "⚠Αδυναμία δημιουργίας URL " & ex.Message, Color.IndianRed)
+            UpdateStatusLabel(2, "⚠Αδυναμία δημιουργίας URL " & ex.Message, Color.IndianRed)
         End Try
         Return New Tuple(Of String, String)(AllRevWebPath, FileNameSavedHtml)
     End Function
@@ -734,12 +734,12 @@ Public Class SegmentationForm
             'Filter mode is active: display only rows where [ShouldBeFixed] = 1.
 
             ReportingDGVBindingSource.Filter = "[ShouldBeFixed] = 1"
-            UpdateStatusLabel(CSByte(1), "Εφαρμογή φίλτρου , εμφανίζονται : " & ReportingDGVBindingSource.Count.ToString & " εγγραφές.", Color.LightGreen)
+            UpdateStatusLabel(1, "Εφαρμογή φίλτρου , εμφανίζονται : " & ReportingDGVBindingSource.Count.ToString & " εγγραφές.", Color.LightGreen)
         Else
             ' Normal mode: show ALL rows from ReportingDGVDT (remove filter).
 
             ReportingDGVBindingSource.RemoveFilter()
-            UpdateStatusLabel(CSByte(1), "Αναίρεση φίλτρου , εμφανίζονται : " & ReportingDGVBindingSource.Count.ToString & " εγγραφές.", Color.LightGreen)
+            UpdateStatusLabel(1, "Αναίρεση φίλτρου , εμφανίζονται : " & ReportingDGVBindingSource.Count.ToString & " εγγραφές.", Color.LightGreen)
         End If
 
         ' Reset cursor after UI updates
@@ -1125,7 +1125,7 @@ Public Class SegmentationForm
                                     command.ExecuteNonQuery()
                                 End Using
 
-                                UpdateStatusLabel(CSByte(2), "✔ Αλλαγή εγγραφής ID = " & id & " | " &
+                                UpdateStatusLabel(2, "✔ Αλλαγή εγγραφής ID = " & id & " | " &
                                                   "MAKE: " & OldMake & " -> " & SegmentMakeToUpdate & " | " &
                                                   "RANGE: " & OldRange & " -> " & SegmentRangeToUpdate, Color.LightGreen)
 
@@ -1163,7 +1163,7 @@ Public Class SegmentationForm
                     ' Rollback if anything fails
                     transaction.Rollback()
                     executionSuccess = False
-                    UpdateStatusLabel(CSByte(2), "⚠Αδυναμία εκτέλεσης ενημέρωσης αλλαγών λόγω λαθών." & ex.Message, Color.IndianRed)
+                    UpdateStatusLabel(2, "⚠Αδυναμία εκτέλεσης ενημέρωσης αλλαγών λόγω λαθών." & ex.Message, Color.IndianRed)
                 End Try
             End Using
         End Using
@@ -1185,7 +1185,7 @@ Public Class SegmentationForm
             End If
 
         Catch ex As Exception
-            UpdateStatusLabel(CSByte(2), "⚠Αδυναμία λήψης στοιχείων από την σελίδα '" & InputPath & "'" & ex.Message, Color.IndianRed)
+            UpdateStatusLabel(2, "⚠Αδυναμία λήψης στοιχείων από την σελίδα '" & InputPath & "'" & ex.Message, Color.IndianRed)
         End Try
 
     End Sub

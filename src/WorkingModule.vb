@@ -364,8 +364,7 @@ Public Module WorkingModule
                 folderDialog.Description = "Παρακαλώ επιλέξτε ένα φάκελο ώστε να μεταφερθεί το Backup των εγγραφών που θα διαγραφτούν"
                 folderDialog.ShowNewFolderButton = True
                 If folderDialog.ShowDialog = DialogResult.OK Then
-                    Dim selectedFolder As String = folderDialog.SelectedPath
-                    retval = selectedFolder
+                    retval = folderDialog.SelectedPath
                 Else
                     MessageBox.Show("Η διαδικασία επιλογής Backup φακέλου ακυρώθηκε από τον χρήστη.", "Cancelled", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     retval = String.Empty

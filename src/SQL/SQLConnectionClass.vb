@@ -12,7 +12,7 @@ Public Class SQLConnectionClass
             SqlConnection.Open()
             Return True
         Catch exception As Exception
-            ErrorHandling = exception.Message.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            ErrorHandling = exception.Message
             If SqlConnection IsNot Nothing Then SqlConnection.Close()
             Return False
         End Try
