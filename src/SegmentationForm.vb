@@ -552,19 +552,19 @@ Public Class SegmentationForm
 
                             'This list should have 1 record , otherwise something is weird..
                             If MakeList.Count > 0 Then
-                                Dim MakeExisting = SegmentationDGV.Rows(e.RowIndex).Cells("Range").Value.ToString
+                                Dim RangeExisting = SegmentationDGV.Rows(e.RowIndex).Cells("Range").Value.ToString
 
                                 'Collect these 3 varaibles to be Shared with Segmentation PopUp Form
                                 makeValue = SegmentationDGV.Rows(e.RowIndex).Cells("Make").Value.ToString
                                 modelValue = SegmentationDGV.Rows(e.RowIndex).Cells("Model").Value.ToString
-                                rangeValue = MakeExisting
+                                rangeValue = RangeExisting
 
 
                                 matchedValues = New List(Of SegmentPopupForm.RangeMatchOption)
 
                                 Dim Score As Integer
                                 For Each MakeValueProvided As String In MakeList
-                                    Score = ScoreRangeMatch(MakeExisting, MakeValueProvided)
+                                    Score = ScoreRangeMatch(RangeExisting, MakeValueProvided)
                                     matchedValues.Add(
                                     New SegmentPopupForm.RangeMatchOption With {
                                     .RangeValue = MakeValueProvided,
