@@ -328,7 +328,7 @@ Public Class LoadNewDataForm
 
                 If Answer = vbYes Then
                     LoggingRepositoryObject.LogMessage(DateTime.Now, LoggingReferenceCode.LoadingNewMinistryData.ToString, "User Applied 'YES'")
-                    ' Only the deleted-row count from the result is shown to the user.
+                    ' The deleted-row count is shown to the user; a failed backup or delete stops the load.
                     result = BackupAndDelete(FileNameForSearching) 'Delete existing records of the file
                     MSG = "Από τον πίνακα του συστήματος έχουν διαγραφεί (" & result.Item2.ToString & ") εγγραφές."
                     MsgBox(MSG, vbInformation, "Ενημέρωση")
