@@ -627,7 +627,7 @@ Public Class LibraryForm
 
                             ' Only the registrations of a changed row are rewritten. The return values
                             ' are summed into TotalUpdatedDailyTaxRecords.
-                            TotalUpdatedDailyTaxRecords += UpdateDailyTaxMakeModelRangeByIDFromAllRevSP(My.Settings.VehicleStatsConnectionString, ChangesFromAllrev, CInt(row("ID", DataRowVersion.Original)), UpdatedFromAllRevCode)
+                            TotalUpdatedDailyTaxRecords += UpdateDailyTaxMakeModelRangeByIDFromAllRevSP(My.Settings.VehicleStatsConnectionString, ChangesFromAllrev, CInt(row("ID", DataRowVersion.Original)), UpdatedFromAllRevCode, tx)
                             End If
                         Next
                         ' AcceptChanges runs only after a successful commit. On any failure the

@@ -1150,9 +1150,8 @@ Public Class SegmentationForm
                             Dim UpdatedFromAllRevCode As Integer = VehicleSearchFromBasicInfo.ChangesFromAllRevImportedToDailyTax()
 
                             ' Runs for every row that passed the checks above, whether or not the
-                            ' Allrev UPDATE ran. It is given the connection string rather than
-                            ' this connection and transaction.
-                            affectedRows += WorkingModule.UpdateDailyTaxMakeModelRangeByIDFromAllRevSP(My.Settings.VehicleStatsConnectionString, CarInfoToUpdate, id, UpdatedFromAllRevCode)
+                            ' Allrev UPDATE ran, within this connection's transaction.
+                            affectedRows += WorkingModule.UpdateDailyTaxMakeModelRangeByIDFromAllRevSP(My.Settings.VehicleStatsConnectionString, CarInfoToUpdate, id, UpdatedFromAllRevCode, transaction)
 
                         End If
                     Next

@@ -1326,11 +1326,12 @@ Public Module WorkingModule
 
     Public Function UpdateDailyTaxMakeModelRangeByIDFromAllRevSP(ByVal connStr As String,
                                                              ByVal v As VehicleInfoFromTaxToAllRevClass,
-                                                             ByVal NewID As Integer, ByVal UpdatedFromAllRevCode As Integer) As Integer
+                                                             ByVal NewID As Integer, ByVal UpdatedFromAllRevCode As Integer, Optional ByVal tx As SqlTransaction = Nothing) As Integer
         Dim rowsUpdated As Integer
 
+        ' Within a caller's transaction the update runs on its connection, and is rolled back with it.
         Using conn As New SqlConnection(connStr)
-            Using cmd As New SqlCommand("dbo.UpdateDailyTaxMakeModelRangeByIDFromAllRevSP", conn)
+            Using cmd As New SqlCommand("dbo.UpdateDailyTaxMakeModelRangeByIDFromAllRevSP", If(tx Is Nothing, conn, tx.Connection), tx)
                 cmd.CommandType = CommandType.StoredProcedure
 
                 'INPUT PARAMETERS
@@ -1340,7 +1341,7 @@ Public Module WorkingModule
                 cmd.Parameters.AddWithValue("@IDFromAllRev", NewID)
                 cmd.Parameters.AddWithValue("@UpdatedFromAllRevCode", UpdatedFromAllRevCode)
 
-                conn.Open()
+                If tx Is Nothing Then conn.Open()
 
                 ' We read a single integer from the proc's SELECT CAST(@RowsUpdated AS INT)
                 Dim result = cmd.ExecuteScalar()

@@ -65,6 +65,20 @@ Public Class LibraryAndRulesTests
         ' A value typed back unchanged leaves the vehicle's registrations as they were linked.
         Assert.Equal(1, CInt(Query("SELECT UpdatedFromAllRevCode FROM DailyTax WHERE IDFromAllRev = @p0", Unchanged).Rows(0)(0)))
         Assert.NotEmpty(Query("SELECT ID FROM LoggingCommandsAndActions WHERE LoggingText LIKE @p0", "%AllRev για ID=" & ID & ", MAKE: LIBMAKE -> LIBMAKE2, MODEL: LIBMODEL -> LIBMODEL, RANGE: LIBMODEL -> LIBRANGE %").Rows)
+
+        ' A save that fails on a later row leaves the registrations of the rows before it as they were.
+        Using Answers As New UserAnswers(), Form As New LibraryForm
+            Form.Show()
+            Application.DoEvents()
+            CallPrivate(Form, "ApplyFiltering_Click", Nothing, EventArgs.Empty)
+            CallPrivate(Form, "ButtonLock_Click", Nothing, EventArgs.Empty)
+            Dim Edited As DataRow() = CType(Form.MainDataGridView.DataSource, DataTable).Select("ID IN (" & ID & ", " & Unchanged & ")")
+            Edited(0)("MAKE") = "LIBMAKE3"
+            Edited(1)("MAKE") = New String("L"c, 101)
+            CallPrivate(Form, "ButtonLock_Click", Nothing, EventArgs.Empty)
+            Assert.Equal(1, Answers.Answered)
+        End Using
+        Assert.Equal({"LIBMAKE2", "LIBMAKE2", "LIBSAME"}, Query("SELECT Make FROM DailyTax WHERE IDFromAllRev IN (@p0, @p1) ORDER BY Make", ID, Unchanged).Rows.Cast(Of DataRow)().Select(Function(r) r(0)))
     End Sub
 
     <Fact>
