@@ -38,7 +38,7 @@ Module ProStartModule
             AddToLog("Αναζήτηση νέας έκδοσης SQL πινάκων στον φάκελο " & RemoteDir & " του " & My.Settings.SftpHost & ":" & My.Settings.SftpPort.ToString & ".")
 
             Using client As New SftpClient(My.Settings.SftpHost, My.Settings.SftpPort, My.Settings.SftpUser, My.Settings.SftpPassword)
-                AddHandler client.HostKeyReceived, Sub(s, e) e.CanTrust = True
+                AddHandler client.HostKeyReceived, AddressOf SftpUploaderClass.OnHostKeyReceived
                 client.OperationTimeout = TimeSpan.FromMinutes(10)
                 client.Connect()
                 If Not client.Exists(RemoteDir) Then

@@ -14,9 +14,11 @@ Public Class SftpUploaderClass
     End Sub
 
     ' Πιστοποιητικό
-    Private Sub OnHostKeyReceived(sender As Object, e As Common.HostKeyEventArgs)
-        ' Auto-trust του πιστοποιητικού
-        e.CanTrust = True
+    Friend Shared Sub OnHostKeyReceived(sender As Object, e As Common.HostKeyEventArgs)
+        ' Trust μόνο του κλειδιού με το SHA256 fingerprint των ρυθμίσεων (όπως το δίνει το ssh-keygen -lf)
+        Using Sha256 As New System.Security.Cryptography.SHA256Managed
+            e.CanTrust = "SHA256:" & Convert.ToBase64String(Sha256.ComputeHash(e.HostKey)).TrimEnd("="c) = My.Settings.SftpHostKeyFingerprint
+        End Using
     End Sub
 
     ' Δημιουργία του Client 
@@ -114,7 +116,7 @@ Public Class SftpUploaderClass
         End If
 
         Try
-            Using client As New SftpClient(_host, _port, _username, _password)
+            Using client As SftpClient = BuildClient()
                 client.BufferSize = 8192
                 client.OperationTimeout = TimeSpan.FromMinutes(10)
                 client.Connect()

@@ -392,8 +392,8 @@ Public Class UtilitiesForm
     Private Function UploadTheBackupFile(ByVal FullPath As String) As Boolean
         Dim Success As Boolean = True
         Try
-            ' The SFTP server listens on port 2222, not the default 22.
-            Dim uploader As New SftpUploaderClass("sftp.example", 2222, "<SFTP_USER>", "<SFTP_PASSWORD>")
+            ' The SFTP server and its account are read from the settings.
+            Dim uploader As New SftpUploaderClass(My.Settings.SftpHost, My.Settings.SftpPort, My.Settings.SftpUser, My.Settings.SftpPassword)
 
             ' Upload single file
             Success = uploader.UploadSingleFile(FullPath, "/" & LoadAKRegistrationSettingsObject.DownloadDir & "/" & Path.GetFileName(FullPath))

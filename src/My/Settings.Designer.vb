@@ -94,6 +94,15 @@ Namespace My
         
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("SHA256:YzyVJ/+mwYcilAB43aqZLcpS8J8k9F8GEYQXuqsNNr8")>  _
+        Public ReadOnly Property SftpHostKeyFingerprint() As String
+            Get
+                Return CType(Me("SftpHostKeyFingerprint"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8088/ip")>  _
         Public ReadOnly Property PublicIpUrl() As String
             Get

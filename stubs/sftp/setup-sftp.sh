@@ -28,17 +28,13 @@ install -d -o root -g root -m 755 "$ROOT"
 install -d -o "$SFTP_USER" -m 755 "$ROOT/$DL"
 chown "$SFTP_USER" "$ROOT/$DL"
 
-# Own host keys and config.
+# Own host key (the stand-in's, whose fingerprint is the setting SftpHostKeyFingerprint) and config.
 install -d -m 755 "$CONF_DIR"
-for t in ed25519 ecdsa rsa; do
-  [ -f "$CONF_DIR/ssh_host_${t}_key" ] || ssh-keygen -q -t "$t" -N '' -f "$CONF_DIR/ssh_host_${t}_key"
-done
+install -m 600 "$HERE/ssh_host_ed25519_key" "$CONF_DIR/ssh_host_ed25519_key"
 cat > "$CONF" <<CONF
 Port $PORT
 ListenAddress 127.0.0.1
 HostKey $CONF_DIR/ssh_host_ed25519_key
-HostKey $CONF_DIR/ssh_host_ecdsa_key
-HostKey $CONF_DIR/ssh_host_rsa_key
 PidFile /run/vehiclestats-sftp.pid
 UsePAM no
 PermitRootLogin no

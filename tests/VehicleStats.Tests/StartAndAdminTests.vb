@@ -181,9 +181,15 @@ Public Class StartAndAdminTests
                 SetPrivate(Form, "LoadAKRegistrationSettingsObject", Settings)
                 Assert.False(CBool(CallPrivate(Form, "UploadTheBackupFile", LocalFile)))
                 Assert.Contains("Permission denied", CStr(GetPrivateField(Form, "ErrorMessage")))
+                ' A server whose host key is not the one in the settings gets neither the password nor the file.
+                VehicleStats.My.MySettings.Default("SftpPassword") = Password
+                VehicleStats.My.MySettings.Default("SftpHostKeyFingerprint") = "SHA256:" & Convert.ToBase64String(New Byte(31) {}).TrimEnd("="c)
+                Assert.False(CBool(CallPrivate(Form, "UploadTheBackupFile", LocalFile)))
+                Assert.Contains("Key exchange negotiation failed", CStr(GetPrivateField(Form, "ErrorMessage")))
             End Using
         Finally
             VehicleStats.My.MySettings.Default("SftpPassword") = Password
+            VehicleStats.My.MySettings.Default("SftpHostKeyFingerprint") = VehicleStats.My.MySettings.Default.Properties("SftpHostKeyFingerprint").DefaultValue
         End Try
     End Sub
 
