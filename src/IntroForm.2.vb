@@ -221,7 +221,8 @@ Public Class IntroForm
         verClickCount += 1
         If verClickCount >= 7 Then
             verClickCount = 0 ' Reset the counter
-            EnableAdminMode()
+            ' Only a PC that the start found in AdminRights (or a database without that table) enters admin mode.
+            If IsAdmin Then EnableAdminMode()
         End If
     End Sub
 

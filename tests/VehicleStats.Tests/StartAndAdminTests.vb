@@ -325,11 +325,15 @@ Public Class StartAndAdminTests
     Public Sub SevenClicksOnTheVersionRunTheAdminTasks()
         Query("DELETE FROM ModelAlteringRulesBasedOnFuel WHERE ID = 4")
         Using Answers As New UserAnswers(), Form As New IntroForm
-            For Click As Integer = 1 To 7
-                CallPrivate(Form, "VerNumber_Click", Form, EventArgs.Empty)
+            ' A PC that the start did not find in AdminRights stays out of admin mode; one that it found runs the tasks.
+            For Each Admin As Boolean In {False, True}
+                WorkingModule.IsAdmin = Admin
+                For Click As Integer = 1 To 7
+                    CallPrivate(Form, "VerNumber_Click", Form, EventArgs.Empty)
+                Next
+                Assert.Equal(If(Admin, 2, 0), Answers.Answered)
+                Assert.Equal(Admin, WorkingModule.IsAdmin)
             Next
-            Assert.Equal(2, Answers.Answered)
-            Assert.True(WorkingModule.IsAdmin)
             Assert.StartsWith("Η διαδικασία ResetModelAlteringRulesBasedOnFuelTable εκτελέσθηκε επιτυχώς.", Form.memo.Text)
             Assert.EndsWith(ProStartModule.Messagelog.Trim, Form.memo.Text.Trim)
         End Using
