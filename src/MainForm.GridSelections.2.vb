@@ -241,20 +241,20 @@ Partial Public Class MainForm
             ' The changed-column flag is recorded before any web lookup or validation, so those
             ' steps already see this cell as user-edited.
             AlterUserSelectionsOnCellsDictionary(clickedColumn, DataRowToAlterData, True, Nothing, True)
-            If clickedColumn.Name.ToUpper = "MODEL" Then
-                If DataRowToAlterData Is Nothing Then Exit Sub
-                ' The grid row is found again by UniqueID rather than reusing clickedRow. The
-                ' method stops if no shown row matches.
-                Dim DesiredRowToExecuteWebSearch As DataGridViewRow = (From row As DataGridViewRow In DirectCast(NewDataAVGView, System.Windows.Forms.DataGridView).Rows
-                                                                       Where CType(row.DataBoundItem, DataRowView)("UniqueID").ToString = DataRowToAlterData("UniqueID").ToString
-                                                                      ).FirstOrDefault
-                If DesiredRowToExecuteWebSearch Is Nothing Then Exit Sub
-                Dim UrlTuple As Tuple(Of String, String) = CreateURLFromCellClick(DesiredRowToExecuteWebSearch)
-                ExecuteUpdateOnkWat(DesiredRowToExecuteWebSearch, DesiredRowToExecuteWebSearch.Cells("Κωδικός Οχήματος").Value?.ToString.Trim,
-                                                            UrlTuple, clickedRow.Cells("Model").Value?.ToString.Trim, value, "",
-                                                            True, False, True)
-            End If
             Try
+                If clickedColumn.Name.ToUpper = "MODEL" Then
+                    If DataRowToAlterData Is Nothing Then Exit Sub
+                    ' The grid row is found again by UniqueID rather than reusing clickedRow. The
+                    ' method stops if no shown row matches.
+                    Dim DesiredRowToExecuteWebSearch As DataGridViewRow = (From row As DataGridViewRow In DirectCast(NewDataAVGView, System.Windows.Forms.DataGridView).Rows
+                                                                           Where CType(row.DataBoundItem, DataRowView)("UniqueID").ToString = DataRowToAlterData("UniqueID").ToString
+                                                                          ).FirstOrDefault
+                    If DesiredRowToExecuteWebSearch Is Nothing Then Exit Sub
+                    Dim UrlTuple As Tuple(Of String, String) = CreateURLFromCellClick(DesiredRowToExecuteWebSearch)
+                    ExecuteUpdateOnkWat(DesiredRowToExecuteWebSearch, DesiredRowToExecuteWebSearch.Cells("Κωδικός Οχήματος").Value?.ToString.Trim,
+                                                                UrlTuple, clickedRow.Cells("Model").Value?.ToString.Trim, value, "",
+                                                                True, False, True)
+                End If
                 ' SeekingInfosFromWebTao must hold an object with Item1 to Item3. When all three
                 ' are empty, the web lookup gave nothing back, so the row is validated again with
                 ' the edited values. A Nothing value throws and is only logged.
@@ -271,8 +271,10 @@ Partial Public Class MainForm
                 End If
             Catch ex As Exception
                 UpdateStatusLabel(1, "⚠Exception Error At OnSelectionValuePicked : " & ex.Message, Color.IndianRed)
+            Finally
+                ' Every way out, an early Exit Sub included, gives the handlers back.
+                _suppressHandlers = False
             End Try
-            _suppressHandlers = False
 
         End If
     End Sub

@@ -246,18 +246,18 @@ Partial Public Class MainForm
         ' fuel-rule flags as they were.
         AlterUserSelectionsOnCellsDictionary(column, RowOfSelectedCell, True, Nothing, Nothing, True)
 
-        ' Only a Model change triggers the extra update.
-        If column.Name.ToUpper = "MODEL" Then
-            If RowOfSelectedCell Is Nothing Then Exit Sub
-            ' Finds the grid row bound to the same UniqueID; rows not yet in AllRev have no ID.
-            Dim firstDataRow As DataGridViewRow = NewDataAVGView.Rows.Cast(Of DataGridViewRow)().FirstOrDefault(Function(rowI) DirectCast(rowI.DataBoundItem, System.Data.DataRowView)("UniqueID") = RowOfSelectedCell("UniqueID"))
-
-            If firstDataRow Is Nothing Then Exit Sub
-            Dim UrlAndVehicleLabel As Tuple(Of String, String) = CreateURLFromCellClick(firstDataRow)
-            ExecuteUpdateOnkWat(firstDataRow, firstDataRow.Cells("Κωδικός Οχήματος").Value?.ToString.Trim, UrlAndVehicleLabel, row.Cells("Model").Value?.ToString.Trim, value, "", True, False, True)
-        End If
-
         Try
+            ' Only a Model change triggers the extra update.
+            If column.Name.ToUpper = "MODEL" Then
+                If RowOfSelectedCell Is Nothing Then Exit Sub
+                ' Finds the grid row bound to the same UniqueID; rows not yet in AllRev have no ID.
+                Dim firstDataRow As DataGridViewRow = NewDataAVGView.Rows.Cast(Of DataGridViewRow)().FirstOrDefault(Function(rowI) DirectCast(rowI.DataBoundItem, System.Data.DataRowView)("UniqueID") = RowOfSelectedCell("UniqueID"))
+
+                If firstDataRow Is Nothing Then Exit Sub
+                Dim UrlAndVehicleLabel As Tuple(Of String, String) = CreateURLFromCellClick(firstDataRow)
+                ExecuteUpdateOnkWat(firstDataRow, firstDataRow.Cells("Κωδικός Οχήματος").Value?.ToString.Trim, UrlAndVehicleLabel, row.Cells("Model").Value?.ToString.Trim, value, "", True, False, True)
+            End If
+
             ' Validations run only when all three parts of the web lookup info are empty.
             If {
                 row.Cells("SeekingInfosFromWebTao").Value.Item1,
@@ -271,8 +271,10 @@ Partial Public Class MainForm
             End If
         Catch ex As Exception
             UpdateStatusLabel(1, "⚠Exception Error At OnSelectionValuePicked : " & ex.Message, Color.IndianRed)
+        Finally
+            ' Every way out, an early Exit Sub included, gives the handlers back.
+            _suppressHandlers = False
         End Try
-        _suppressHandlers = False
 
     End Sub
     ''' <summary>
