@@ -231,11 +231,13 @@ Partial Public Class MainForm
                     c = MsgBox(MSG, MsgBoxStyle.Information, "Επιλογή από τον χρήστη")
                     If c = MsgBoxResult.Ok Then
 
+                        Dim FilterOfTheGrid As String = NewDataBindingSource.Filter
                         Try
                             Cursor.Current = Cursors.WaitCursor
                             ' Every row carrying the deleted rule is restored, including the
-                            ' clicked one. The grid's placeholder new row is skipped because it
-                            ' has no data.
+                            ' clicked one and those hidden by the grid's filter. The grid's
+                            ' placeholder new row is skipped because it has no data.
+                            NewDataBindingSource.RemoveFilter()
                             For Each rgrow As DataGridViewRow In NewDataAVGView.Rows
                                 If rgrow.IsNewRow Then Continue For
                                 ' Show information in status bar for the amount of data being searched for changing
@@ -254,6 +256,8 @@ Partial Public Class MainForm
                             _suppressHandlers = False
                             Cursor.Current = Cursors.Default
                             UpdateStatusLabel(2, "⚠ Αδυναμία εκτέλεσης εντολής λόγω προβλήματος : " & ex.Message, Color.IndianRed)
+                        Finally
+                            NewDataBindingSource.Filter = FilterOfTheGrid
                         End Try
                     End If
 
@@ -340,8 +344,11 @@ Partial Public Class MainForm
             ' Inform the user that a rule was deleted 
             MSG = $"Θα πρέπει να γίνει έλεγχος για εγγραφές που ενδέχεται να υπάρχουν στον πίνακα συσχετίσεων, αφού ο κανόνας με κωδικό: {CreateForm.DeleteID} έχει διαγραφεί."
             MessageBox.Show(MSG, "Κανόνας απενεργοποιήθηκε.", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Dim FilterOfTheGrid As String = NewDataBindingSource.Filter
             Try
                 Cursor.Current = Cursors.WaitCursor
+                ' Rows hidden by the grid's filter are restored too.
+                NewDataBindingSource.RemoveFilter()
                 For Each rgrow As DataGridViewRow In NewDataAVGView.Rows
                     If rgrow.IsNewRow Then Continue For
                     ' Show information in status bar for the amount of data being searched for changing
@@ -358,6 +365,8 @@ Partial Public Class MainForm
                 _suppressHandlers = False
                 Cursor.Current = Cursors.Default
                 UpdateStatusLabel(2, "⚠ Αδυναμία εκτέλεσης εντολής λόγω προβλήματος : " & ex.Message, Color.IndianRed)
+            Finally
+                NewDataBindingSource.Filter = FilterOfTheGrid
             End Try
         End If
 

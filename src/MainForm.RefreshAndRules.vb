@@ -311,11 +311,13 @@ Partial Public Class MainForm
                         ' With only an OK button, the result is always OK.
                         Dim UserSelection As MsgBoxResult = MsgBox(MSG, vbInformation, "Επιλογή από τον χρήστη")
                         If UserSelection = vbOK Then
+                            Dim FilterOfTheGrid As String = NewDataBindingSource.Filter
                             Try
                                 Cursor.Current = Cursors.WaitCursor
 
-                                ' DataGridView.Rows holds only the rows of the bound view, so rows
-                                ' hidden by the current filter are not reverted.
+                                ' DataGridView.Rows holds only the rows of the bound view, so the
+                                ' filter is lifted while the rows that it hides are reverted too.
+                                NewDataBindingSource.RemoveFilter()
                                 For Each gridRow As DataGridViewRow In NewDataAVGView.Rows
                                     If gridRow.IsNewRow Then Continue For
 
@@ -334,6 +336,8 @@ Partial Public Class MainForm
                                 _suppressHandlers = False
                                 Cursor.Current = Cursors.Default
                                 UpdateStatusLabel(2, "⚠ Αδυναμία εκτέλεσης εντολής λόγω προβλήματος : " & ex.Message, Color.IndianRed)
+                            Finally
+                                NewDataBindingSource.Filter = FilterOfTheGrid
                             End Try
 
                         End If
@@ -417,9 +421,12 @@ Partial Public Class MainForm
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Exclamation)
 
+            Dim FilterOfTheGrid As String = NewDataBindingSource.Filter
             Try
                 Cursor.Current = Cursors.WaitCursor
 
+                ' Rows hidden by the grid's filter are reverted too.
+                NewDataBindingSource.RemoveFilter()
                 For Each gridRow As DataGridViewRow In NewDataAVGView.Rows
                     If gridRow.IsNewRow Then Continue For
 
@@ -438,6 +445,8 @@ Partial Public Class MainForm
                 Cursor.Current = Cursors.Default
                 UpdateStatusLabel(2, "⚠ Αδυναμία εκτέλεσης εντολής λόγω προβλήματος : " & ex.Message, Color.IndianRed)
 
+            Finally
+                NewDataBindingSource.Filter = FilterOfTheGrid
             End Try
 
         End If

@@ -271,18 +271,49 @@ Public Class CarRulesTests
         Try
             Assert.True(ID > 0)
             Assert.Equal(ID, CInt(FoundRules("LIBFIAT", "LIBPANDA").Rows.Cast(Of DataRow).Single()("ID")))
-            ImportReformattedLines("lib_rule_0511.csv", "1$E$04513$T02$LIBFIAT$LIBPANDA$2300$1114$1400$4$01$115$EURO6$2$5$20260511$1")
+            ImportReformattedLines("lib_rule_0511.csv", "1$E$04513$T02$LIBFIAT$LIBPANDA$2300$1114$1400$4$01$115$EURO6$2$5$20260511$1",
+                                   "2$E$04513$T02$LIBFIAT$LIBPANDA$2300$1114$1400$4$01$115$EURO6$2$5$20260511$1")
             Using Form As New MainForm
                 Form.Show()
                 Application.DoEvents()
                 CallPrivate(GetPrivateProperty(Form, "CalendarDailyTax"), "OnDateSelected", New DateRangeEventArgs(Day, Day))
                 Application.DoEvents()
-                Dim Row As DataGridViewRow = Form.NewDataAVGView.Rows.Cast(Of DataGridViewRow)().First(Function(r) r.Cells("OriginalMake").Value.ToString() = "LIBFIAT")
-                Assert.Equal({"FIAT", "PANDA", "PANDA CITY"}, {Row.Cells("Make").Value, Row.Cells("Model").Value, Row.Cells("Range").Value})
-                Assert.Equal(ID, CInt(Row.Cells("RuleID").Value))
+                Dim Rows As DataGridViewRow() = Form.NewDataAVGView.Rows.Cast(Of DataGridViewRow)().Where(Function(r) r.Cells("OriginalMake").Value.ToString() = "LIBFIAT").ToArray()
+                Assert.Equal(2, Rows.Length)
+                Assert.Equal({"FIAT", "PANDA", "PANDA CITY"}, {Rows(0).Cells("Make").Value, Rows(0).Cells("Model").Value, Rows(0).Cells("Range").Value})
+                Assert.All(Rows, Sub(r) Assert.Equal(ID, CInt(r.Cells("RuleID").Value)))
+
+                ' The rule is deleted from the rules form while the grid's filter hides the second vehicle: both are reverted.
+                Dim Filter As String = "[Κωδικός Περιοχής] <> 2"
+                Dim Vehicles As DataRow() = Rows.Select(Function(r) CType(r.DataBoundItem, DataRowView).Row).ToArray()
+                Dim Bound As BindingSource = CType(GetPrivateField(Form, "NewDataBindingSource"), BindingSource)
+                Bound.Filter = Filter
+                Dim Deleted As Boolean = False, Started As Boolean = False
+                Dim Drive As New Timer With {.Interval = 100}
+                AddHandler Drive.Tick, Sub()
+                                           Dim Open As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal AndAlso f.Visible)
+                                           Dim Rules As CreateRulesForm = TryCast(Open, CreateRulesForm)
+                                           If Rules Is Nothing Then
+                                               If Open IsNot Nothing Then Open.Controls.OfType(Of Button)().First().PerformClick()
+                                           ElseIf Deleted Then
+                                               Rules.Close()
+                                           ElseIf Not Started Then
+                                               Started = True
+                                               Rules.DGVrules.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells("ID").Value) = ID).Selected = True
+                                               Rules.BeginInvoke(New MethodInvoker(Sub()
+                                                                                       CallPrivate(Rules, "RuleDisposeButton_Click", Rules, EventArgs.Empty)
+                                                                                       Deleted = True
+                                                                                   End Sub))
+                                           End If
+                                       End Sub
+                Drive.Start()
+                CallPrivate(Form, "RulesFormButton_Click", Form, EventArgs.Empty)
+                Drive.Dispose()
+                Assert.Equal(Filter, Bound.Filter)
+                Assert.All(Vehicles, Sub(r) Assert.Equal(New Object() {"LIBFIAT", -1}, {r("Make"), CInt(r("RuleID"))}))
             End Using
         Finally
-            Assert.Equal(0, Deactivate(ID))
+            Deactivate(ID)
         End Try
         Assert.Equal(0, FoundRules("LIBFIAT", "LIBPANDA").Rows.Count)
         Assert.Equal(50001, Deactivate(ID))
