@@ -154,7 +154,7 @@ Public Class SelectionForm
             End If
 
             If SelectionFormObject.WorkingColumn = "Κωδικός Οχήματος".ToUpper Then
-                If DistinctDataTable.Columns.Count > 1 Then
+                If DistinctDataTable.Columns.Count > 2 Then
 
                     ' Single quotes are doubled for DataTable.Select syntax. For example, O'Neil
                     ' becomes 'O''Neil'.

@@ -388,7 +388,7 @@ Public Module WorkingModule
         Catch ex As Exception
             fileSize = -1
         End Try
-        Return fileSize
+        Return fileSize > 0
     End Function
     ''' <summary>
     ''' Returns -1 on a database error and 0 when no record has that registration date. The cast to
